@@ -1,0 +1,158 @@
+Option Compare Text
+Imports Foxtable
+Imports Foxtable.Font
+Imports System.Data
+Imports C1.C1Excel
+Imports System.Drawing.Printing
+
+
+Public Module UserCode
+
+    Function A服务器时间(ByVal Args() As Object)
+        Dim oSQLCommand As New SQLCommand
+        '请修改为你的连接名
+        oSQLCommand.ConnectionName = "华泰内控系统-ERP"
+        ' The date comes from the database server's clock, not the local machine's, so every
+        ' client sees the same date.
+        oSQLCommand.CommandText = "Select Date()"
+        Dim oValue As Date = CDate(oSQLCommand.ExecuteScalar())
+        ' Drops the time part so the result is midnight of the server's date, for date-only
+        ' comparisons.
+        oValue = oValue.Date
+        Return oValue
+    End Function
+
+    Function A服务器精确时间(ByVal Args() As Object)
+        Dim oSQLCommand As New SQLCommand
+        '请修改为你的连接名
+        oSQLCommand.ConnectionName = "华泰内控系统-ERP"
+        ' Keeps the time part; use this one when the exact moment matters.
+        oSQLCommand.CommandText = "Select now()"
+        Dim oValue As Date = CDate(oSQLCommand.ExecuteScalar())
+        Return oValue
+    End Function
+
+    '授权
+    Function A授权(ByVal Args() As Object) As Object
+        Dim oSQLCommand As New SQLCommand
+        '请修改为你的连接名
+        oSQLCommand.ConnectionName = "华泰内控系统-ERP"
+        oSQLCommand.CommandText = "Select * From {授权}"
+        ' Reads the whole table on every call with no filter or caching, so callers needing it
+        ' repeatedly should keep the result.
+        Dim oDataTable As Foxtable.DataTable = oSQLCommand.ExecuteReader()
+        Return oDataTable
+    End Function
+    '区域部门岗位
+    Function A区域部门岗位(ByVal Args() As Object) As Object
+        Dim oSQLCommand As New SQLCommand
+        '请修改为你的连接名
+        oSQLCommand.ConnectionName = "华泰内控系统-ERP"
+        oSQLCommand.CommandText = "Select * From {区域部门岗位}"
+        Dim oDataTable As Foxtable.DataTable = oSQLCommand.ExecuteReader()
+        Return oDataTable
+    End Function
+    '参数设定表
+    Function A参数设定表(ByVal Args() As Object) As Object
+        Dim oSQLCommand As New SQLCommand
+        '请修改为你的连接名
+        oSQLCommand.ConnectionName = "华泰内控系统-ERP"
+        oSQLCommand.CommandText = "Select * From {参数设定}"
+        Dim oDataTable As Foxtable.DataTable = oSQLCommand.ExecuteReader()
+        Return oDataTable
+    End Function
+
+    Function A数值转换(ByVal Args() As Object)
+        'A数值转换(D1)，D1为任意单元格
+        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim I As Integer
+        Dim ST As Double
+        str = CStr(Args(0))
+        RMBDaxie = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
+        RMBFormat = New String(30) {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
+        For I = 0 To RMBDaxie.Length - 1
+            If RMBDaxie(I) = Args(0) Then
+                Return RMBFormat(I)
+            End If
+        Next
+
+    End Function
+
+    Function A数值转换1(ByVal Args() As Object)
+        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim I As Integer
+        Dim ST As Double
+        str = CStr(Args(0))
+        RMBFormat = New String(30) {"01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
+        RMBDaxie = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
+        For I = 0 To RMBFormat.Length - 1
+            ' Only zero-padded input matches here: "05" gives "五" but "5" gives Nothing. A整数转换
+            ' takes unpadded digits.
+            If RMBFormat(I) = Args(0) Then
+                Return RMBDaxie(I)
+            End If
+        Next
+    End Function
+
+    Function A数值转换2(ByVal Args() As Object)
+        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim I As Integer
+        Dim ST As Double
+        str = CStr(Args(0))
+        RMBDaxie = New String(8) {"1", "2", "3", "4", "5", "6", "7", "8", "9"}
+        RMBFormat = New String(8) {"01", "02", "03", "04", "05", "06", "07", "08", "09"}
+        For I = 0 To RMBDaxie.Length - 1
+            ' Only 1 to 9 are padded; "10" and above return Nothing instead of being passed
+            ' through.
+            If RMBDaxie(I) = Args(0) Then
+                Return RMBFormat(I)
+            End If
+        Next
+    End Function
+
+    Function A数值转换3(ByVal Args() As Object)
+        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim I As Integer
+        Dim ST As Double
+        str = CStr(Args(0))
+        RMBDaxie = New String(8) {"01", "02", "03", "04", "05", "06", "07", "08", "09"}
+        RMBFormat = New String(8) {"1", "2", "3", "4", "5", "6", "7", "8", "9"}
+        For I = 0 To RMBDaxie.Length - 1
+            ' Only "01" to "09" are mapped; "10" and above return Nothing.
+            If RMBDaxie(I) = Args(0) Then
+                Return RMBFormat(I)
+            End If
+        Next
+    End Function
+
+    Function A数值转换4(ByVal Args() As Object)
+        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim I As Integer
+        Dim ST As Double
+        str = CStr(Args(0))
+        RMBDaxie = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
+        RMBFormat = New String(30) {"01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
+        For I = 0 To RMBDaxie.Length - 1
+            ' Always yields two digits, for example "三" gives "03" and "二十" gives "20".
+            If RMBDaxie(I) = Args(0) Then
+                Return RMBFormat(I)
+            End If
+        Next
+    End Function
+
+    Function A整数转换(ByVal Args() As Object)
+        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim I As Integer
+        Dim ST As Double
+        str = CStr(Args(0))
+        RMBFormat = New String(30) {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
+        RMBDaxie = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
+        For I = 0 To RMBFormat.Length - 1
+            ' Only unpadded digits match: "5" gives "五", while "05" gives Nothing.
+            If RMBFormat(I) = Args(0) Then
+                Return RMBDaxie(I)
+            End If
+        Next
+    End Function
+
+End Module
