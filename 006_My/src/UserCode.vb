@@ -155,4 +155,54 @@ Public Module UserCode
         Next
     End Function
 
+    'shouquan:当前登录用户是否拥有该导航分组、功能模块、流程的权限
+    Function Ashouquan(ByVal Args() As Object) As Object
+        Dim oDataTable As Foxtable.DataTable = A授权(Args)
+        For Each dr As Foxtable.DataRow In oDataTable.DataRows
+            If dr("导航分组") = Args(0) And dr("功能模块") = Args(1) And dr("流程") = Args(2) Then
+                If A用户在列(dr) Then Return True
+            End If
+        Next
+        Return False
+    End Function
+
+    'shouquan导航分组:当前登录用户在该导航分组下是否拥有任一权限
+    Function Ashouquan导航分组(ByVal Args() As Object) As Object
+        Dim oDataTable As Foxtable.DataTable = A授权(Args)
+        For Each dr As Foxtable.DataRow In oDataTable.DataRows
+            If dr("导航分组") = Args(0) And A用户在列(dr) Then Return True
+        Next
+        Return False
+    End Function
+
+    'shouquan功能模块:当前登录用户在该功能模块下是否拥有任一权限
+    Function Ashouquan功能模块(ByVal Args() As Object) As Object
+        Dim oDataTable As Foxtable.DataTable = A授权(Args)
+        For Each dr As Foxtable.DataRow In oDataTable.DataRows
+            If dr("功能模块") = Args(0) And A用户在列(dr) Then Return True
+        Next
+        Return False
+    End Function
+
+    '授权行的用户列表(逗号分隔)中是否有当前登录用户
+    Function A用户在列(ByVal dr As Foxtable.DataRow) As Boolean
+        For Each name As String In CStr(dr("用户")).Split(",")
+            If name.Trim() <> "" And name.Trim() = User.Name Then Return True
+        Next
+        Return False
+    End Function
+
+    '登录用户人事信息:当前登录用户在人事档案中的行
+    Function A登录用户人事信息(ByVal Args() As Object) As Object
+        Dim oSQLCommand As New SQLCommand
+        '请修改为你的连接名
+        oSQLCommand.ConnectionName = "华泰内控系统-ERP"
+        oSQLCommand.CommandText = "Select * From {人事档案}"
+        Dim oDataTable As Foxtable.DataTable = oSQLCommand.ExecuteReader()
+        For Each dr As Foxtable.DataRow In oDataTable.DataRows
+            If dr("姓名") = User.Name Then Return dr
+        Next
+        Return Nothing
+    End Function
+
 End Module

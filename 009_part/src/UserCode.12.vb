@@ -2,7 +2,7 @@ Option Compare Text
 
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
 
 #Region "AfterLoad(载入后)事件"
     Public Sub AfterLoad_833fdd61(ByVal e As Foxtable.FormEventArgs)

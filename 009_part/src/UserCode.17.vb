@@ -2,7 +2,7 @@ Option Compare Text
 Imports Foxtable
 Imports Foxtable.GlobalProperties
 
-Module UserCode
+Partial Module UserCode
 
     Public Sub AfterLoad_ce25e442(ByVal e As Foxtable.FormEventArgs)   '窗体名.AfterLoad
 

@@ -2,7 +2,7 @@ Option Compare Text
 Imports Foxtable
 Imports Foxtable.Lib
 
-Public Module UserCode
+Partial Public Module UserCode
 
 #Region "意向客户进度管制"
 

@@ -1,0 +1,249 @@
+' Stand-in for the host platform: the runtime. It reads Project.xml, loads the parts, connects
+' the data source through 004's BeforeConnectOuterDataSource, builds the tables and forms, and
+' raises each event to the part member that serves it.
+Imports System.Reflection
+Imports System.Xml.Linq
+
+Public Module Host
+    Friend ReadOnly TableMap As New Dictionary(Of String, Table)(StringComparer.OrdinalIgnoreCase)
+    Friend ReadOnly DataTableMap As New Dictionary(Of String, DataTable)(StringComparer.OrdinalIgnoreCase)
+    Friend ReadOnly FormMap As New Dictionary(Of String, WinForm.Form)(StringComparer.OrdinalIgnoreCase)
+    Friend ReadOnly Parts As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
+    Friend ReadOnly Handlers As New Dictionary(Of String, List(Of MethodInfo))(StringComparer.OrdinalIgnoreCase)
+    Friend ReadOnly Ribbon As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Friend ReadOnly Plans As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Friend Current As Table
+    Friend ReadOnly Routes As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+    ' The local file Project.xml's <Route> gives for a server the connection string names.
+    Friend Function Route(connectionString As String) As String
+        For Each kv In Routes
+            If (connectionString & "").IndexOf(kv.Key, StringComparison.OrdinalIgnoreCase) >= 0 Then Return IO.Path.Combine(ProjectPath, kv.Value)
+        Next
+        Return Nothing
+    End Function
+
+    ' A path the code writes with backslashes, as a path on this machine.
+    Friend Function LocalPath(path As String) As String
+        Return path.Replace("\"c, IO.Path.DirectorySeparatorChar)
+    End Function
+
+    ' The child rows of a row through a relation (Relations.Add).
+    Friend Function Children(relation As String, row As Row) As List(Of DataRow)
+        Dim rel = Relations(relation)
+        If row Is Nothing Then Return New List(Of DataRow)
+        Dim v = row(rel.ParentCol.Name)
+        Return rel.ChildCol.DataTable.DataRows.Where(Function(r) Object.Equals(r(rel.ChildCol.Name), v)).ToList()
+    End Function
+    Public Property Output As Action(Of String) = AddressOf Console.WriteLine
+    Public ReadOnly Property Answers As New Queue(Of String)
+    Public ReadOnly Property Errors As New List(Of String)
+    Public Property Exiting As Boolean
+
+    Public Sub Say(text As String)
+        Output.Invoke(text)
+    End Sub
+
+    ' The next queued answer to a question the host asks (InputValue, column width …).
+    Friend Function Ask(prompt As String) As String
+        Say("INPUT: " & prompt)
+        If Answers.Count = 0 Then Return Nothing
+        Dim a = Answers.Dequeue()
+        Dim i = a.IndexOf(" "c)
+        If i < 0 Then Return If(a.Equals("OK", StringComparison.OrdinalIgnoreCase), "", Nothing)
+        Return If(a.Substring(0, i).Equals("OK", StringComparison.OrdinalIgnoreCase), a.Substring(i + 1), Nothing)
+    End Function
+
+    Public Sub Start(projectFile As String, userName As String)
+        Dialogs.Start()
+        Clear()
+        Dim doc = XDocument.Load(projectFile)
+        Dim root = doc.Root
+        ProjectPath = IO.Path.GetDirectoryName(IO.Path.GetFullPath(projectFile)) & IO.Path.DirectorySeparatorChar
+        User.Name = userName
+        For Each p In root.Elements("Part")
+            Dim t = Assembly.Load(p.@assembly).GetType("UserCode", True)
+            Parts(p.@id) = t
+            For Each m In t.GetMethods(BindingFlags.Public Or BindingFlags.Static)
+                If Not Handlers.ContainsKey(m.Name) Then Handlers(m.Name) = New List(Of MethodInfo)
+                Handlers(m.Name).Add(m)
+            Next
+        Next
+        For Each f In root.Elements("Function")
+            Functions.Members(f.@name) = Parts(f.@part).GetMethod(f.@member)
+        Next
+        Db.SchemaFile = IO.Path.Combine(ProjectPath, "data", "schema.sql")
+        For Each s In root.Elements("DataSource")
+            Dim e As New BeforeConnectOuterDataSourceEventArgs With {.Name = s.@name, .ProjectPath = ProjectPath}
+            RaiseAll("BeforeConnectOuterDataSource", e)
+            Db.Connect(e.Name, e.ConnectionString)
+        Next
+        For Each t In root.Elements("Table")
+            Dim dt As New DataTable(t.@name)
+            dt.Source = t.@source
+            dt.Connection = If(t.@connection, root.Element("DataSource")?.@name)
+            If t.@part IsNot Nothing Then dt.Part = Parts(t.@part)
+            If dt.Source IsNot Nothing AndAlso t.@load <> "false" Then
+                dt.Load()
+            ElseIf dt.Source IsNot Nothing Then
+                dt.Replace(Db.Query(dt.Connection, "SELECT * FROM [" & dt.Source & "] WHERE 0"))
+            End If
+            For Each c In t.Elements("Col")
+                If Not dt.Base.Columns.Contains(c.@name) Then dt.Base.Columns.Add(c.@name, If(Db.ColumnType(c.@type), GetType(String)))
+            Next
+            AddDataTable(dt, True)
+        Next
+        For Each f In root.Elements("Form")
+            Dim form As New WinForm.Form With {.Name = f.@name, .Id = f.@id, .Text = If(f.@text, f.@name)}
+            For Each c In f.Descendants("Control")
+                form.Controls.All.Add(MakeControl(form, c))
+            Next
+            FormMap(form.Name) = form
+        Next
+        For Each m In root.Elements("ContextMenu")
+            Dim menu As New ContextMenu With {.Name = m.@name, .Id = m.@id}
+            For Each i In m.Elements("Item")
+                menu.List.Add(New ContextMenuItem With {.Name = i.@name, .Id = i.@id, .Text = If(i.@text, i.@name)})
+            Next
+            ContextMenus.List(menu.Name) = menu
+        Next
+        For Each r In root.Elements("Route")
+            Routes(r.@server) = r.@file
+        Next
+        For Each b In root.Elements("RibbonButton")
+            Ribbon(b.@name) = b.@id
+        Next
+        For Each p In root.Elements("Plan")
+            Plans(p.@name) = p.@member
+        Next
+        Dim main = root.@main
+        If main IsNot Nothing Then Forms(main).Open()
+    End Sub
+
+    ' Forgets a project started before, so a new start begins clean.
+    Private Sub Clear()
+        For Each d As IDictionary In New IDictionary() {TableMap, DataTableMap, FormMap, Parts, Handlers, Ribbon, Plans, Routes, Db.Files, Functions.Members, ContextMenus.List}
+            d.Clear()
+        Next
+        Answers.Clear() : Errors.Clear()
+        Current = Nothing : OpenMenu = Nothing : Exiting = False
+    End Sub
+
+    Private Function MakeControl(form As WinForm.Form, x As XElement) As WinForm.Control
+        Dim c As WinForm.Control
+        Select Case (x.@kind & "").ToLowerInvariant()
+            Case "table"
+                c = New WinForm.Table With {.TableName = If(x.@table, form.Name & "_" & x.@name)}
+            Case "treeview" : c = New WinForm.TreeView With {.CheckBoxes = x.@checkboxes = "true"}
+            Case "listbox" : c = New WinForm.ListBox()
+            Case "label" : c = New WinForm.Label()
+            Case "tabcontrol"
+                Dim tc As New WinForm.TabControl()
+                For Each p In x.Elements("Page")
+                    tc.TabPages.All.Add(New WinForm.TabPage With {.Name = p.@name, .Text = If(p.@text, p.@name)})
+                Next
+                c = tc
+            Case Else : c = New WinForm.Control()
+        End Select
+        c.Name = x.@name : c.Id = x.@id : c.Kind = x.@kind : c.Form = form
+        If x.@field IsNot Nothing Then c.BindingField = x.@field
+        If x.@items IsNot Nothing Then c.ComboList = x.@items
+        If x.@text IsNot Nothing Then c.Text = x.@text
+        Return c
+    End Function
+
+    Friend Sub AddDataTable(dt As DataTable, show As Boolean)
+        DataTableMap(dt.Name) = dt
+        If show Then TableMap(dt.Name) = New Table(dt.Name, dt)
+    End Sub
+
+    Friend Function Tables(name As String) As Table
+        Dim t As Table = Nothing
+        If Not TableMap.TryGetValue(name, t) Then Throw New ArgumentException("表不存在: " & name)
+        Return t
+    End Function
+
+    Friend Function DataTables(name As String) As DataTable
+        Dim t As DataTable = Nothing
+        If Not DataTableMap.TryGetValue(name, t) Then Throw New ArgumentException("表不存在: " & name)
+        Return t
+    End Function
+
+    ' The grids showing this DataTable rebuild their rows.
+    Friend Sub Reset(dt As DataTable)
+        For Each t In TableMap.Values.Where(Function(x) x.DataTable Is dt).ToList()
+            t.Refresh()
+        Next
+    End Sub
+
+    Friend Sub Added(dt As DataTable, r As DataRow)
+        For Each t In TableMap.Values.Where(Function(x) x.DataTable Is dt).ToList()
+            t.Added(r)
+        Next
+    End Sub
+
+    Friend Sub Changed(dt As DataTable, r As DataRow)
+    End Sub
+
+    Friend Sub Focus(t As Table)
+        If Current IsNot Nothing Then Current.Focused = False
+        Current = t
+        t.Focused = True
+    End Sub
+
+    Friend Sub ShowTable(c As WinForm.Table)
+    End Sub
+
+    Friend Sub ShowMenu(menu As ContextMenu)
+        If menu.Id IsNot Nothing Then RaiseById("Popup_" & menu.Id, New ContextMenuEventArgs(menu))
+        Say("MENU: " & menu.Name & ": " & String.Join(", ", menu.List.Where(Function(i) i.Visible).Select(Function(i) i.Text)))
+        OpenMenu = menu
+    End Sub
+
+    Friend OpenMenu As ContextMenu
+
+    Friend Sub RaiseTable(dt As DataTable, ev As String, e As Object)
+        If dt.Part Is Nothing Then Exit Sub
+        Dim m = dt.Part.GetMethod(ev, BindingFlags.Public Or BindingFlags.Static)
+        If m IsNot Nothing Then Invoke(m, e)
+    End Sub
+
+    Friend Sub RaiseForm(form As WinForm.Form, id As String, ev As String, e As Object)
+        If id Is Nothing Then Exit Sub
+        RaiseById(ev & "_" & id, e)
+    End Sub
+
+    Friend Sub RaiseById(name As String, e As Object)
+        Dim ms As List(Of MethodInfo) = Nothing
+        If Handlers.TryGetValue(name, ms) Then
+            For Each m In ms
+                Invoke(m, e)
+            Next
+        End If
+    End Sub
+
+    Private Sub RaiseAll(name As String, e As Object)
+        RaiseById(name, e)
+    End Sub
+
+    ' Runs one handler; an error in event code is shown and the program goes on, as in the host.
+    Private Sub Invoke(m As MethodInfo, e As Object)
+        Try
+            m.Invoke(Nothing, If(m.GetParameters().Length = 0, Nothing, New Object() {e}))
+        Catch ex As TargetInvocationException
+            Dim inner = If(ex.InnerException, ex)
+            Errors.Add(m.Name & ": " & inner.Message)
+            Say("ERROR: " & m.DeclaringType.Assembly.GetName().Name & "." & m.Name & ": " & inner.GetType().Name & ": " & inner.Message)
+        End Try
+    End Sub
+
+    Public Sub RunPlan(name As String)
+        Dim member As String = Nothing
+        If Plans.TryGetValue(name, member) Then RaiseById(member, Nothing)
+    End Sub
+
+    Public Sub ClickRibbon(name As String)
+        Dim id As String = Nothing
+        If Ribbon.TryGetValue(name, id) Then RaiseById("Click_" & id, New RibbonButtonEventArgs(name))
+    End Sub
+End Module

@@ -1,0 +1,182 @@
+' Stand-in for the host platform's user interface, in text: one action a line on standard
+' input, printing what a user would see (see README, "The shell").
+Public Module Shell
+    Public Sub Run(input As IO.TextReader)
+        Dim line = input.ReadLine()
+        While line IsNot Nothing AndAlso Not Host.Exiting
+            line = line.Trim()
+            If line <> "" AndAlso Not line.StartsWith("#") Then
+                Host.Say("> " & line)
+                Try
+                    Act(line)
+                Catch ex As Exception
+                    Host.Say("ERROR: " & ex.Message)
+                End Try
+            End If
+            line = input.ReadLine()
+        End While
+    End Sub
+
+    Private Function Words(s As String, n As Integer) As String()
+        Dim parts = s.Split(New Char() {" "c}, n, StringSplitOptions.RemoveEmptyEntries)
+        Return parts.Concat(Enumerable.Repeat("", n - parts.Length)).ToArray()
+    End Function
+
+    Private Function Ctl(path As String) As WinForm.Control
+        Dim i = path.IndexOf("."c)
+        Return CType(GlobalProperties.Forms(path.Substring(0, i)).Controls(path.Substring(i + 1)), WinForm.Control)
+    End Function
+
+    Private Function RowIndex(s As String) As Integer
+        Return CInt(s) - 1
+    End Function
+
+    Public Sub Act(line As String)
+        Dim w = Words(line, 2)
+        Dim rest = w(1)
+        Select Case w(0).ToLowerInvariant()
+            Case "open" : GlobalProperties.Forms(rest).Open()
+            Case "close" : GlobalProperties.Forms(rest).Close()
+            Case "set"
+                Dim a = Words(rest, 2)
+                SetValue(Ctl(a(0)), a(1))
+            Case "click"
+                Dim c = Ctl(rest)
+                If Not c.Enabled Then Host.Say("DISABLED: " & rest) : Exit Sub
+                c.Raise("MouseEnter")
+                c.Raise("MouseDown", New ControlMouseEventArgs(c.Form, c, System.Windows.Forms.MouseButtons.Left, 0, 0))
+                c.Raise("Click")
+            Case "enter" : Ctl(rest).Focus()
+            Case "node" : NodeAction(rest)
+            Case "tick"
+                Dim f = GlobalProperties.Forms(rest)
+                Host.RaiseForm(f, f.Id, "TimerTick", New FormEventArgs(f))
+            Case "edit"
+                Dim a = Words(rest, 4)
+                Dim t = Go(a(0), a(1), a(2))
+                Dim e As New RowColEventArgs(t, t.Current, t.Cols(a(2)))
+                Host.RaiseTable(t.DataTable, "PrepareEdit", e)
+                If e.Cancel OrElse Not t.AllowEdit OrElse Not t.Cols(a(2)).AllowEdit Then Host.Say("READONLY: " & a(2)) : Exit Sub
+                t.Current(a(2)) = If(a(3) = "", Nothing, CObj(a(3)))
+            Case "add"
+                Dim t = GlobalProperties.Tables(rest)
+                Host.Focus(t)
+                t.AddNew()
+            Case "remove"
+                Dim a = Words(rest, 2)
+                Go(a(0), a(1), "").Current.Delete()
+            Case "go"
+                Dim a = Words(rest, 3)
+                Go(a(0), a(1), a(2))
+            Case "dblclick", "button"
+                Dim a = Words(rest, 3)
+                Dim t = Go(a(0), a(1), a(2))
+                Host.RaiseTable(t.DataTable, If(w(0).ToLower() = "button", "CellButtonClick", "DoubleClick"), New RowColEventArgs(t, t.Current, t.Cols(a(2))))
+            Case "menu"
+                Dim a = Words(rest, 3)
+                Dim head = a(1).ToLower() = "head"
+                Dim t = If(head, Go(a(0), "1", a(2)), Go(a(0), a(1), a(2)))
+                Dim e As New BeforeShowContextMenuEventArgs(t, t.Current, t.Cols(a(2)), If(head, HitTypeEnum.ColHead, HitTypeEnum.Cell))
+                Host.RaiseTable(t.DataTable, "BeforeShowContextMenu", e)
+                If e.ContextMenu IsNot Nothing Then e.ContextMenu.Show()
+            Case "pick"
+                Dim m = Host.OpenMenu
+                Dim item = m?.List.FirstOrDefault(Function(i) i.Visible AndAlso (String.Equals(i.Name, rest, StringComparison.OrdinalIgnoreCase) OrElse i.Text = rest))
+                If item Is Nothing Then Host.Say("NO ITEM: " & rest) Else item.PerformClick()
+            Case "ribbon" : Host.ClickRibbon(rest)
+            Case "plan" : Host.RunPlan(rest)
+            Case "show" : Show(GlobalProperties.Tables(rest))
+            Case "get"
+                Dim c = Ctl(rest)
+                Host.Say(String.Format("VALUE: {0} = {1} | text={2} | enabled={3} | visible={4}", rest, Describe(c), c.Text, c.Enabled, c.Visible))
+            Case "sql"
+                Dim t = Db.Query(Db.Files.Keys.First(), rest)
+                Host.Say(String.Join(" | ", t.Columns.Cast(Of System.Data.DataColumn)().Select(Function(c) c.ColumnName)))
+                For Each r As System.Data.DataRow In t.Rows
+                    Host.Say(String.Join(" | ", r.ItemArray.Select(Function(v) Cell(v))))
+                Next
+            Case "answer" : Host.Answers.Enqueue(rest)
+            Case Else : Host.Say("UNKNOWN: " & w(0))
+        End Select
+    End Sub
+
+    Private Function Describe(c As WinForm.Control) As String
+        If TypeOf c Is WinForm.TreeView Then
+            Dim tv = CType(c, WinForm.TreeView)
+            Return String.Join(", ", tv.AllNodes.Select(Function(n) n.FullPath & If(n.Checked, "[x]", ""))) & If(tv.SelectedNode Is Nothing, "", " ; selected=" & tv.SelectedNode.FullPath)
+        ElseIf TypeOf c Is WinForm.ListBox Then
+            Return String.Join(", ", CType(c, WinForm.ListBox).Items) & " ; selected=" & c.Text
+        ElseIf TypeOf c Is WinForm.TabControl Then
+            Dim tc = CType(c, WinForm.TabControl)
+            Return String.Join(", ", tc.TabPages.Select(Function(p) p.Name & If(p.Visible, "", "(hidden)") & If(p.Enabled, "", "(disabled)")))
+        End If
+        Return Cell(c.Value)
+    End Function
+
+    Private Sub SetValue(c As WinForm.Control, v As String)
+        Select Case (c.Kind & "").ToLowerInvariant()
+            Case "checkbox", "radiobutton" : c.Checked = CBool(v)
+            Case "datetimepicker" : c.Value = If(v = "", Nothing, CObj(CDate(v)))
+            Case "tabcontrol"
+                Dim tc = CType(c, WinForm.TabControl)
+                tc.SelectedPage = tc.TabPages(v)
+            Case "listbox"
+                CType(c, WinForm.ListBox).SelectedIndex = CType(c, WinForm.ListBox).Items.IndexOf(v)
+            Case Else
+                c.Value = If(v = "", Nothing, CObj(v))
+        End Select
+    End Sub
+
+    Private Sub NodeAction(rest As String)
+        Dim a = Words(rest, 2)
+        Dim tv = CType(Ctl(a(0)), WinForm.TreeView)
+        Dim path = a(1), act = "click"
+        Dim k = path.LastIndexOf(" "c)
+        If k > 0 AndAlso {"click", "double", "check", "uncheck", "expand"}.Contains(path.Substring(k + 1).ToLower()) Then
+            act = path.Substring(k + 1).ToLower() : path = path.Substring(0, k)
+        End If
+        Dim node = tv.AllNodes.FirstOrDefault(Function(n) n.FullPath = path)
+        If node Is Nothing Then Host.Say("NO NODE: " & path) : Exit Sub
+        tv.Focused = True
+        Select Case act
+            Case "check" : tv.SelectedNode = node : node.Checked = True
+            Case "uncheck" : tv.SelectedNode = node : node.Checked = False
+            Case "expand" : node.Expand()
+            Case "double"
+                tv.SelectedNode = node
+                Host.RaiseForm(tv.Form, tv.Id, "NodeMouseDoubleClick", New TreeViewEventArgs(tv.Form, tv, node))
+            Case Else
+                tv.SelectedNode = node
+                Host.RaiseForm(tv.Form, tv.Id, "NodeMouseClick", New TreeViewEventArgs(tv.Form, tv, node))
+        End Select
+    End Sub
+
+    Private Function Go(table As String, row As String, col As String) As Table
+        Dim t = GlobalProperties.Tables(table)
+        Host.Focus(t)
+        If col <> "" Then t.ColSel = t.Cols(col).Index
+        t.Position = RowIndex(row)
+        Return t
+    End Function
+
+    Friend Function Cell(v As Object) As String
+        If v Is Nothing OrElse IsDBNull(v) Then Return ""
+        If TypeOf v Is Date Then Return CDate(v).ToString(If(CDate(v).TimeOfDay.Ticks = 0, "yyyy-MM-dd", "yyyy-MM-dd HH:mm:ss"))
+        Return v.ToString()
+    End Function
+
+    Private Sub Show(t As Table)
+        Dim cols = t.Cols.Where(Function(c) c.Visible).ToList()
+        Host.Say("TABLE: " & t.Name & " (" & t.Count & " rows" & If(t.Filter = "", "", ", filter " & t.Filter) & ")")
+        Host.Say(String.Join(" | ", cols.Select(Function(c) c.Caption)))
+        For Each r In t.Rows
+            Dim cells As New List(Of String)
+            For Each c In cols
+                Dim e As New DrawCellEventArgs(t, r, c, Cell(If(r.IsNull(c.Name), Nothing, r(c.Name))))
+                Host.RaiseTable(t.DataTable, "DrawCell", e)
+                cells.Add(e.Text & If(e.Style = "", "", "{" & e.Style & "}"))
+            Next
+            Host.Say((r.Index + 1) & ": " & String.Join(" | ", cells))
+        Next
+    End Sub
+End Module

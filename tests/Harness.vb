@@ -1,0 +1,23 @@
+' Runs the program as its users do: a fresh copy of the project (Project.xml, a new database from
+' data/schema.sql), the user signed in, then the shell's actions; returns what was printed.
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Harness
+    Public Function Run(user As String, ParamArray actions As String()) As String
+        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "erp-test-" & Guid.NewGuid().ToString("N"))
+        Dim source = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "project")
+        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "data"))
+        For Each f In IO.Directory.GetFiles(source, "*", IO.SearchOption.AllDirectories)
+            Dim target = IO.Path.Combine(dir, f.Substring(source.Length + 1))
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(target))
+            IO.File.Copy(f, target)
+        Next
+        Dim out As New Text.StringBuilder()
+        Foxtable.Host.Output = Sub(s) out.AppendLine(s)
+        Foxtable.Host.Start(IO.Path.Combine(dir, "Project.xml"), user)
+        Foxtable.Shell.Run(New IO.StringReader(String.Join(vbLf, actions)))
+        Return out.ToString()
+    End Function
+End Module
