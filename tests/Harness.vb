@@ -5,15 +5,21 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Module Harness
+    Private dir As String
+
     Public Function Run(user As String, ParamArray actions As String()) As String
-        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "erp-test-" & Guid.NewGuid().ToString("N"))
+        dir = IO.Path.Combine(IO.Path.GetTempPath(), "erp-test-" & Guid.NewGuid().ToString("N"))
         Dim source = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "project")
-        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "data"))
         For Each f In IO.Directory.GetFiles(source, "*", IO.SearchOption.AllDirectories)
             Dim target = IO.Path.Combine(dir, f.Substring(source.Length + 1))
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(target))
             IO.File.Copy(f, target)
         Next
+        Return Again(user, actions)
+    End Function
+
+    ' Starts the program again on the same project and database, as another sign-in.
+    Public Function Again(user As String, ParamArray actions As String()) As String
         Dim out As New Text.StringBuilder()
         Foxtable.Host.Output = Sub(s) out.AppendLine(s)
         Foxtable.Host.Start(IO.Path.Combine(dir, "Project.xml"), user)

@@ -85,8 +85,9 @@ Public Class DataTable
         Host.Reset(Me)
     End Sub
 
-    Public Function AddNew() As DataRow
+    Public Function AddNew(Optional count As Integer = 1) As DataRow
         Dim r = Base.NewRow()
+        r("_Identify") = NextId()
         Dim w = New DataRow(Me, r)
         Dim e As New DataRowEventArgs(Me, w)
         Host.RaiseTable(Me, "DataRowAdding", e)
@@ -95,6 +96,20 @@ Public Class DataTable
         Host.RaiseTable(Me, "DataRowAdded", e)
         Host.Added(Me, w)
         Return w
+    End Function
+
+    ' The key a new row gets: one past the largest held here or in its table of the data source.
+    Private Function NextId() As Integer
+        Dim n = 0
+        For Each r As System.Data.DataRow In Base.Rows
+            Dim v = If(r.RowState = System.Data.DataRowState.Deleted, r("_Identify", DataRowVersion.Original), r("_Identify"))
+            If Not IsDBNull(v) Then n = Math.Max(n, CInt(v))
+        Next
+        If Source IsNot Nothing AndAlso Connection IsNot Nothing Then
+            Dim m = Db.Scalar(Connection, "SELECT max(_Identify) FROM [" & Source & "]")
+            If Not IsDBNull(m) AndAlso m IsNot Nothing Then n = Math.Max(n, CInt(m))
+        End If
+        Return n + 1
     End Function
 
     Public Function Find(filter As String, Optional sort As String = "") As DataRow
@@ -152,13 +167,7 @@ Public Class DataTable
         Connection = connectionName
         Dim m = System.Text.RegularExpressions.Regex.Match(sql, "from\s+[\{\[]([^}\]]+)[\}\]]", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If m.Success Then Source = m.Groups(1).Value
-        Dim data = Db.Query(connectionName, sql)
-        If Base.Columns.Count > 1 AndAlso Not append Then
-            For Each c As DataColumn In Base.Columns
-                If Not data.Columns.Contains(c.ColumnName) Then data.Columns.Add(c.ColumnName, c.DataType)
-            Next
-        End If
-        Replace(data, append)
+        Replace(Db.Query(connectionName, sql), append)
     End Sub
 
     Public Sub Save()
@@ -289,7 +298,7 @@ Public Class DataCol
     ' Raises DataColChanged for every row, as if each value had just been set.
     Public Sub RaiseDataColChanged()
         For Each r In DataTable.DataRows
-            Dim v = r(Name)
+            Dim v = If(r.IsNull(Name), Nothing, r(Name))
             Host.RaiseTable(DataTable, "DataColChanged", New DataColEventArgs(DataTable, r, Me, v, v))
         Next
     End Sub
@@ -313,7 +322,8 @@ Public Class DataRow
             Dim c = Base.Table.Columns(name)
             If c Is Nothing Then Throw New ArgumentException("列不存在: " & name)
             Dim col As New DataCol(DataTable, c)
-            Dim old = Item(name)
+            Dim old = If(IsDBNull(Base(c)), Nothing, Base(c))
+            If IsDBNull(value) OrElse TypeOf value Is String AndAlso CStr(value) = "" Then value = Nothing
             Dim e As New DataColEventArgs(DataTable, Me, col, value, old)
             Host.RaiseTable(DataTable, "DataColChanging", e)
             If e.Cancel Then Exit Property
@@ -346,6 +356,7 @@ Public Class DataRow
         If TypeOf value Is String AndAlso (CStr(value) = "" OrElse t IsNot GetType(String) AndAlso CStr(value).Trim() = "") Then Return DBNull.Value
         If t Is GetType(Date) AndAlso TypeOf value Is Date AndAlso CDate(value) = Date.MinValue Then Return DBNull.Value
         If t Is GetType(Boolean) AndAlso TypeOf value Is String Then Return CBool(value)
+        If TypeOf value Is Single Then value = CDbl(CStr(value))
         Return Convert.ChangeType(value, t)
     End Function
 
@@ -391,9 +402,9 @@ Public Class DataRow
         Dim cols = Db.Columns(t.Connection, t.Source).Where(Function(c) c <> "_Identify" AndAlso Base.Table.Columns.Contains(c)).ToList()
         Select Case Base.RowState
             Case System.Data.DataRowState.Added
+                cols.Insert(0, "_Identify")
                 Dim sql = "INSERT INTO " & tbl & " (" & String.Join(",", cols.Select(Function(c) "[" & c & "]")) & ") VALUES (" & String.Join(",", cols.Select(Function(c) "?")) & ")"
                 Db.NonQuery(t.Connection, sql, cols.Select(Function(c) Base(c)))
-                Base("_Identify") = CInt(Db.Scalar(t.Connection, "SELECT max(_Identify) FROM " & tbl))
             Case System.Data.DataRowState.Modified
                 Dim sql = "UPDATE " & tbl & " SET " & String.Join(",", cols.Select(Function(c) "[" & c & "]=?")) & " WHERE _Identify=?"
                 Db.NonQuery(t.Connection, sql, cols.Select(Function(c) Base(c)).Concat({Base("_Identify")}))

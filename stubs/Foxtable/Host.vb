@@ -78,7 +78,15 @@ Public Module Host
             RaiseAll("BeforeConnectOuterDataSource", e)
             Db.Connect(e.Name, e.ConnectionString)
         Next
+        For Each f In root.Elements("Form")
+            Dim form As New WinForm.Form With {.Name = f.@name, .Id = f.@id, .Text = If(f.@text, f.@name), .Definition = f}
+            For Each c In f.Descendants("Control")
+                form.Controls.All.Add(MakeControl(form, c))
+            Next
+            FormMap(form.Name) = form
+        Next
         For Each t In root.Elements("Table")
+            If t.@form IsNot Nothing Then FormTables.Add(t) : Continue For
             Dim dt As New DataTable(t.@name)
             dt.Source = t.@source
             dt.Connection = If(t.@connection, root.Element("DataSource")?.@name)
@@ -92,13 +100,6 @@ Public Module Host
                 If Not dt.Base.Columns.Contains(c.@name) Then dt.Base.Columns.Add(c.@name, If(Db.ColumnType(c.@type), GetType(String)))
             Next
             AddDataTable(dt, True)
-        Next
-        For Each f In root.Elements("Form")
-            Dim form As New WinForm.Form With {.Name = f.@name, .Id = f.@id, .Text = If(f.@text, f.@name)}
-            For Each c In f.Descendants("Control")
-                form.Controls.All.Add(MakeControl(form, c))
-            Next
-            FormMap(form.Name) = form
         Next
         For Each m In root.Elements("ContextMenu")
             Dim menu As New ContextMenu With {.Name = m.@name, .Id = m.@id}
@@ -122,6 +123,7 @@ Public Module Host
 
     ' Forgets a project started before, so a new start begins clean.
     Private Sub Clear()
+        FormTables.Clear()
         For Each d As IDictionary In New IDictionary() {TableMap, DataTableMap, FormMap, Parts, Handlers, Ribbon, Plans, Routes, Db.Files, Functions.Members, ContextMenus.List}
             d.Clear()
         Next
@@ -145,12 +147,53 @@ Public Module Host
                 c = tc
             Case Else : c = New WinForm.Control()
         End Select
-        c.Name = x.@name : c.Id = x.@id : c.Kind = x.@kind : c.Form = form
+        c.Name = x.@name : c.Id = x.@id : c.Kind = x.@kind
         If x.@field IsNot Nothing Then c.BindingField = x.@field
         If x.@items IsNot Nothing Then c.ComboList = x.@items
         If x.@text IsNot Nothing Then c.Text = x.@text
+        c.Form = form
         Return c
     End Function
+
+    Friend ReadOnly FormTables As New List(Of XElement)
+
+    ' What the host does as a form opens, before its AfterLoad: it (re)creates the form's own
+    ' tables (their filter may name a value of another table's current row as {表.列}), builds the
+    ' trees and fills the lists declared for its controls.
+    Friend Sub Opening(form As WinForm.Form)
+        For Each t In FormTables.Where(Function(x) x.@form = form.Name)
+            Dim filter = System.Text.RegularExpressions.Regex.Replace(t.@filter & "", "\{([^.}]+)\.([^}]+)\}", Function(m) CStr(Tables(m.Groups(1).Value).Current?(m.Groups(2).Value) & "").Replace("'", "''"))
+            Dim dt As New DataTable(t.@name) With {.Source = t.@source, .Connection = Db.Files.Keys.First()}
+            dt.Replace(Db.Query(dt.Connection, "SELECT * FROM [" & dt.Source & "] WHERE " & If(filter = "", "1", filter)))
+            AddDataTable(dt, True)
+        Next
+        For Each c In form.Controls.All
+            Dim x = form.Definition.Descendants("Control").First(Function(d) d.@name = c.Name)
+            If x.@list IsNot Nothing Then c.ComboList = String.Join("|", Db.Query(Db.Files.Keys.First(), x.@list).Rows.Cast(Of System.Data.DataRow)().Select(Function(r) r(0) & "").Where(Function(v) v <> ""))
+            If TypeOf c Is WinForm.TreeView AndAlso (x.@sql IsNot Nothing OrElse x.Elements("Node").Any()) Then
+                Dim tv = CType(c, WinForm.TreeView)
+                tv.Nodes.Clear()
+                AddNodes(tv.Nodes, x)
+                If x.@sql IsNot Nothing Then
+                    Dim saved = tv.Nodes.List.ToList()
+                    tv.BuildTree(New DataTable("tree", Db.Query(Db.Files.Keys.First(), x.@sql)), x.@cols)
+                    tv.Nodes.List.InsertRange(0, saved)
+                End If
+            End If
+        Next
+    End Sub
+
+    Private Sub AddNodes(nodes As WinForm.TreeNodeCollection, x As XElement)
+        For Each n In x.Elements("Node")
+            Dim node = nodes.Add(n.@text)
+            AddNodes(node.Nodes, n)
+            If n.@sql IsNot Nothing Then
+                For Each r As System.Data.DataRow In Db.Query(Db.Files.Keys.First(), n.@sql).Rows
+                    If r(0) & "" <> "" Then node.Nodes.Add(r(0) & "")
+                Next
+            End If
+        Next
+    End Sub
 
     Friend Sub AddDataTable(dt As DataTable, show As Boolean)
         DataTableMap(dt.Name) = dt
@@ -189,9 +232,6 @@ Public Module Host
         If Current IsNot Nothing Then Current.Focused = False
         Current = t
         t.Focused = True
-    End Sub
-
-    Friend Sub ShowTable(c As WinForm.Table)
     End Sub
 
     Friend Sub ShowMenu(menu As ContextMenu)

@@ -13,14 +13,13 @@ Namespace WinForm
         Public Property Left As Integer
         Public Property Top As Integer
         Public ReadOnly Property Controls As New ControlCollection()
+        Friend Definition As Xml.Linq.XElement
 
         Public Sub Open(Optional left As Integer = -1, Optional top As Integer = -1)
             If Opened Then Exit Sub
             Opened = True
             Me.Left = left : Me.Top = top
-            For Each c In Controls.All
-                If TypeOf c Is Table Then Host.ShowTable(CType(c, Table))
-            Next
+            Host.Opening(Me)
             Host.RaiseForm(Me, Id, "AfterLoad", New FormEventArgs(Me))
             Host.Say("FORM: " & Name & " opened")
         End Sub
@@ -138,17 +137,23 @@ Namespace WinForm
             End Set
         End Property
 
+        ' A check box keeps its state apart from its caption, unless it is bound to a column.
         Public Property Checked As Boolean
             Get
+                If Bound() Is Nothing Then Return _checked
                 Dim v = Value
                 Return v IsNot Nothing AndAlso Not IsDBNull(v) AndAlso CBool(v)
             End Get
             Set(value As Boolean)
-                Me.Value = value
+                If Bound() IsNot Nothing Then Me.Value = value : Exit Property
+                If _checked = value Then Exit Property
+                _checked = value
+                Raise("CheckedChanged")
             End Set
         End Property
+        Private _checked As Boolean
 
-        Public Property ComboList As String
+        Public Overridable Property ComboList As String
             Get
                 Return _combo
             End Get
@@ -171,12 +176,12 @@ Namespace WinForm
         Protected Overridable Sub Changed()
             Dim ev = "TextChanged"
             Select Case (Kind & "").ToLowerInvariant()
-                Case "checkbox", "radiobutton" : ev = "CheckedChanged"
+                Case "checkbox", "radiobutton" : ev = If(Bound() Is Nothing, "TextChanged", "CheckedChanged")
                 Case "combobox", "checkedcombobox", "listbox" : ev = "SelectedIndexChanged"
                 Case "datetimepicker", "numericcombobox" : ev = "ValueChanged"
             End Select
             Raise(ev)
-            If ev <> "TextChanged" AndAlso Kind <> "checkbox" Then Raise("TextChanged")
+            If ev <> "TextChanged" AndAlso ev <> "CheckedChanged" Then Raise("TextChanged")
         End Sub
 
         Friend Sub Raise(ev As String, Optional e As ControlEventArgs = Nothing)
@@ -277,6 +282,17 @@ Namespace WinForm
         Inherits Control
         Public ReadOnly Property Items As New ItemCollection(Me)
         Private _index As Integer = -1
+
+        ' A list box's ComboList sets its items.
+        Public Overrides Property ComboList As String
+            Get
+                Return String.Join("|", Items)
+            End Get
+            Set(value As String)
+                Items.Clear()
+                Items.AddRange((value & "").Split("|"c).Where(Function(v) v <> ""))
+            End Set
+        End Property
         Public Shadows Property SelectedIndex As Integer
             Get
                 Return _index
