@@ -50,7 +50,7 @@ Partial Public Module UserCode
     Public Sub Click_48a92399(ByVal e As Foxtable.ControlEventArgs)
 
         ' Server time is stored before the timer is toggled.
-        GlobalProperties.Vars("Time") = GlobalProperties.Functions.Execute("服务器时间")
+        GlobalProperties.Vars("Time") = GlobalProperties.Functions.Execute("服务器精确时间")
 
         e.Form.TimerEnabled = Not e.Form.TimerEnabled
     End Sub

@@ -90,7 +90,8 @@ Public Class Table
 
     Public Sub New(name As String, table As DataTable)
         Me.Name = name : DataTable = table
-        Refresh()
+        Shown = DataTable.Select("", "")
+        _position = If(Shown.Count > 0, 0, -1)
     End Sub
 
     Public Property Filter As String
