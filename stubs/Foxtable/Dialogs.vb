@@ -17,6 +17,7 @@ Friend Module Dialogs
 
     Private Sub Tick(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If answered.Contains(f) Then Continue For
             Dim kind = f.GetType().FullName
             If kind.EndsWith("MessageBoxForm") Then
                 Answer(f)
@@ -44,7 +45,7 @@ Friend Module Dialogs
         Dim b = bs.FirstOrDefault(Function(x) String.Equals(x.Text.Replace("&", ""), wanted, StringComparison.OrdinalIgnoreCase))
         If b Is Nothing Then b = bs.FirstOrDefault()
         Host.Say("ANSWER: " & If(b Is Nothing, "", b.Text.Replace("&", "")))
-        If b IsNot Nothing Then b.PerformClick() Else f.Close()
+        If b IsNot Nothing Then Later(f, AddressOf b.PerformClick) Else Later(f, AddressOf f.Close)
     End Sub
 
     Private Sub AnswerFile(f As Form)
@@ -52,11 +53,20 @@ Friend Module Dialogs
         Dim i = a.IndexOf(" "c)
         Dim path = If(i > 0, a.Substring(i + 1), "")
         Host.Say("FILE: " & f.Text & If(path = "", " (cancelled)", " -> " & path))
-        If path = "" Then f.Close() : Exit Sub
+        If path = "" Then Later(f, AddressOf f.Close) : Exit Sub
         Dim box = Find(Of ComboBox)(f).FirstOrDefault(Function(c) c.Text = "")
         If box Is Nothing Then box = Find(Of ComboBox)(f).FirstOrDefault()
         box.Text = path
-        CType(f.AcceptButton, Button).PerformClick()
+        Later(f, AddressOf CType(f.AcceptButton, Button).PerformClick)
+    End Sub
+
+    ' Answers once this tick is over, so a dialog the answer opens (a file-exists prompt) gets its own ticks.
+    Private ReadOnly answered As New HashSet(Of Form)
+
+    Private Sub Later(f As Form, act As MethodInvoker)
+        answered.Add(f)
+        AddHandler f.Closed, Sub() answered.Remove(f)
+        f.BeginInvoke(act)
     End Sub
 
     Private Function Find(Of T As Control)(c As Control) As List(Of T)

@@ -93,34 +93,35 @@ Namespace XLS
                     Dim x = sheet.GetRow(k)
                     k += 1
                     If x Is Nothing Then Continue While
-                    Dim cells = x.Cells.ToList()
-                    Dim rel = cells.Select(Function(c) Field(c)).FirstOrDefault(Function(f) f IsNot Nothing AndAlso f.Contains("."))
+                    Dim cells = x.Cells.Select(Function(c) Tuple.Create(c.ColumnIndex, Field(c), c.ToString())).ToList()
+                    Dim rel = cells.Select(Function(c) c.Item2).FirstOrDefault(Function(f) f IsNot Nothing AndAlso f.Contains("."))
                     If rel IsNot Nothing Then
                         Dim children = Host.Children(rel.Split("."c)(0), row)
-                        If children.Count > 1 Then sheet.ShiftRows(k, Math.Max(k, sheet.LastRowNum), children.Count - 1)
-                        For j = 0 To children.Count - 1
+                        If children.Count > 1 AndAlso k <= sheet.LastRowNum Then sheet.ShiftRows(k, sheet.LastRowNum, children.Count - 1)
+                        For j = 0 To Math.Max(children.Count, 1) - 1
                             Dim target = If(j = 0, x, sheet.CreateRow(k - 1 + j))
                             For Each c In cells
-                                Dim f = Field(c)
-                                Dim cell = If(j = 0, c, target.CreateCell(c.ColumnIndex))
-                                If f Is Nothing Then
-                                    If j > 0 Then cell.SetCellValue(c.ToString())
+                                Dim cell = If(target.GetCell(c.Item1), target.CreateCell(c.Item1))
+                                If c.Item2 Is Nothing Then
+                                    cell.SetCellValue(c.Item3)
                                 Else
-                                    ExcelFiles.Put(cell, children(j)(f.Substring(f.IndexOf("."c) + 1)))
+                                    ExcelFiles.Put(cell, If(children.Count = 0, Nothing, Value(children(j), c.Item2.Substring(c.Item2.IndexOf("."c) + 1))))
                                 End If
                             Next
                         Next
-                        If children.Count = 0 Then cells.Where(Function(c) Field(c) IsNot Nothing).ToList().ForEach(Sub(c) c.SetCellValue(""))
                         k += Math.Max(children.Count - 1, 0)
                     Else
                         For Each c In cells
-                            Dim f = Field(c)
-                            If f IsNot Nothing Then ExcelFiles.Put(c, If(row Is Nothing, Nothing, row(f)))
+                            If c.Item2 IsNot Nothing Then ExcelFiles.Put(x.GetCell(c.Item1), If(row Is Nothing, Nothing, Value(row.DataRow, c.Item2)))
                         Next
                     End If
                 End While
             Next
         End Sub
+
+        Private Shared Function Value(r As DataRow, col As String) As Object
+            Return If(r.IsNull(col), Nothing, r(col))
+        End Function
 
         Private Shared Function Field(c As ICell) As String
             If c Is Nothing OrElse c.CellType <> CellType.String Then Return Nothing

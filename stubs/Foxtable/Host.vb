@@ -57,6 +57,11 @@ Public Module Host
     Public Sub Start(projectFile As String, userName As String)
         Dialogs.Start()
         Clear()
+        ' The dealership's machines show dates as yyyy-MM-dd, which the code's date strings rely on.
+        Dim culture = CType(Globalization.CultureInfo.InvariantCulture.Clone(), Globalization.CultureInfo)
+        culture.DateTimeFormat.ShortDatePattern = "yyyy-MM-dd"
+        culture.DateTimeFormat.LongTimePattern = "HH:mm:ss"
+        Threading.Thread.CurrentThread.CurrentCulture = culture
         Dim doc = XDocument.Load(projectFile)
         Dim root = doc.Root
         ProjectPath = IO.Path.GetDirectoryName(IO.Path.GetFullPath(projectFile)) & IO.Path.DirectorySeparatorChar
@@ -268,6 +273,10 @@ Public Module Host
 
     ' Runs one handler; an error in event code is shown and the program goes on, as in the host.
     Private Sub Invoke(m As MethodInfo, e As Object)
+        Dim p = m.GetParameters().FirstOrDefault()?.ParameterType
+        If p IsNot Nothing AndAlso e IsNot Nothing AndAlso Not p.IsInstanceOfType(e) AndAlso TypeOf e Is ControlEventArgs Then
+            e = Activator.CreateInstance(p, CType(e, ControlEventArgs).Form, CType(e, ControlEventArgs).Sender)
+        End If
         Try
             m.Invoke(Nothing, If(m.GetParameters().Length = 0, Nothing, New Object() {e}))
         Catch ex As TargetInvocationException
