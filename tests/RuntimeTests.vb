@@ -150,7 +150,7 @@ Public Class RuntimeTests
     Public Sub FilterConditionsBuildTheirFormulaAndKeepOneRow()
         Dim out = Harness.Run("管理员", "go 人事档案_人事档案Table1 1", "open 高级筛选",
             "edit 高级筛选_Table1 1 查询项目 姓名", "edit 高级筛选_Table1 1 比较 Like", "edit 高级筛选_Table1 1 查询内容 管",
-            "remove 高级筛选_Table1 1", "show 高级筛选_Table1")
+            "remove 高级筛选_Table1 2", "remove 高级筛选_Table1 1", "show 高级筛选_Table1")
         Dim r = Foxtable.Tables("高级筛选_Table1").Rows(0)
         Assert.Equal("[姓名] Like '%管%'", r("公式"))
         Assert.Equal(1, Foxtable.Tables("高级筛选_Table1").Count)

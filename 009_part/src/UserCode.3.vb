@@ -269,6 +269,7 @@ Partial Public Module UserCode
     Public Sub Click_19a535ed(ByVal e As Foxtable.ControlEventArgs) '系统事件 -保开
         ' Opens the user form only when a list item is selected.
         If e.Form.Controls("ListBox1").SelectedIndex >= 0 Then
+            GlobalProperties.Forms("更改用户").Text = "更改用户-" & e.Form.Controls("ListBox1").Text
             GlobalProperties.Forms("更改用户").Open(Integer.MaxValue, Integer.MaxValue)
             e.Form.Controls("ListBox1").Select()
         End If

@@ -127,7 +127,7 @@ Public Class DataTable
 
     Public Function GetComboListString(col As String, Optional filter As String = "", Optional sort As String = "") As String
         Dim seen As New List(Of String)
-        For Each r In Base.Select(filter, If(sort = "", "[" & col & "]", sort))
+        For Each r In Base.Select(filter, sort)
             Dim v = If(IsDBNull(r(col)), "", r(col).ToString())
             If v <> "" AndAlso Not seen.Contains(v) Then seen.Add(v)
         Next

@@ -280,10 +280,12 @@ Public Enum BooleanEnum
 End Enum
 
 ' The outer data sources. A server the code names is reached through Project.xml's <Route>,
-' which points it at a local file; one without a route can't be reached.
+' which points it at a local database file; without a route, or while that file is absent, it
+' can't be reached.
 Public Class ConnectionCollection
     Public Function TryConnect(connectionString As String) As Boolean
-        Return Host.Route(connectionString) IsNot Nothing
+        Dim file = Host.Route(connectionString)
+        Return file IsNot Nothing AndAlso IO.File.Exists(file)
     End Function
     Public Function Contains(name As String) As Boolean
         Return Db.Files.ContainsKey(name)

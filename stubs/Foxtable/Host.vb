@@ -133,7 +133,7 @@ Public Module Host
             d.Clear()
         Next
         Answers.Clear() : Errors.Clear()
-        Current = Nothing : OpenMenu = Nothing : Exiting = False
+        Current = Nothing : OpenMenu = Nothing : Exiting = False : Active = Nothing
     End Sub
 
     Private Function MakeControl(form As WinForm.Form, x As XElement) As WinForm.Control
@@ -233,7 +233,19 @@ Public Module Host
     Friend Sub Changed(dt As DataTable, r As DataRow)
     End Sub
 
+    Friend Active As WinForm.Control
+
+    ' Moves the focus to a control: the one that had it gets Leave, this one Enter.
+    Friend Sub Activate(c As WinForm.Control)
+        If Active Is c Then Exit Sub
+        Dim old = Active
+        Active = c
+        old?.Raise("Leave")
+        c?.Raise("Enter")
+    End Sub
+
     Friend Sub Focus(t As Table)
+        Activate(Nothing)
         If Current IsNot Nothing Then Current.Focused = False
         Current = t
         t.Focused = True

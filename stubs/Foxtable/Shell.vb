@@ -39,10 +39,14 @@ Public Module Shell
             Case "close" : GlobalProperties.Forms(rest).Close()
             Case "set"
                 Dim a = Words(rest, 2)
-                SetValue(Ctl(a(0)), a(1))
+                Dim c = Ctl(a(0))
+                If Not c.Enabled Then Host.Say("DISABLED: " & a(0)) : Exit Sub
+                c.Focus()
+                SetValue(c, a(1))
             Case "click"
                 Dim c = Ctl(rest)
                 If Not c.Enabled Then Host.Say("DISABLED: " & rest) : Exit Sub
+                c.Focus()
                 c.Raise("MouseEnter")
                 c.Raise("MouseDown", New ControlMouseEventArgs(c.Form, c, System.Windows.Forms.MouseButtons.Left, 0, 0))
                 c.Raise("Click")
@@ -57,7 +61,10 @@ Public Module Shell
                 Dim e As New RowColEventArgs(t, t.Current, t.Cols(a(2)))
                 Host.RaiseTable(t.DataTable, "PrepareEdit", e)
                 If e.Cancel OrElse Not t.AllowEdit OrElse Not t.Cols(a(2)).AllowEdit Then Host.Say("READONLY: " & a(2)) : Exit Sub
-                t.Current(a(2)) = If(a(3) = "", Nothing, CObj(a(3)))
+                Dim row = t.Current
+                Host.RaiseTable(t.DataTable, "ChangeEdit", New ChangeEditEventArgs(t, row, t.Cols(a(2)), a(3)))
+                t.Position = row.Index
+                row(a(2)) = If(a(3) = "", Nothing, CObj(a(3)))
             Case "add"
                 Dim t = GlobalProperties.Tables(rest)
                 Host.Focus(t)
@@ -138,7 +145,7 @@ Public Module Shell
         End If
         Dim node = tv.AllNodes.FirstOrDefault(Function(n) n.FullPath = path)
         If node Is Nothing Then Host.Say("NO NODE: " & path) : Exit Sub
-        tv.Focused = True
+        tv.Focus()
         Select Case act
             Case "check" : tv.SelectedNode = node : node.Checked = True
             Case "uncheck" : tv.SelectedNode = node : node.Checked = False

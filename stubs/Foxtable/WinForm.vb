@@ -76,7 +76,11 @@ Namespace WinForm
         Public Property Panel2Collapsed As Boolean
         Public Property Panel1Collapsed As Boolean
         Public Property Image As System.Drawing.Image
-        Public Property Focused As Boolean
+        Public ReadOnly Property Focused As Boolean
+            Get
+                Return Host.Active Is Me
+            End Get
+        End Property
         Private _text As String = ""
         Private _value As Object
         Private _combo As String = ""
@@ -177,7 +181,9 @@ Namespace WinForm
             Dim ev = "TextChanged"
             Select Case (Kind & "").ToLowerInvariant()
                 Case "checkbox", "radiobutton" : ev = If(Bound() Is Nothing, "TextChanged", "CheckedChanged")
-                Case "combobox", "checkedcombobox", "listbox" : ev = "SelectedIndexChanged"
+                Case "combobox", "checkedcombobox"
+                    ' Picking from the list changes the selection; typing another text only the text.
+                    If Text <> "" AndAlso Text.Split(","c).All(Function(t) _combo.Split("|"c).Contains(t)) Then ev = "SelectedIndexChanged"
                 Case "datetimepicker", "numericcombobox" : ev = "ValueChanged"
             End Select
             Raise(ev)
@@ -190,8 +196,7 @@ Namespace WinForm
         End Sub
 
         Public Sub Focus()
-            Focused = True
-            Raise("Enter")
+            Host.Activate(Me)
         End Sub
 
         Public Sub [Select]()
