@@ -111,7 +111,7 @@ Partial Public Module UserCode
         ' picked. Dates already past count too.
         command.CommandText = "SELECT * From {劳动合同} where 劳动合同_到期 = false And [劳动合同_结束时间] <= #" & DateAdd("d", 30, Functions.Execute("服务器时间")) & "#"
         Dim t As DataTable = command.ExecuteReader
-        Dim list As String
+        Dim list As String = "'',"   ' An empty item keeps the list valid when no contract matches.
         For Each r1 As DataRow In t.DataRows
             ' Builds a quoted list such as '001','002', after the trailing comma is trimmed.
             list = list & "'" & r1("劳动合同_工号") & "',"

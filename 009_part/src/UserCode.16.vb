@@ -198,7 +198,7 @@ Partial Public Module UserCode
         ' date literal.
         cmdd.CommandText = "SELECT * From {劳动合同} where 劳动合同_到期 = false And [劳动合同_结束时间] <= #" & DateAdd("d", 15, GlobalProperties.Functions.Execute("服务器时间")) & "#"
         Dim rowsName As Foxtable.DataTable = cmdd.ExecuteReader()
-        Dim rowsStr As String
+        Dim rowsStr As String = "'',"   ' An empty item keeps the list valid when no contract matches.
 
         For Each row As Foxtable.DataRow In rowsName.DataRows
             ' This builds a quoted list such as '001','002', and the trailing comma is trimmed off

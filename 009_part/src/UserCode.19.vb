@@ -23,7 +23,7 @@ Partial Public Module UserCode
                     Dim dt As Foxtable.DataTable
                     '调用ExecuteReader方法获取DataTable
                     dt = cmd.ExecuteReader()
-                    Dim a12 As String = ""
+                    Dim a12 As String = "'',"   ' An empty item keeps the list valid when no contract matches.
                     For Each row As Foxtable.DataRow In dt.DataRows
                         ' 将每个值用单引号包围，然后用逗号分隔
                         a12 &= "'" & row("劳动合同_工号") & "',"

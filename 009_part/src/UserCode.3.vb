@@ -13,7 +13,7 @@ Partial Public Module UserCode
         ' literal.
         sqlCmd.CommandText = "SELECT * From {劳动合同} where 劳动合同_到期 = false And [劳动合同_结束时间] <= #" & DateAdd("d", 5, Functions.Execute("服务器时间")) & "#"
         Dim DT As DataTable = sqlCmd.ExecuteReader
-        Dim s As String
+        Dim s As String = "'',"   ' An empty item keeps the list valid when no contract matches.
         For Each dr As DataRow In DT.DataRows
             ' Builds a quoted, comma-separated list of job numbers with a trailing comma, which
             ' the Trim below removes.

@@ -108,7 +108,7 @@ Partial Public Module UserCode
         e.Sender.Cursor = Cursors.WaitCursor
         Dim mysqlcmd As Foxtable.SQLCommand
         Dim mytb As Foxtable.DataTable
-        Dim ts As String = Nothing
+        Dim ts As String = "'',"   ' An empty item keeps the list valid when no contract matches.
         Dim myrow As Foxtable.DataRow
         mysqlcmd = New Foxtable.SQLCommand
         mysqlcmd.ConnectionName = "华泰内控系统-ERP"
@@ -216,7 +216,7 @@ Partial Public Module UserCode
     Public Sub Click_4dcd423b(ByVal e As Foxtable.ControlEventArgs)
         Dim mysqlcmd As Foxtable.SQLCommand
         Dim mytb As Foxtable.DataTable
-        Dim ts As String = Nothing
+        Dim ts As String = "'',"   ' An empty item keeps the list valid when no contract matches.
         Dim myrow As Foxtable.DataRow
         mysqlcmd = New Foxtable.SQLCommand
         mysqlcmd.ConnectionName = "华泰内控系统-ERP"

@@ -37,7 +37,7 @@ Friend Module Db
         sql = Regex.Replace(sql, "\byear\(", "strftime('%Y',", RegexOptions.IgnoreCase)
         sql = Regex.Replace(sql, "\bmonth\(", "strftime('%m',", RegexOptions.IgnoreCase)
         sql = Regex.Replace(sql, "strftime\('%(Y|m)',([^)]*)\)", "CAST(strftime('%$1',$2) AS INTEGER)")
-        sql = Regex.Replace(sql, "(?<![<>!])=\s*(true|false)\b", Function(b) "= " & If(b.Groups(1).Value.ToLower() = "true", "1", "0"), RegexOptions.IgnoreCase)
+        sql = Regex.Replace(sql, "(?<![<>!])=\s*'?(true|false)\b'?", Function(b) "= " & If(b.Groups(1).Value.ToLower() = "true", "1", "0"), RegexOptions.IgnoreCase)
         Return sql
     End Function
 

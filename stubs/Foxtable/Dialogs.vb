@@ -54,8 +54,7 @@ Friend Module Dialogs
         Dim path = If(i > 0, a.Substring(i + 1), "")
         Host.Say("FILE: " & f.Text & If(path = "", " (cancelled)", " -> " & path))
         If path = "" Then Later(f, AddressOf f.Close) : Exit Sub
-        Dim box = Find(Of ComboBox)(f).FirstOrDefault(Function(c) c.Text = "")
-        If box Is Nothing Then box = Find(Of ComboBox)(f).FirstOrDefault()
+        Dim box = Find(Of ComboBox)(f).First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList)
         box.Text = path
         Later(f, AddressOf CType(f.AcceptButton, Button).PerformClick)
     End Sub

@@ -167,10 +167,16 @@ Public Module Host
     ' trees and fills the lists declared for its controls.
     Friend Sub Opening(form As WinForm.Form)
         For Each t In FormTables.Where(Function(x) x.@form = form.Name)
-            Dim filter = System.Text.RegularExpressions.Regex.Replace(t.@filter & "", "\{([^.}]+)\.([^}]+)\}", Function(m) CStr(Tables(m.Groups(1).Value).Current?(m.Groups(2).Value) & "").Replace("'", "''"))
+            Dim filter = Fields(t.@filter, "''")
             Dim dt As New DataTable(t.@name) With {.Source = t.@source, .Connection = Db.Files.Keys.First()}
             dt.Replace(Db.Query(dt.Connection, "SELECT * FROM [" & dt.Source & "] WHERE " & If(filter = "", "1", filter)))
             AddDataTable(dt, True)
+            If t.@new IsNot Nothing Then
+                Dim r = dt.AddNew()
+                For Each pair In t.@new.Split(","c)
+                    r(pair.Split("="c)(0)) = Fields(pair.Split("="c)(1), "'")
+                Next
+            End If
         Next
         For Each c In form.Controls.All
             Dim x = form.Definition.Descendants("Control").First(Function(d) d.@name = c.Name)
@@ -187,6 +193,11 @@ Public Module Host
             End If
         Next
     End Sub
+
+    ' Text with each {表.列} replaced by that column of the table's current row.
+    Private Function Fields(text As String, quote As String) As String
+        Return System.Text.RegularExpressions.Regex.Replace(text & "", "\{([^.}]+)\.([^}]+)\}", Function(m) CStr(Tables(m.Groups(1).Value).Current?(m.Groups(2).Value) & "").Replace("'", quote))
+    End Function
 
     Private Sub AddNodes(nodes As WinForm.TreeNodeCollection, x As XElement)
         For Each n In x.Elements("Node")
@@ -296,6 +307,25 @@ Public Module Host
             Errors.Add(m.Name & ": " & inner.Message)
             Say("ERROR: " & m.DeclaringType.Assembly.GetName().Name & "." & m.Name & ": " & inner.GetType().Name & ": " & inner.Message)
         End Try
+    End Sub
+
+    ' A picture viewer's add command: the user picks a file, the table's BeforeAttachFile may
+    ' refuse it or name a subfolder, and the file is copied under Attachments\ into the cell.
+    Friend Sub AttachFile(c As WinForm.Control)
+        Dim b = c.Bound()
+        If b Is Nothing OrElse b.Item1.Current Is Nothing Then Exit Sub
+        Dim dlg As New System.Windows.Forms.OpenFileDialog()
+        If dlg.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
+        Dim row = b.Item1.Current
+        Dim e As New BeforeAttachFileEvents(b.Item1, row, b.Item1.Cols(b.Item2))
+        RaiseTable(b.Item1.DataTable, "BeforeAttachFile", e)
+        If e.Cancel Then Exit Sub
+        Dim name = IO.Path.Combine(LocalPath(e.SubFolder), IO.Path.GetFileName(dlg.FileName))
+        Dim target = IO.Path.Combine(ProjectPath, "Attachments", name)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(target))
+        IO.File.Copy(dlg.FileName, target, True)
+        row(b.Item2) = name.Replace(IO.Path.DirectorySeparatorChar, "\"c)
+        Say("ATTACHED: " & row(b.Item2))
     End Sub
 
     Public Sub RunPlan(name As String)

@@ -50,6 +50,7 @@ Public Module Shell
                 c.Raise("MouseEnter")
                 c.Raise("MouseDown", New ControlMouseEventArgs(c.Form, c, System.Windows.Forms.MouseButtons.Left, 0, 0))
                 c.Raise("Click")
+                If c.Kind = "PictureViewer" Then Host.AttachFile(c)
             Case "enter" : Ctl(rest).Focus()
             Case "node" : NodeAction(rest)
             Case "tick"

@@ -95,7 +95,7 @@ Namespace WinForm
             End Set
         End Property
 
-        Protected Function Bound() As Tuple(Of Foxtable.Table, String)
+        Friend Function Bound() As Tuple(Of Foxtable.Table, String)
             Dim i = _binding.LastIndexOf("."c)
             If i <= 0 Then Return Nothing
             Return Tuple.Create(Host.Tables(_binding.Substring(0, i)), _binding.Substring(i + 1))
