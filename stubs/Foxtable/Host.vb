@@ -121,7 +121,13 @@ Public Module Host
         Next
         For Each p In root.Elements("Plan")
             Plans(p.@name) = p.@member
+            Dim name = p.@name
+            Dim timer As New System.Windows.Forms.Timer With {.Interval = CInt(If(p.@interval, "1000"))}
+            AddHandler timer.Tick, Sub() RunPlan(name)
+            PlanTimers.Add(timer)
+            timer.Start()
         Next
+        HostWindows.Definitions = root.Elements("HostWindow").ToList()
         Dim main = root.@main
         If main IsNot Nothing Then Forms(main).Open()
     End Sub
@@ -129,6 +135,13 @@ Public Module Host
     ' Forgets a project started before, so a new start begins clean.
     Private Sub Clear()
         FormTables.Clear()
+        For Each t In PlanTimers
+            t.Stop()
+        Next
+        PlanTimers.Clear()
+        For Each w In HostWindows.Open.Keys.ToList()
+            HostWindows.Close(w)
+        Next
         For Each d As IDictionary In New IDictionary() {TableMap, DataTableMap, FormMap, Parts, Handlers, Ribbon, Plans, Routes, Db.Files, Functions.Members, ContextMenus.List}
             d.Clear()
         Next
@@ -326,6 +339,20 @@ Public Module Host
         IO.File.Copy(dlg.FileName, target, True)
         row(b.Item2) = name.Replace(IO.Path.DirectorySeparatorChar, "\"c)
         Say("ATTACHED: " & row(b.Item2))
+    End Sub
+
+    Friend ReadOnly PlanTimers As New List(Of System.Windows.Forms.Timer)
+
+    ' Hands a WinForms event of the host's own windows to the part member Project.xml names.
+    Friend Sub RaiseWith(member As String, sender As Object, e As EventArgs)
+        For Each m In Handlers(member)
+            Try
+                m.Invoke(Nothing, New Object() {sender, e})
+            Catch ex As TargetInvocationException
+                Errors.Add(member & ": " & ex.InnerException.Message)
+                Say("ERROR: " & member & ": " & ex.InnerException.Message)
+            End Try
+        Next
     End Sub
 
     Public Sub RunPlan(name As String)

@@ -8,7 +8,8 @@ Public Module Shell
             If line <> "" AndAlso Not line.StartsWith("#") Then
                 Host.Say("> " & line)
                 Try
-                    Act(line)
+                    If Not HostWindowAct(line) Then Act(line)
+                    System.Windows.Forms.Application.DoEvents()
                 Catch ex As Exception
                     Host.Say("ERROR: " & ex.Message)
                 End Try
@@ -16,6 +17,36 @@ Public Module Shell
             line = input.ReadLine()
         End While
     End Sub
+
+    ' Actions on the host's own windows (code editor, command window, filter dialog).
+    Public Function HostWindowAct(line As String) As Boolean
+        Dim w = Words(line, 3)
+        Dim target = w(1).Split("."c)(0)
+        If Not HostWindows.IsWindow(target) Then Return False
+        Select Case w(0).ToLowerInvariant()
+            Case "open" : HostWindows.Show(target)
+            Case "close" : HostWindows.Close(target)
+            Case "click" : CType(HostWindows.Find(w(1)), System.Windows.Forms.Button).PerformClick()
+            Case "set"
+                Dim value = Words(line, 3)(2).Replace("\n", vbLf)
+                If w(1).EndsWith(".Selection") Then
+                    Dim box = CType(HostWindows.Find(w(1).Substring(0, w(1).Length - 10)), System.Windows.Forms.RichTextBox)
+                    Dim a = CInt(value.Split("-"c)(0)) - 1, b = CInt(value.Split("-"c)(1)) - 1
+                    box.SelectionStart = box.GetFirstCharIndexFromLine(a)
+                    box.SelectionLength = Math.Max(box.GetFirstCharIndexFromLine(b) + box.Lines(b).Length - 1 - box.SelectionStart, 0)
+                Else
+                    CType(HostWindows.Find(w(1)), System.Windows.Forms.Control).Text = value
+                End If
+            Case "get"
+                Dim c = HostWindows.Find(w(1))
+                Dim text = If(TypeOf c Is System.Windows.Forms.ToolStripItem, CType(c, System.Windows.Forms.ToolStripItem).Text, CType(c, System.Windows.Forms.Control).Text)
+                If TypeOf c Is System.Windows.Forms.ComboBox Then text = String.Join(", ", CType(c, System.Windows.Forms.ComboBox).Items.Cast(Of Object)())
+                If TypeOf c Is System.Windows.Forms.ToolStripSplitButton Then text &= " [" & String.Join(", ", CType(c, System.Windows.Forms.ToolStripSplitButton).DropDownItems.Cast(Of System.Windows.Forms.ToolStripItem)().Select(Function(i) i.Text)) & "]"
+                Host.Say("VALUE: " & w(1) & " = " & text.Replace(vbLf, "\n"))
+            Case Else : Return False
+        End Select
+        Return True
+    End Function
 
     Private Function Words(s As String, n As Integer) As String()
         Dim parts = s.Split(New Char() {" "c}, n, StringSplitOptions.RemoveEmptyEntries)
