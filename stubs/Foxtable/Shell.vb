@@ -82,6 +82,7 @@ Public Module Shell
                 c.Raise("MouseDown", New ControlMouseEventArgs(c.Form, c, System.Windows.Forms.MouseButtons.Left, 0, 0))
                 c.Raise("Click")
                 If c.Kind = "PictureViewer" Then Host.AttachFile(c)
+                If c.Kind = "CheckBox" Then c.Checked = Not c.Checked
             Case "enter" : Ctl(rest).Focus()
             Case "node" : NodeAction(rest)
             Case "tick"

@@ -21,7 +21,7 @@ Namespace WinForm
             Me.Left = left : Me.Top = top
             Host.Opening(Me)
             Host.RaiseForm(Me, Id, "AfterLoad", New FormEventArgs(Me))
-            Host.Say("FORM: " & Name & " opened")
+            Host.Say("FORM: " & Name & " opened" & If(Text = Name, "", " (" & Text & ")"))
         End Sub
 
         Public Sub Show()
