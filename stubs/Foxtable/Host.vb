@@ -157,6 +157,7 @@ Public Module Host
             Case "treeview" : c = New WinForm.TreeView With {.CheckBoxes = x.@checkboxes = "true"}
             Case "listbox" : c = New WinForm.ListBox()
             Case "label" : c = New WinForm.Label()
+            Case "pictureviewer" : c = New WinForm.PictureViewer()
             Case "tabcontrol"
                 Dim tc As New WinForm.TabControl()
                 For Each p In x.Elements("Page")

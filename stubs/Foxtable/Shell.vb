@@ -83,6 +83,7 @@ Public Module Shell
                 c.Raise("Click")
                 If c.Kind = "PictureViewer" Then Host.AttachFile(c)
                 If c.Kind = "CheckBox" Then c.Checked = Not c.Checked
+                If c.Kind = "DropBox" Then c.Raise("ModalButtonClick")
             Case "enter" : Ctl(rest).Focus()
             Case "node" : NodeAction(rest)
             Case "tick"

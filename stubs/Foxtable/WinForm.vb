@@ -120,6 +120,7 @@ Namespace WinForm
                     If Not Object.Equals(old, Me.Value) Then Changed()
                     Exit Property
                 End If
+                If TypeOf value Is String AndAlso CStr(value) = "" Then value = Nothing
                 If Object.Equals(_value, value) Then Exit Property
                 _value = value
                 _text = If(value Is Nothing, "", CStr(value.ToString()))
@@ -210,6 +211,14 @@ Namespace WinForm
 
     Public Class Label
         Inherits Control
+    End Class
+
+    ' A picture viewer bound to a file column; its commands can be hidden.
+    Public Class PictureViewer
+        Inherits Control
+        Public ReadOnly Property AddCommand As New TabPage()
+        Public ReadOnly Property DeleteCommand As New TabPage()
+        Public ReadOnly Property ClearCommand As New TabPage()
     End Class
 
     Public Class TabPage
