@@ -304,7 +304,7 @@ Partial Public Module UserCode
         e.Form.Controls("TextBox3").BindingField = "车辆出入库_车辆出入库Table1.底盘号"
         e.Form.Controls("combobox2").BindingField = "车辆出入库_车辆出入库Table1.车辆型号"
         e.Form.Controls("TextBox3").BindingField = "车辆出入库_车辆出入库Table1.底盘号"
-        e.Form.Controls("checkedcombobox1").BindingField = "车辆出入库_车辆出入库Table1.缺陷项目"
+        e.Form.Controls("checkedcombobox1").BindingField = "车辆出入库_车辆出入库Table1.缺陷项目简要"
         e.Form.Controls("datetimepicker3").BindingField = "车辆出入库_车辆出入库Table1.入库时间"
         e.Form.Controls("datetimepicker4").BindingField = "车辆出入库_车辆出入库Table1.出库时间"
         e.Form.Controls("textbox4").BindingField = "车辆出入库_车辆出入库Table1.库存时间"

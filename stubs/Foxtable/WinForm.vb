@@ -123,14 +123,14 @@ Namespace WinForm
                 If TypeOf value Is String AndAlso CStr(value) = "" Then value = Nothing
                 If Object.Equals(_value, value) Then Exit Property
                 _value = value
-                _text = If(value Is Nothing, "", CStr(value.ToString()))
+                _text = If(value Is Nothing, "", CStr(value))
                 Changed()
             End Set
         End Property
 
         Public Overridable Property Text As String
             Get
-                If Bound() IsNot Nothing Then Return If(Value Is Nothing, "", CStr(Value.ToString()))
+                If Bound() IsNot Nothing Then Return If(Value Is Nothing, "", CStr(Value))
                 Return _text
             End Get
             Set(value As String)
