@@ -47,20 +47,7 @@ Public Class ExcelTests
 
     <Fact>
     Public Sub ClockInImportMarksTheMonthSheet()
-        Dim file = IO.Path.GetTempFileName() & ".xls"
-        Dim book As New HSSFWorkbook()
-        Dim sheet = book.CreateSheet("Sheet 1")
-        Dim data = {({"登记号码", "姓名", "部门", "日期", "时间", "迟到情况"}), ({"8", "张三", "销售部", "2026-01-05", "08:10 17:40", ""}),
-                    ({"8", "张三", "销售部", "2026-01-06", "08:40 17:40", "15-30"}), ({"9", "李四", "销售部", "2026-01-05", "08:00", ""})}
-        For i = 0 To data.Length - 1
-            Dim r = sheet.CreateRow(i)
-            For j = 0 To data(i).Length - 1
-                r.CreateCell(j).SetCellValue(data(i)(j))
-            Next
-        Next
-        Using s = IO.File.Create(file)
-            book.Write(s)
-        End Using
+        Dim file = Harness.Workbook(({"登记号码", "姓名", "部门", "日期", "时间", "迟到情况"}), ({"8", "张三", "销售部", "2026-01-05", "08:10 17:40", ""}), ({"8", "张三", "销售部", "2026-01-06", "08:40 17:40", "15-30"}), ({"9", "李四", "销售部", "2026-01-05", "08:00", ""}))
         Harness.Run("管理员", "sql INSERT INTO 考勤 (年份, 月份, 人员, 部门) VALUES (2026, 1, '张三', '销售部'), (2026, 1, '李四', '销售部')")
         Dim out = Harness.Again("管理员", "set ERP界面.考勤管理ComboBox1 2026", "set ERP界面.考勤管理ComboBox2 1",
             "answer OK " & file, "answer Yes", "click ERP界面.考勤管理导入", "show 考勤管理_考勤管理Table1", "show 考勤管理_考勤管理Table2")

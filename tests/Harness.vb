@@ -18,6 +18,23 @@ Public Module Harness
         Return Again(user, actions)
     End Function
 
+    ' A workbook of one sheet "Sheet 1" holding the rows, as a user's clock-in export.
+    Public Function Workbook(ParamArray rows As String()()) As String
+        Dim file = IO.Path.GetTempFileName() & ".xls"
+        Dim book As New NPOI.HSSF.UserModel.HSSFWorkbook()
+        Dim sheet = book.CreateSheet("Sheet 1")
+        For i = 0 To rows.Length - 1
+            Dim r = sheet.CreateRow(i)
+            For j = 0 To rows(i).Length - 1
+                r.CreateCell(j).SetCellValue(rows(i)(j))
+            Next
+        Next
+        Using s = IO.File.Create(file)
+            book.Write(s)
+        End Using
+        Return file
+    End Function
+
     ' Starts the program again on the same project and database, as another sign-in.
     Public Function Again(user As String, ParamArray actions As String()) As String
         Dim out As New Text.StringBuilder()

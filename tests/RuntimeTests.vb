@@ -24,6 +24,19 @@ Public Class RuntimeTests
     End Sub
 
     <Fact>
+    Public Sub TabsTurnBoldAndExitEndsTheSession()
+        Harness.Run("管理员")
+        Dim tabs = CType(Foxtable.Forms("ERP界面").Controls("ERP界面TabControl2"), Foxtable.WinForm.TabControl)
+        tabs.SelectedTabBold = False
+        Foxtable.Shell.Act("set ERP界面.ERP界面TabControl2 人事调动")
+        Assert.True(tabs.SelectedTabBold)
+        Dim out = Harness.Again("管理员", "click ERP界面.退出", "get ERP界面.ERP界面TabControl2")
+        Assert.Contains("EXIT", out)
+        Assert.Contains("FORM: ERP界面 closed", out)
+        Assert.DoesNotContain("> get", out)
+    End Sub
+
+    <Fact>
     Public Sub ServerTimeAndRightsComeFromTheDatabase()
         Dim out = Harness.Run("管理员", Today)
         Dim day = CDate(Foxtable.Functions.Execute("服务器时间"))

@@ -69,12 +69,7 @@ Namespace WinForm
         ' This node's descendants, parents before their children.
         Public ReadOnly Property AllNodes As List(Of TreeNode)
             Get
-                Dim all As New List(Of TreeNode)
-                For Each n In Nodes.List
-                    all.Add(n)
-                    all.AddRange(n.AllNodes)
-                Next
-                Return all
+                Return Nodes.Flatten()
             End Get
         End Property
 
@@ -122,6 +117,14 @@ Namespace WinForm
         Public Sub Clear()
             List.Clear()
         End Sub
+        Friend Function Flatten() As List(Of TreeNode)
+            Dim all As New List(Of TreeNode)
+            For Each n In List
+                all.Add(n)
+                all.AddRange(n.Nodes.Flatten())
+            Next
+            Return all
+        End Function
         Public Function GetEnumerator() As IEnumerator(Of TreeNode) Implements IEnumerable(Of TreeNode).GetEnumerator
             Return List.ToList().GetEnumerator()
         End Function
@@ -156,12 +159,7 @@ Namespace WinForm
         ' Every node, parents before their children.
         Public ReadOnly Property AllNodes As List(Of TreeNode)
             Get
-                Dim all As New List(Of TreeNode)
-                For Each n In Nodes.List
-                    all.Add(n)
-                    all.AddRange(n.AllNodes)
-                Next
-                Return all
+                Return Nodes.Flatten()
             End Get
         End Property
 
