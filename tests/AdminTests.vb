@@ -71,7 +71,7 @@ Public Class AdminTests
     <Fact>
     Public Sub SavedFilterPresetsAreRenamedAndDeleted()
         Harness.Run("管理员", "sql INSERT INTO 保存设置 (保存设置, 查询项目, 工号, 表名) VALUES ('甲', '姓名', 'GH1', '人事档案_人事档案Table1'), ('乙', '部门', 'GH1', '人事档案_人事档案Table1')")
-        Dim out = Harness.Again("管理员", "click ERP界面.人事档案高级筛选", "click 高级筛选.设置管理", "get 设置管理.ListBox1",
+        Dim out = Harness.Again("管理员", "click ERP界面.人事档案高级筛选", "click ERP界面.设置", "get 设置管理.ListBox1",
             "answer OK 丙", "click 设置管理.重命名", "set 设置管理.ListBox1 乙", "answer Yes", "click 设置管理.删除",
             "get 高级筛选.TreeView1", "sql SELECT 保存设置 FROM 保存设置")
         Assert.Contains("设置管理.ListBox1 = 甲, 乙 ; selected=甲", out)

@@ -41,6 +41,8 @@ Public Class MenuTests
         Assert.True(t.Cols("姓名").Visible)
         Assert.Equal("工号", t.Cols(0).Name)
         Assert.Equal(0, t.Frozen)
+        Dim out2 = Harness.Again("管理员", "menu 人事档案_人事档案Table1 head 合", "answer OK 120", "pick 列宽")
+        Assert.Contains("FIXED: 合", out2)
     End Sub
 
     <Fact>

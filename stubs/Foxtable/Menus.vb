@@ -101,10 +101,13 @@ Public Class ColumnCommands
         Dim t = Host.Current
         If t IsNot Nothing Then t.Frozen = 0
     End Sub
-    ' Asks for the selected column's width.
+    ' Asks for the selected column's width, unless the table's BeforeResizeColumn refuses it.
     Public Sub Width()
         Dim c = Sel()
         If c Is Nothing Then Exit Sub
+        Dim e As New RowColPositionEventArgs(c.Table, c.Index)
+        Host.RaiseTable(c.Table.DataTable, "BeforeResizeColumn", e)
+        If e.Cancel Then Host.Say("FIXED: " & c.Name) : Exit Sub
         Dim w = Host.Ask("列宽: " & c.Name)
         If w IsNot Nothing AndAlso IsNumeric(w) Then c.Width = CInt(w)
     End Sub
