@@ -134,10 +134,6 @@ Public Class DataTable
         Return String.Join("|", seen)
     End Function
 
-    Public Function GetValues(col As String, Optional filter As String = "") As List(Of String)
-        Return GetComboListString(col, filter).Split("|"c).Where(Function(s) s <> "").ToList()
-    End Function
-
     Public Function DeleteFor(filter As String) As Integer
         Dim rs = Base.Select(filter)
         For Each r In rs
@@ -331,7 +327,6 @@ Public Class DataRow
             If Object.Equals(v, Base(c)) Then Exit Property
             Base(c) = v
             Host.RaiseTable(DataTable, "DataColChanged", e)
-            Host.Changed(DataTable, Me)
         End Set
     End Property
 

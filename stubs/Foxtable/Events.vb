@@ -102,8 +102,6 @@ End Class
 Public Class CellStyle
     Public Property Name As String
     Public Property BackColor As System.Drawing.Color
-    Public Property ForeColor As System.Drawing.Color
-    Public Property Font As System.Drawing.Font
 End Class
 
 Public Class DrawCellEventArgs

@@ -153,8 +153,6 @@ End Class
 
 Public Class UserInfo
     Public Property Name As String = ""
-    Public Property Group As String = ""
-    Public Property Type As Integer
 End Class
 
 Public Class ProjectConfig
@@ -178,7 +176,6 @@ Public Class StatusBarInfo
             Host.Say("STATUS: " & value)
         End Set
     End Property
-    Public Property Message2 As String = ""
 End Class
 
 Public Class RibbonMenu
@@ -207,9 +204,8 @@ End Class
 ' Opening a file or program through the Windows shell: here it prints what it was asked to open.
 Public Class Process
     Public Property File As String = ""
-    Public Property Arguments As String = ""
     Public Sub Start()
-        Host.Say("OPEN: " & File & If(Arguments = "", "", " " & Arguments))
+        Host.Say("OPEN: " & File)
     End Sub
 End Class
 

@@ -32,8 +32,6 @@ Public Class Table
     Public Property MergeMode As MergeModeEnum
     Public Property AllowMerging As Boolean
     Public Property Focused As Boolean
-    Public Property HeaderRows As Integer = 1
-    Public Property ExtendLastCol As Boolean
     Public Property Redrawing As Boolean = True
     Public Property Frozen As Integer
     Public Property MergeCols As New List(Of String)
@@ -354,8 +352,6 @@ Public Class Col
     Public Property TextAlign As TextAlignEnum
     Public Property UsetBuildInEditor As Boolean = True
     Public Property AllowDirectType As Boolean = True
-    Public Property AllowMerge As Boolean
-    Public Property Format As String = ""
     Friend Sub New(t As Table, dc As DataCol)
         Table = t : DataCol = dc
     End Sub

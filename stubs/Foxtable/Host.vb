@@ -80,7 +80,7 @@ Public Module Host
         Db.SchemaFile = IO.Path.Combine(ProjectPath, "data", "schema.sql")
         For Each s In root.Elements("DataSource")
             Dim e As New BeforeConnectOuterDataSourceEventArgs With {.Name = s.@name, .ProjectPath = ProjectPath}
-            RaiseAll("BeforeConnectOuterDataSource", e)
+            RaiseById("BeforeConnectOuterDataSource", e)
             Db.Connect(e.Name, e.ConnectionString)
         Next
         For Each f In root.Elements("Form")
@@ -255,9 +255,6 @@ Public Module Host
         Next
     End Sub
 
-    Friend Sub Changed(dt As DataTable, r As DataRow)
-    End Sub
-
     Friend Active As WinForm.Control
 
     ' Moves the focus to a control: the one that had it gets Leave, this one Enter.
@@ -302,10 +299,6 @@ Public Module Host
                 Invoke(m, e)
             Next
         End If
-    End Sub
-
-    Private Sub RaiseAll(name As String, e As Object)
-        RaiseById(name, e)
     End Sub
 
     ' Runs one handler; an error in event code is shown and the program goes on, as in the host.

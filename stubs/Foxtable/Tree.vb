@@ -7,7 +7,6 @@ Namespace WinForm
         Public Property Text As String
         Public Property Name As String
         Public Property ParentNode As TreeNode
-        Public Property Tag As Object
         Public Property Expanded As Boolean
         Friend TreeView As TreeView
         Public ReadOnly Property Nodes As TreeNodeCollection
@@ -78,9 +77,6 @@ Namespace WinForm
             If TreeView.SelectedNode Is Me Then TreeView.SelectedNode = Nothing
         End Sub
 
-        Public Sub Remove()
-            Delete()
-        End Sub
     End Class
 
     Public Class TreeNodeCollection
@@ -137,7 +133,6 @@ Namespace WinForm
         Inherits Control
         Public ReadOnly Property Nodes As TreeNodeCollection
         Public Property CheckBoxes As Boolean
-        Public Property LabelEdit As Boolean
         Friend Editing As TreeNode
         Private _selected As TreeNode
 

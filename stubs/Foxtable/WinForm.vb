@@ -9,23 +9,15 @@ Namespace WinForm
         Public Property Text As String = ""
         Public Property Opened As Boolean
         Public Property TimerEnabled As Boolean
-        Public Property TimerInterval As Integer = 1000
-        Public Property Left As Integer
-        Public Property Top As Integer
         Public ReadOnly Property Controls As New ControlCollection()
         Friend Definition As Xml.Linq.XElement
 
         Public Sub Open(Optional left As Integer = -1, Optional top As Integer = -1)
             If Opened Then Exit Sub
             Opened = True
-            Me.Left = left : Me.Top = top
             Host.Opening(Me)
             Host.RaiseForm(Me, Id, "AfterLoad", New FormEventArgs(Me))
             Host.Say("FORM: " & Name & " opened" & If(Text = Name, "", " (" & Text & ")"))
-        End Sub
-
-        Public Sub Show()
-            Open()
         End Sub
 
         Public Sub Close()
@@ -74,8 +66,6 @@ Namespace WinForm
         Public Property BorderStyle As Object
         Public Property AllowEditValue As Boolean = True
         Public Property Panel2Collapsed As Boolean
-        Public Property Panel1Collapsed As Boolean
-        Public Property Image As System.Drawing.Image
         Public ReadOnly Property Focused As Boolean
             Get
                 Return Host.Active Is Me
@@ -204,9 +194,6 @@ Namespace WinForm
             Focus()
         End Sub
 
-        Public Sub PerformClick()
-            Raise("Click")
-        End Sub
     End Class
 
     Public Class Label
