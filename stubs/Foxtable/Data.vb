@@ -198,11 +198,10 @@ Public Class DataRowCollection
             For Each r In Live()
                 r.Base.Delete()
             Next
-            Host.Reset(t)
-            Exit Sub
+        Else
+            t.Base.Rows.Clear()
+            t.Wrappers.Clear()
         End If
-        t.Base.Rows.Clear()
-        t.Wrappers.Clear()
         Host.Reset(t)
     End Sub
     Public Function GetEnumerator() As IEnumerator(Of DataRow) Implements IEnumerable(Of DataRow).GetEnumerator

@@ -21,6 +21,13 @@ Friend Module Db
         End If
     End Sub
 
+    ' The project's own data source, the first one connected.
+    Friend ReadOnly Property Main As String
+        Get
+            Return Files.Keys.First()
+        End Get
+    End Property
+
     Friend Function Open(name As String) As SqliteConnection
         If Not Files.ContainsKey(name) Then Throw New InvalidOperationException("未连接的数据源: " & name)
         Dim cn As New SqliteConnection("Data Source=" & Files(name))

@@ -182,7 +182,7 @@ Public Module Host
     Friend Sub Opening(form As WinForm.Form)
         For Each t In FormTables.Where(Function(x) x.@form = form.Name)
             Dim filter = Fields(t.@filter, "''")
-            Dim dt As New DataTable(t.@name) With {.Source = t.@source, .Connection = Db.Files.Keys.First()}
+            Dim dt As New DataTable(t.@name) With {.Source = t.@source, .Connection = Db.Main}
             dt.Replace(Db.Query(dt.Connection, "SELECT * FROM [" & dt.Source & "] WHERE " & If(filter = "", "1", filter)))
             AddDataTable(dt, True)
             If t.@new IsNot Nothing Then
@@ -194,14 +194,14 @@ Public Module Host
         Next
         For Each c In form.Controls.All
             Dim x = form.Definition.Descendants("Control").First(Function(d) d.@name = c.Name)
-            If x.@list IsNot Nothing Then c.ComboList = String.Join("|", Db.Query(Db.Files.Keys.First(), x.@list).Rows.Cast(Of System.Data.DataRow)().Select(Function(r) r(0) & "").Where(Function(v) v <> ""))
+            If x.@list IsNot Nothing Then c.ComboList = String.Join("|", Db.Query(Db.Main, x.@list).Rows.Cast(Of System.Data.DataRow)().Select(Function(r) r(0) & "").Where(Function(v) v <> ""))
             If TypeOf c Is WinForm.TreeView AndAlso (x.@sql IsNot Nothing OrElse x.Elements("Node").Any()) Then
                 Dim tv = CType(c, WinForm.TreeView)
                 tv.Nodes.Clear()
                 AddNodes(tv.Nodes, x)
                 If x.@sql IsNot Nothing Then
                     Dim saved = tv.Nodes.List.ToList()
-                    tv.BuildTree(New DataTable("tree", Db.Query(Db.Files.Keys.First(), x.@sql)), x.@cols)
+                    tv.BuildTree(New DataTable("tree", Db.Query(Db.Main, x.@sql)), x.@cols)
                     tv.Nodes.List.InsertRange(0, saved)
                 End If
             End If
@@ -218,7 +218,7 @@ Public Module Host
             Dim node = nodes.Add(n.@text)
             AddNodes(node.Nodes, n)
             If n.@sql IsNot Nothing Then
-                For Each r As System.Data.DataRow In Db.Query(Db.Files.Keys.First(), n.@sql).Rows
+                For Each r As System.Data.DataRow In Db.Query(Db.Main, n.@sql).Rows
                     If r(0) & "" <> "" Then node.Nodes.Add(r(0) & "")
                 Next
             End If

@@ -131,8 +131,8 @@ Public Module Shell
                 Dim c = Ctl(rest)
                 Host.Say(String.Format("VALUE: {0} = {1} | text={2} | enabled={3} | visible={4}", rest, Describe(c), c.Text, c.Enabled, c.Visible))
             Case "sql"
-                If Not rest.TrimStart().StartsWith("select", StringComparison.OrdinalIgnoreCase) Then Host.Say("ROWS: " & Db.NonQuery(Db.Files.Keys.First(), rest)) : Exit Sub
-                Dim t = Db.Query(Db.Files.Keys.First(), rest)
+                If Not rest.TrimStart().StartsWith("select", StringComparison.OrdinalIgnoreCase) Then Host.Say("ROWS: " & Db.NonQuery(Db.Main, rest)) : Exit Sub
+                Dim t = Db.Query(Db.Main, rest)
                 Host.Say(String.Join(" | ", t.Columns.Cast(Of System.Data.DataColumn)().Select(Function(c) c.ColumnName)))
                 For Each r As System.Data.DataRow In t.Rows
                     Host.Say(String.Join(" | ", r.ItemArray.Select(Function(v) Cell(v))))
