@@ -1,5 +1,5 @@
 -- The tables of the 华泰内控系统-ERP database (SQLite), with the seed rows a first start needs.
-CREATE TABLE [人事档案] (_Identify INTEGER PRIMARY KEY AUTOINCREMENT, [工号] TEXT, [姓名] TEXT, [性别] TEXT, [民族] TEXT, [出生日期] DATETIME, [年龄] INTEGER, [身份证号码] TEXT, [籍贯] TEXT, [身份证地址] TEXT, [现住址] TEXT, [固定电话] TEXT, [联系方式] TEXT, [婚姻状况] TEXT, [文化程度] TEXT, [政治面貌] TEXT, [所学专业] TEXT, [毕业院校] TEXT, [英语水平] TEXT, [计算机水平] TEXT, [员工照片] TEXT, [区域] TEXT, [部门] TEXT, [岗位] TEXT, [职位状态] TEXT, [入职时间] DATETIME, [离职时间] DATETIME, [工龄] TEXT, [驾照] TEXT, [QQ号码] TEXT, [邮箱地址] TEXT, [内线电话] TEXT, [指纹编号] TEXT, [服装尺码] TEXT, [备注] TEXT, [系统开启] BOOLEAN, [开启考勤] BOOLEAN, [系统密码] TEXT, [密码] TEXT, [空白单元格] INTEGER, [信息完整率] TEXT, [合] INTEGER, [离] INTEGER, [调] INTEGER, [详] INTEGER, [员] INTEGER, [系统在线与否] BOOLEAN);
+CREATE TABLE [人事档案] (_Identify INTEGER PRIMARY KEY AUTOINCREMENT, [工号] TEXT, [姓名] TEXT, [性别] TEXT, [民族] TEXT, [出生日期] DATETIME, [年龄] INTEGER, [身份证号码] TEXT, [籍贯] TEXT, [身份证地址] TEXT, [现住址] TEXT, [固定电话] TEXT, [联系方式] TEXT, [婚姻状况] TEXT, [文化程度] TEXT, [政治面貌] TEXT, [所学专业] TEXT, [毕业院校] TEXT, [英语水平] TEXT, [计算机水平] TEXT, [员工照片] TEXT, [区域] TEXT, [部门] TEXT, [岗位] TEXT, [职位状态] TEXT, [入职时间] DATETIME, [离职时间] DATETIME, [工龄] TEXT, [驾照] TEXT, [QQ号码] TEXT, [邮箱地址] TEXT, [内线电话] TEXT, [指纹编号] TEXT, [服装尺码] TEXT, [备注] TEXT, [系统开启] BOOLEAN, [开启考勤] BOOLEAN, [系统密码] TEXT, [空白单元格] INTEGER, [信息完整率] TEXT, [合] INTEGER, [离] INTEGER, [调] INTEGER, [详] INTEGER, [员] INTEGER, [系统在线与否] BOOLEAN);
 CREATE TABLE [劳动合同] (_Identify INTEGER PRIMARY KEY AUTOINCREMENT, [劳动合同_工号] TEXT, [劳动合同_姓名] TEXT, [劳动合同_区域] TEXT, [劳动合同_部门] TEXT, [劳动合同_岗位] TEXT, [劳动合同_合同类型] TEXT, [劳动合同_签订时间] DATETIME, [劳动合同_结束时间] DATETIME, [劳动合同_合同期] INTEGER, [劳动合同_到期] BOOLEAN, [劳动合同_备注] TEXT);
 CREATE TABLE [物品领用] (_Identify INTEGER PRIMARY KEY AUTOINCREMENT, [物品领用_编号] TEXT, [物品领用_物品] TEXT, [物品领用_日期] DATETIME, [物品领用_备注] TEXT);
 CREATE TABLE [交通违章记录] (_Identify INTEGER PRIMARY KEY AUTOINCREMENT, [交通违章记录_编号] TEXT, [交通违章记录_日期] DATETIME, [交通违章记录_内容] TEXT, [交通违章记录_备注] TEXT);
@@ -36,7 +36,7 @@ INSERT INTO [授权] ([导航分组],[功能模块],[流程],[用户]) VALUES ('
 INSERT INTO [授权] ([导航分组],[功能模块],[流程],[用户]) VALUES ('销售管理','A卡管理','业务员更名','管理员');
 INSERT INTO [授权] ([导航分组],[功能模块],[流程],[用户]) VALUES ('销售管理','A卡管理','数据合并','管理员');
 INSERT INTO [授权] ([导航分组],[功能模块],[流程],[用户]) VALUES ('销售管理','车辆出入库','车辆录入','管理员');
-INSERT INTO [人事档案] ([_Identify],[工号],[姓名],[区域],[部门],[岗位],[职位状态],[系统开启],[开启考勤],[空白单元格],[信息完整率]) VALUES (1,'GH1','管理员','扬州','综合部','系统管理员','正式',1,1,28,'17.65%');
+INSERT INTO [人事档案] ([_Identify],[工号],[姓名],[区域],[部门],[岗位],[职位状态],[系统开启],[开启考勤],[空白单元格],[信息完整率]) VALUES (1,'GH1','管理员','扬州','综合部','系统管理员','正式',1,1,26,'18.75%');
 INSERT INTO [区域部门岗位] ([区域],[部门],[岗位]) VALUES ('扬州','综合部','系统管理员'),('扬州','销售部','销售顾问'),('扬州','售后部','服务顾问');
 INSERT INTO [参数设定] ([车型],[客户来源_渠道类型],[客户来源_细分类型],[缺陷项目简要],[缺陷项目],[项目序号],[检查间隔]) VALUES ('瑞风','展厅','来店','漆面','漆面划伤','1','1'),('和悦','网络','电话','轮胎','轮胎磨损','2','2');
 INSERT INTO [行政区域划分] ([身份证前六位],[省],[市],[区县]) VALUES ('321002','江苏省','扬州市','广陵区'),('321003','江苏省','扬州市','邗江区'),('110101','北京市','市辖区','东城区');

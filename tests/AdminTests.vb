@@ -6,11 +6,13 @@ Public Class AdminTests
     Public Sub UsersAreAddedChangedAndDeleted()
         Dim out = Harness.Run("管理员", "open 用户管理", "click 用户管理.Button3", "click 增加用户.Button1",
             "set 增加用户.UserName 张三", "set 增加用户.UserGroup 销售顾问", "set 增加用户.PassWord 123", "click 增加用户.Button1",
-            "click 用户管理.Button4", "set 更改用户.UserName 张三丰", "set 更改用户.UserGroup 服务顾问", "click 更改用户.Button2",
-            "get 用户管理.ListBox1", "sql SELECT 姓名, 岗位, 密码 FROM 人事档案 WHERE 姓名 LIKE '张%'")
+            "sql SELECT 姓名, 系统密码 FROM 人事档案 WHERE 姓名 = '张三'",
+            "click 用户管理.Button4", "set 更改用户.UserName 张三丰", "set 更改用户.UserGroup 服务顾问", "set 更改用户.PassWord 456", "click 更改用户.Button2",
+            "get 用户管理.ListBox1", "sql SELECT 姓名, 岗位, 系统密码 FROM 人事档案 WHERE 姓名 LIKE '张%'")
         Assert.Contains("MESSAGE: 请输入用户名和用户分组!", out)
         Assert.Contains("用户管理.ListBox1 = 管理员, 张三丰 ; selected=张三丰", out)
-        Assert.Contains("张三丰 | 服务顾问 | 123", out)
+        Assert.Contains("张三 | 123", out)
+        Assert.Contains("张三丰 | 服务顾问 | 456", out)
         out = Harness.Again("管理员", "open 用户管理", "set 用户管理.ListBox1 张三丰", "click 用户管理.Button5", "sql SELECT count(*) FROM 人事档案")
         Assert.Contains("count(*)" & vbLf & "1", out.Replace(vbCr, ""))
     End Sub
@@ -20,9 +22,10 @@ Public Class AdminTests
         Harness.Run("管理员", "sql INSERT INTO 人事档案 (工号, 姓名, 部门) VALUES ('GH2', '张三', '销售部')")
         Dim out = Harness.Again("管理员", "node ERP界面.授权TreeView1 销售部\张三 click",
             "node ERP界面.授权TreeView2 销售管理\A卡管理 check", "node ERP界面.授权TreeView2 销售管理\A卡管理\A卡审核 uncheck",
-            "click ERP界面.授权保存", "sql SELECT 流程 FROM 授权 WHERE 用户 LIKE '%张三%'",
+            "click ERP界面.授权保存", "node ERP界面.授权TreeView2 销售管理\A卡管理\数据合并 uncheck", "click ERP界面.授权保存",
+            "sql SELECT 流程 FROM 授权 WHERE 用户 LIKE '%张三%'",
             "node ERP界面.授权TreeView1 综合部\管理员 click", "get ERP界面.授权TreeView2")
-        Assert.Contains("流程" & vbLf & "A卡录入" & vbLf & "业务员更名" & vbLf & "数据合并" & vbLf, out.Replace(vbCr, ""))
+        Assert.Contains("流程" & vbLf & "A卡录入" & vbLf & "业务员更名" & vbLf & "> node", out.Replace(vbCr, ""))
         Assert.Contains("综合管理\人事档案\人事档案录入[x]", out)
     End Sub
 

@@ -71,7 +71,7 @@ Public Class RuntimeTests
             "set 人事档案录入.textbox2 321002199001151234", "set 人事档案录入.datetimepicker1 2020-03-10",
             "get 人事档案录入.label16", "click 人事档案录入.button8",
             "sql SELECT 出生日期, 性别, 籍贯, 空白单元格 FROM 人事档案 WHERE 工号 = 'GH1'")
-        Assert.Contains("1990-01-15 | 男 | 江苏省扬州市广陵区 | 21", out)
+        Assert.Contains("1990-01-15 | 男 | 江苏省扬州市广陵区 | 19", out)
         Dim s = Foxtable.Tables("人事档案_人事档案Table1").Current
         Assert.Equal(Date.Today.Year - 1990, CInt(s("年龄")))
         Assert.Matches("^\d+年\d+月\d+天$", CStr(s("工龄")))

@@ -42,12 +42,13 @@ Public Class StaffTests
     <Fact>
     Public Sub EntryFormAddsStaffWithSubRecordsAndPhoto()
         Dim photo = IO.Path.GetTempFileName()
-        Dim out = Staff("click ERP界面.人事档案添加", "set 人事档案录入.textbox1 王五", "answer OK " & photo,
+        Dim out = Staff("click ERP界面.人事档案添加", "get 人事档案录入.label16", "set 人事档案录入.textbox1 王五", "answer OK " & photo,
             "click 人事档案录入.PictureViewer1", "set 人事档案录入.ComboBox10 扬州", "set 人事档案录入.ComboBox8 销售部",
             "set 人事档案录入.ComboBox9 销售顾问", "answer OK " & photo, "click 人事档案录入.PictureViewer1",
             "click 人事档案录入.增加工作经历", "edit 人事档案录入_Table4 1 工作经历_单位 某公司", "click 人事档案录入.button8",
             "set 人事档案录入.textbox1 王六", "answer Yes", "click 人事档案录入.关闭",
             "sql SELECT 工号, 姓名, 员工照片 FROM 人事档案 WHERE 姓名 LIKE '王%'", "sql SELECT 工作经历_编号 FROM 工作经历")
+        Assert.Contains("label16 = 6.25% |", out)
         Assert.Contains("MESSAGE: 【区域】未填写", out)
         Assert.Contains("MESSAGE: 【岗位】未填写", out)
         Assert.Contains("GH4 | 王五 | 扬州\销售部\销售顾问\" & IO.Path.GetFileName(photo), out)

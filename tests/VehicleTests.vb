@@ -12,11 +12,11 @@ Public Class VehicleTests
         Dim out = Stock("click ERP界面.车辆出入库添加", "open 库存车录入", "set 库存车录入.TextBox3 LJ002",
             "answer OK", "click 库存车录入.Button2", "set 库存车录入.combobox2 和悦A30",
             "set 库存车录入.datetimepicker3 2026-10-01", "set 库存车录入.datetimepicker4 2026-09-01",
-            "set 库存车录入.datetimepicker3 2026-09-10", "set 库存车录入.datetimepicker4 2026-11-01", "click 库存车录入.Button2",
+            "set 库存车录入.datetimepicker3 2026-09-10", "set 库存车录入.datetimepicker4 2026-11-01", "click 库存车录入.Button2", "click 库存车录入.重算库存时间",
             "sql SELECT 底盘号, 库存时间 FROM 车辆出入库 WHERE 底盘号 = 'LJ002'", "get 库存车录入.TextBox3")
         Assert.Contains("MESSAGE: 【车辆型号】未填写", out)
         Assert.Contains("MESSAGE: 【出库时间】不可小于【入库时间】,请检查出入库时间!", out)
-        Assert.Contains("LJ002 | " & Foxtable.Tables("车辆出入库_车辆出入库table1").Current("库存时间"), out)
+        Assert.Contains("LJ002 | 1.22" & vbLf, out.Replace(vbCr, ""))
         Assert.Contains("TextBox3 = LJ002 | text=LJ002 | enabled=False", out)
         out = Harness.Again("管理员", "go 车辆出入库_车辆出入库table1 2", "dblclick 车辆出入库_车辆出入库table1 2 底盘号", "get 库存车录入.datetimepicker3")
         Assert.Contains("datetimepicker3 = 2026-09-10 | text=2026-09-10 | enabled=False", out)
@@ -38,8 +38,8 @@ Public Class VehicleTests
 
     <Fact>
     Public Sub DefectCheckLogsItsRowsByStockAge()
-        Dim out = Stock("open 库存车录入", "click 库存车录入.重算库存时间", "set 库存车录入.checkedcombobox1 漆面,轮胎", "click 库存车录入.Button2",
-            "sql SELECT 缺陷项目简要, a1, a2 FROM 车辆出入库", "sql SELECT 第几次检查, 缺陷项目简要, 缺陷项目, 项目序号 FROM 库存车检查",
+        Dim out = Stock("open 库存车录入", "click 库存车录入.重算库存时间", "set 库存车录入.checkedcombobox1 轮胎", "set 库存车录入.checkedcombobox1 漆面,轮胎", "click 库存车录入.Button2",
+            "sql SELECT 缺陷项目, a1, a2 FROM 车辆出入库", "sql SELECT 第几次检查, 缺陷项目简要, 缺陷项目, 项目序号 FROM 库存车检查",
             "go 库存车录入_table1 1", "open 缺陷详细", "get 缺陷详细.textbox1")
         Assert.Contains(" | 2 | 1" & vbLf, out.Replace(vbCr, ""))
         Assert.Contains("2 | 漆面 | 漆面划伤 | 1", out)

@@ -210,9 +210,9 @@ Public Module UserCode
 	End Sub
 
 	Sub DataRowAdded(e As DataRowEventArgs)
-		' A new row starts with every column counted as blank, and each tracked column that gets
-		' filled takes one off.
-		e.DataRow.Item("空白单元格") = e.DataTable.DataCols.Count
+		' A new row starts with every tracked column (all but the 13 excluded ones) counted as
+		' blank, and each tracked column that gets filled takes one off.
+		e.DataRow.Item("空白单元格") = e.DataTable.DataCols.Count - 13
 	End Sub
 
 	Sub CurrentChanged(e As TableEventArgs)

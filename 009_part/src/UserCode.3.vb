@@ -142,6 +142,7 @@ Partial Public Module UserCode
                             Node2.Checked = tree2.SelectedNode.Checked
                         End If
                         dr("用户") = String.Join(",", user.ToArray).Trim(",")
+                        GlobalProperties.Forms("ERP界面").Controls("授权保存").Enabled = True
                     Next
                 Next
             Next

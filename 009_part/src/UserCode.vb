@@ -16,7 +16,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        Sql.CommandText = "Insert Into {人事档案} ([姓名],[岗位],[密码]) Values ('"
+        Sql.CommandText = "Insert Into {人事档案} ([姓名],[岗位],[系统密码]) Values ('"
         Sql.CommandText = Sql.CommandText + Replace(UserName, "'", "''") + "','" + Replace(UserGroup, "'", "''") + "','" + Replace(PassWord, "'", "''") + "')"
         If Sql.ExecuteNonQuery = 1 Then '如果成功写入数据库
             With Forms("用户管理")

@@ -61,6 +61,8 @@ End Sub
 					' DateDiff("m") counts month boundaries crossed, so it can overshoot by one.
 					' The step back below fixes that. For example, entry Jan 15 to cutoff Mar 10
 					' gives 2, but Mar 15 is past Mar 10, so the months become 1.
+					' A vehicle that has left is measured to its exit date.
+					截止时间 = 出库时间
 					iYear1 = DateDiff("m", 入库时间, 截止时间)
 					比较时间 =入库时间.AddMonths( iYear1)
 					iYear1 = iYear1-IIf(截止时间 < 比较时间, 1, 0)
@@ -140,6 +142,7 @@ End Sub
                 ' The items are taken from the current row of 车辆出入库_车辆出入库table1, not from
                 ' e.DataRow.
                 Dim lines() As String = Tables("车辆出入库_车辆出入库table1").Current("缺陷项目简要").split(",")
+                dr("缺陷项目") = Nothing
                 '遍历lines数组
                 For i As Integer = 0 To lines.Length - 1
 
