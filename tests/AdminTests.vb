@@ -45,7 +45,8 @@ Public Class AdminTests
             "click ERP界面.人事档案视图", "pick 保存视图", "set 保存表视图.combobox1 无性别", "click 保存表视图.Button1",
             "set ERP界面.人事档案视图列表 全部")
         Assert.True(Foxtable.Tables("人事档案_人事档案Table1").Cols("性别").Visible)
-        out = Harness.Again("管理员", "set ERP界面.人事档案视图列表 无性别")
+        out = Harness.Again("管理员", "set ERP界面.人事档案视图列表 无性别", "open 表视图管理", "get 表视图管理.ListBox1")
+        Assert.Contains("表视图管理.ListBox1 = 全部, 无性别 ;", out)
         Assert.False(Foxtable.Tables("人事档案_人事档案Table1").Cols("性别").Visible)
         out = Harness.Again("管理员", "go 人事档案_人事档案Table1 1", "click ERP界面.人事档案视图", "pick 视图管理",
             "set 表视图管理.ListBox1 全部", "answer OK 全部列", "click 表视图管理.Button3",

@@ -9,18 +9,27 @@ Public Class AttendanceTests
     Public Sub MonthSheetKeepsCodesAndRemarks()
         Harness.Run("管理员", People)
         Dim out = Harness.Again("管理员", "set ERP界面.考勤管理ComboBox1 2026", "set ERP界面.考勤管理ComboBox2 1",
-            "edit 考勤管理_考勤管理Table1 1 一 √", "edit 考勤管理_考勤管理Table1 1 二 事", "edit 考勤管理_考勤管理Table1 2 一 早",
+            "edit 考勤管理_考勤管理Table1 1 一 公", "edit 考勤管理_考勤管理Table1 1 二 事", "edit 考勤管理_考勤管理Table1 2 一 早",
             "menu 考勤管理_考勤管理Table1 2 三", "pick 备注", "set 详细内容.textbox1 病假条", "click 详细内容.Button1",
-            "click ERP界面.考勤管理保存", "edit 考勤管理_考勤管理Table1 1 三 √", "click ERP界面.考勤管理撤销",
+            "click ERP界面.考勤管理保存", "edit 考勤管理_考勤管理Table1 1 三 早", "click ERP界面.考勤管理撤销",
             "sql SELECT 人员, 一, 二, 三, 出勤, 早退, 事假1 FROM 考勤", "sql SELECT 姓名, 时间, 情况备注 FROM 考勤备注")
         Assert.Contains("扬州华泰2026年1月份员工考勤表", CType(Foxtable.Forms("ERP界面").Controls("考勤管理label3"), Foxtable.WinForm.Control).Text)
         Assert.Contains("FORM: 详细内容 opened (李四(2026-1-03) 星期六)", out)
-        Assert.Contains("张三 | √ | 事 |  | 1 |  | 1", out)
+        Assert.Contains("张三 | 公 | 事 |  |  |  | 1", out)
         Assert.Contains("李四 | 早 |  |  |  | 1 | ", out)
         Assert.Contains("李四 | 2026-01-03 | 病假条", out)
         Assert.True(Foxtable.Tables("考勤管理_考勤管理Table1").Rows(0).IsNull("三"))
         Assert.Equal("四_1", Foxtable.Tables("考勤管理_考勤管理Table1").Cols("一").Caption)
         Assert.False(Foxtable.Tables("考勤管理_考勤管理Table1").Cols("三十一").Visible = False)
+    End Sub
+
+    <Fact>
+    Public Sub AnotherMonthGetsItsOwnCaptionsAndWeekends()
+        Dim out = Harness.Run("管理员", People, "sql INSERT INTO 考勤 (年份, 月份, 人员) VALUES (2026, 2, '张三')",
+            "set ERP界面.考勤管理ComboBox1 2026", "set ERP界面.考勤管理ComboBox2 1", "set ERP界面.考勤管理ComboBox2 2", "show 考勤管理_考勤管理Table1")
+        Assert.Equal("日_1", Foxtable.Tables("考勤管理_考勤管理Table1").Cols("一").Caption)
+        Assert.Contains("人员 | 日_1 | 一_2 |", out)
+        Assert.Contains("张三 | {ab} |  |", out)
     End Sub
 
     <Fact>

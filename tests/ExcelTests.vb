@@ -14,6 +14,9 @@ Public Class ExcelTests
     <Fact>
     Public Sub StaffExportHoldsTheShownRowsAndColumns()
         Dim file = IO.Path.GetTempFileName() & ".xls"
+        ' Mono's file dialog remembers a folder that is gone, as on a machine where it was deleted.
+        Dim config = GetType(System.Windows.Forms.Form).Assembly.GetType("System.Windows.Forms.MWFConfig")
+        config.GetMethod("SetValue").Invoke(Nothing, {"FileDialog", "LastFolder", IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))})
         Harness.Run("管理员", "sql INSERT INTO 人事档案 (工号, 姓名) VALUES ('GH2', '张三')")
         Dim out = Harness.Again("管理员", "set ERP界面.人事档案TextBox1 张", "click ERP界面.人事档案查询",
             "menu 人事档案_人事档案Table1 head 性别", "pick 隐藏", "answer OK " & file, "click ERP界面.人事档案导出")

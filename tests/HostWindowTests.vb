@@ -16,6 +16,9 @@ Public Class HostWindowTests
         Dim last = out.Substring(out.LastIndexOf("VALUE:"))
         Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(last, "'名称:").Count)
         Assert.EndsWith("\na = 1\nb = 2\nc = 3", last.TrimEnd())
+        out = Harness.Run("管理员", "open frmCommand", "set frmCommand.Editor a = 1\nb = 2\nc = 3\nd = 4\ne = 5",
+            "set frmCommand.Editor.Selection 1-3", "click frmCommand.BtnNote", "get frmCommand.Editor")
+        Assert.Contains("= 'a = 1\n'b = 2\n'c = 3\nd = 4", out)
     End Sub
 
     <Fact>

@@ -68,9 +68,9 @@ Public Class LeadTests
     <Fact>
     Public Sub ConsultantIsReassignedAndLeadDeletedWithHistory()
         Dim out = Leads("管理员", "menu A卡录入与审查_A卡录入与审查table2 2 客户名称", "pick 业务员更名",
-            "set 业务员改名.combobox1 管理员", "click 业务员改名.Button1", "sql SELECT DISTINCT 销售顾问 FROM 销售意向客户进度管制",
+            "set 业务员改名.combobox1 管理员", "click 业务员改名.Button1", "sql SELECT 编号, 销售顾问 FROM 销售意向客户进度管制",
             "open A卡录入与审查", "go A卡录入与审查_A卡录入与审查table2 1", "go A卡录入与审查_A卡录入与审查table2 2", "answer Yes",
             "click ERP界面.A卡录入与审查删除", "sql SELECT 编号 FROM 意向客户历史回访情况", "sql SELECT count(*) FROM 销售意向客户进度管制")
-        Assert.Contains("销售顾问" & vbLf & "管理员" & vbLf & "编号" & vbLf & "XQ1" & vbLf & "count(*)" & vbLf & "1", String.Join(vbLf, out.Replace(vbCr, "").Split(vbLf).Where(Function(l) Not l.StartsWith(">") AndAlso Not l.StartsWith("STATUS") AndAlso Not l.StartsWith("FORM") AndAlso Not l.StartsWith("MESSAGE") AndAlso Not l.StartsWith("ANSWER") AndAlso Not l.StartsWith("MENU"))))
+        Assert.Contains("XQ1 | 王五" & vbLf & "XQ2 | 管理员" & vbLf & "编号" & vbLf & "XQ1" & vbLf & "count(*)" & vbLf & "1", String.Join(vbLf, out.Replace(vbCr, "").Split(vbLf).Where(Function(l) Not l.StartsWith(">") AndAlso Not l.StartsWith("STATUS") AndAlso Not l.StartsWith("FORM") AndAlso Not l.StartsWith("MESSAGE") AndAlso Not l.StartsWith("ANSWER") AndAlso Not l.StartsWith("MENU"))))
     End Sub
 End Class

@@ -48,12 +48,13 @@ Public Class MenuTests
     <Fact>
     Public Sub RibbonOpensProgramsFormsAndTheStopwatch()
         Dim out = Harness.Run("管理员", "ribbon Excel", "ribbon Word", "ribbon 记事本", "ribbon 计算器", "ribbon 日期和时间",
-            "ribbon 更改密码", "ribbon 项目更新", "ribbon 秒表", "click 秒表.开始", "tick 秒表")
+            "ribbon 更改密码", "ribbon 项目更新", "ribbon 秒表", "click 秒表.开始", "tick 秒表", "click 秒表.开始", "tick 秒表")
         For Each p In {"excel.exe", "winword.exe", "Notepad.exe", "calc.exe", "timedate.cpl"}
             Assert.Contains("OPEN: " & p, out)
         Next
         Assert.Contains("FORM: 更改密码 opened", out)
         Assert.Contains("UPDATE: ", out)
+        Assert.Contains("TIMER OFF: 秒表", out)
         Assert.Matches("^0:\d+:\d{3}$", CType(Foxtable.Forms("秒表").Controls("Button1"), Foxtable.WinForm.Control).Text)
     End Sub
 End Class

@@ -33,8 +33,11 @@ Public Class PerformanceTests
         Assert.Contains("button11 = 重新审核 | text=重新审核 | enabled=True", out)
         Assert.Contains("textbox8 = 张三 | text=张三 | enabled=True", out)
         Assert.Contains("审核时间" & vbLf & "False | " & vbLf, out.Replace(vbCr, ""))
-        out = Harness.Again("访客", "dblclick 绩效录入与审查_绩效录入与审查table1 1 责任人", "get 绩效考核录入.button04", "click 绩效考核录入.dropbox5")
+        out = Harness.Again("访客", "dblclick 绩效录入与审查_绩效录入与审查table1 1 责任人", "get 绩效考核录入.button04", "click 绩效考核录入.dropbox5",
+            "set 绩效考核录入.textbox8 李四", "set 绩效考核录入.dropbox5 改写")
         Assert.Contains("button04 = 添加 | text=添加 | enabled=False", out)
+        Assert.Contains("READONLY: 绩效考核录入.textbox8", out)
+        Assert.Contains("READONLY: 绩效考核录入.dropbox5", out)
         Assert.Contains("FORM: 详细内容readonly opened (检查结果)", out)
     End Sub
 

@@ -24,6 +24,14 @@ Public Class StaffTests
         Assert.Equal("GH2", Foxtable.Tables("人事档案_人事档案Table1").Rows(0)("工号"))
         Shell("click ERP界面.人事档案无合同")
         Assert.Equal("GH1", Foxtable.Tables("人事档案_人事档案Table1").Rows(0)("工号"))
+        Shell("node ERP界面.人事档案TreeView1 员工\全部员工 double")
+        Assert.Equal(3, Foxtable.Tables("人事档案_人事档案Table1").Count)
+        Shell("sql UPDATE 人事档案 SET 空白单元格 = 30 WHERE 工号 = 'GH2'")
+        Shell("click ERP界面.人事档案刷新")
+        Shell("node ERP界面.人事档案TreeView1 完善信息 double")
+        Assert.Equal("GH1,GH2", String.Join(",", Foxtable.Tables("人事档案_人事档案Table1").Rows.Select(Function(r) r("工号"))))
+        Shell("dblclick ERP界面.人事档案合同提醒")
+        Assert.Equal("1", CType(Foxtable.Forms("ERP界面").Controls("人事档案Label9"), Foxtable.WinForm.Control).Text)
     End Sub
 
     Private Shared Sub Shell(action As String)

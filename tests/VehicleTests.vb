@@ -28,9 +28,12 @@ Public Class VehicleTests
             "click ERP界面.车辆出入库下一条")
         Assert.Contains("MESSAGE: 该记录已经被修改,若想保存结果请先<保存修改>,否则请<撤销修改>!", out)
         out = Harness.Again("管理员", "click ERP界面.车辆出入库上一条", "click 库存车录入.撤销", "click 库存车录入.重算库存时间",
-            "node ERP界面.车辆出入库TreeView1 库存时间\2个月以上 double")
+            "node ERP界面.车辆出入库TreeView1 库存时间\2个月以上 double",
+            "node ERP界面.车辆出入库TreeView1 库存时间 expand", "node ERP界面.车辆出入库TreeView1 车辆型号 expand", "get ERP界面.车辆出入库TreeView1")
         Assert.Contains("MESSAGE: 已经移动到最顶部! 0", out)
         Assert.Contains("MESSAGE: 该记录未曾修改,无法撤销!:)", out)
+        Assert.Contains("车辆型号[+]", out)
+        Assert.DoesNotContain("库存时间[+]", out)
         Assert.Equal(1, Foxtable.Tables("车辆出入库_车辆出入库table1").Count)
         Foxtable.Shell.Act("node ERP界面.车辆出入库TreeView1 车辆型号\和悦 double")
         Assert.Equal(0, Foxtable.Tables("车辆出入库_车辆出入库table1").Count)

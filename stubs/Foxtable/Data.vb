@@ -117,8 +117,11 @@ Public Class DataTable
         Return If(rs.Length = 0, Nothing, Wrap(rs(0)))
     End Function
 
+    ' The rows the filter takes, in the table's own order unless a sort is given.
     Public Function [Select](filter As String, Optional sort As String = "") As List(Of DataRow)
-        Return Base.Select(filter, sort).Select(Function(r) Wrap(r)).ToList()
+        Dim rows As IEnumerable(Of System.Data.DataRow) = Base.Select(filter, sort)
+        If sort = "" Then rows = rows.OrderBy(Function(r) Base.Rows.IndexOf(r))
+        Return rows.Select(Function(r) Wrap(r)).ToList()
     End Function
 
     Public Function Compute(expression As String, Optional filter As String = "") As Object
@@ -156,6 +159,9 @@ Public Class DataTable
     Public Sub Load(Optional async As Boolean = False)
         If Source Is Nothing Then Exit Sub
         Dim sql = "SELECT * FROM [" & Source & "]" & If(LoadFilter & "" = "", "", " WHERE " & LoadFilter)
+        For Each t In Host.TableMap.Values.Where(Function(x) x.DataTable Is Me)
+            t.ClearFilter()
+        Next
         Replace(Db.Query(Connection, sql))
     End Sub
 

@@ -8,7 +8,13 @@ Friend Module Dialogs
     <ThreadStatic> Private timer As Timer
 
     ' One timer on each thread that shows dialogs: a modal loop only runs its own thread's timers.
+    ' A file dialog opens in the folder Mono remembers (~/.mono/mwf_config); when that folder is
+    ' gone Mono falls back to ~/Desktop, and where that is missing too its dialog never comes up:
+    ' a remembered folder that is gone is replaced by the current one.
     Friend Sub Start()
+        Dim config = GetType(Form).Assembly.GetType("System.Windows.Forms.MWFConfig")
+        Dim last = config.GetMethod("GetValue", {GetType(String), GetType(String)}).Invoke(Nothing, {"FileDialog", "LastFolder"})
+        If TypeOf last Is String AndAlso Not IO.Directory.Exists(CStr(last)) Then config.GetMethod("SetValue").Invoke(Nothing, {"FileDialog", "LastFolder", Environment.CurrentDirectory})
         If timer IsNot Nothing Then Exit Sub
         timer = New Timer With {.Interval = 20}
         AddHandler timer.Tick, AddressOf Tick

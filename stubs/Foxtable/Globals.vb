@@ -155,13 +155,21 @@ Public Class UserInfo
     Public Property Name As String = ""
 End Class
 
+' The project's settings, kept across starts in Project.config beside Project.xml.
 Public Class ProjectConfig
-    Private Shared ReadOnly values As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Private Shared Function Load() As Xml.Linq.XElement
+        Dim file = IO.Path.Combine(ProjectPath, "Project.config")
+        Return If(IO.File.Exists(file), Xml.Linq.XElement.Load(file), New Xml.Linq.XElement("Config"))
+    End Function
     Public Shared Function GetConfigValue(name As String, Optional defaultValue As String = "") As String
-        Return If(values.ContainsKey(name), values(name), defaultValue)
+        Dim v = Load().Elements("Value").FirstOrDefault(Function(x) String.Equals(x.@name, name, StringComparison.OrdinalIgnoreCase))
+        Return If(v Is Nothing, defaultValue, v.Value)
     End Function
     Public Shared Sub SaveConfigValue(name As String, value As String)
-        values(name) = value
+        Dim config = Load()
+        config.Elements("Value").Where(Function(x) String.Equals(x.@name, name, StringComparison.OrdinalIgnoreCase)).Remove()
+        config.Add(New Xml.Linq.XElement("Value", New Xml.Linq.XAttribute("name", name), value))
+        config.Save(IO.Path.Combine(ProjectPath, "Project.config"))
     End Sub
 End Class
 

@@ -47,16 +47,16 @@ Public Class Table
     Public Sub AutoSizeRows(Optional mode As Integer = 0)
     End Sub
 
-    ' The rows in view: the grid is not drawn, so every shown row counts as visible.
+    ' The selected rows: from the current row (Position) to RowSel, the other end of the range.
     Public ReadOnly Property TopRow As Integer
         Get
-            Return If(Shown.Count = 0, -1, 0)
+            Return Math.Min(_position, RowSel)
         End Get
     End Property
 
     Public ReadOnly Property BottomRow As Integer
         Get
-            Return Shown.Count - 1
+            Return Math.Max(_position, RowSel)
         End Get
     End Property
 
@@ -111,6 +111,11 @@ Public Class Table
             Refresh()
         End Set
     End Property
+
+    ' Loading the table's data shows all of it: the filter is cleared without a rebuild of its own.
+    Friend Sub ClearFilter()
+        _filter = ""
+    End Sub
 
     ' Rebuilds the shown rows from the filter and sort; keeps the current row where it can.
     Friend Sub Refresh()
@@ -344,7 +349,7 @@ End Class
 
 Public Class Col
     Public ReadOnly Property Table As Table
-    Public ReadOnly Property DataCol As DataCol
+    Private ReadOnly _name As String
     Public Property Visible As Boolean = True
     Public Property Width As Integer = 80
     Public Property AllowEdit As Boolean = True
@@ -353,11 +358,17 @@ Public Class Col
     Public Property UsetBuildInEditor As Boolean = True
     Public Property AllowDirectType As Boolean = True
     Friend Sub New(t As Table, dc As DataCol)
-        Table = t : DataCol = dc
+        Table = t : _name = dc.Name
     End Sub
+    ' The column of the table's data as it is now: Fill and Load replace the data underneath.
+    Public ReadOnly Property DataCol As DataCol
+        Get
+            Return Table.DataTable.DataCols(_name)
+        End Get
+    End Property
     Public ReadOnly Property Name As String
         Get
-            Return DataCol.Name
+            Return _name
         End Get
     End Property
     Public Property Caption As String

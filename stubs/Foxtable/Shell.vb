@@ -33,7 +33,14 @@ Public Module Shell
                     Dim box = CType(HostWindows.Find(w(1).Substring(0, w(1).Length - 10)), System.Windows.Forms.RichTextBox)
                     Dim a = CInt(value.Split("-"c)(0)) - 1, b = CInt(value.Split("-"c)(1)) - 1
                     box.SelectionStart = box.GetFirstCharIndexFromLine(a)
-                    box.SelectionLength = Math.Max(box.GetFirstCharIndexFromLine(b) + box.Lines(b).Length - 1 - box.SelectionStart, 0)
+                    ' Mono's SelectionLength counts each line break once more than it selects: the
+                    ' selection is shortened until its start plus that length ends on line b.
+                    Dim length = box.GetFirstCharIndexFromLine(b) + box.Lines(b).Length - box.SelectionStart
+                    Do
+                        box.SelectionLength = length
+                        If length = 0 OrElse box.GetLineFromCharIndex(box.SelectionStart + box.SelectionLength) <= b Then Exit Do
+                        length -= 1
+                    Loop
                 Else
                     CType(HostWindows.Find(w(1)), System.Windows.Forms.Control).Text = value
                 End If
@@ -72,6 +79,7 @@ Public Module Shell
                 Dim a = Words(rest, 2)
                 Dim c = Ctl(a(0))
                 If Not c.Enabled Then Host.Say("DISABLED: " & a(0)) : Exit Sub
+                If c.ReadOnly OrElse c.Kind = "DropBox" AndAlso Not c.AllowEditValue Then Host.Say("READONLY: " & a(0)) : Exit Sub
                 c.Focus()
                 SetValue(c, a(1))
             Case "click"
@@ -88,6 +96,7 @@ Public Module Shell
             Case "node" : NodeAction(rest)
             Case "tick"
                 Dim f = GlobalProperties.Forms(rest)
+                If Not f.TimerEnabled Then Host.Say("TIMER OFF: " & rest) : Exit Sub
                 Host.RaiseForm(f, f.Id, "TimerTick", New FormEventArgs(f))
             Case "edit"
                 Dim a = Words(rest, 4)
@@ -95,6 +104,8 @@ Public Module Shell
                 Dim e As New RowColEventArgs(t, t.Current, t.Cols(a(2)))
                 Host.RaiseTable(t.DataTable, "PrepareEdit", e)
                 If e.Cancel OrElse Not t.AllowEdit OrElse Not t.Cols(a(2)).AllowEdit Then Host.Say("READONLY: " & a(2)) : Exit Sub
+                Dim list = t.Cols(a(2)).ComboList
+                If Not t.Cols(a(2)).AllowDirectType AndAlso a(3) <> "" AndAlso Not list.Split("|"c).Contains(a(3)) Then Host.Say("NOT IN LIST: " & a(3)) : Exit Sub
                 Dim row = t.Current
                 Host.RaiseTable(t.DataTable, "ChangeEdit", New ChangeEditEventArgs(t, row, t.Cols(a(2)), a(3)))
                 t.Position = row.Index
@@ -111,6 +122,7 @@ Public Module Shell
                 Go(a(0), a(1), a(2))
             Case "dblclick", "button"
                 Dim a = Words(rest, 3)
+                If a(0).Contains(".") Then Ctl(a(0)).Raise("DoubleClick") : Exit Sub
                 Dim t = Go(a(0), a(1), a(2))
                 Host.RaiseTable(t.DataTable, If(w(0).ToLower() = "button", "CellButtonClick", "DoubleClick"), New RowColEventArgs(t, t.Current, t.Cols(a(2))))
             Case "menu"
@@ -145,7 +157,7 @@ Public Module Shell
     Private Function Describe(c As WinForm.Control) As String
         If TypeOf c Is WinForm.TreeView Then
             Dim tv = CType(c, WinForm.TreeView)
-            Return String.Join(", ", tv.AllNodes.Select(Function(n) n.FullPath & If(n.Checked, "[x]", ""))) & If(tv.SelectedNode Is Nothing, "", " ; selected=" & tv.SelectedNode.FullPath)
+            Return String.Join(", ", tv.AllNodes.Select(Function(n) n.FullPath & If(n.Checked, "[x]", "") & If(n.Expanded, "[+]", ""))) & If(tv.SelectedNode Is Nothing, "", " ; selected=" & tv.SelectedNode.FullPath)
         ElseIf TypeOf c Is WinForm.ListBox Then
             Return String.Join(", ", CType(c, WinForm.ListBox).Items) & " ; selected=" & c.Text
         ElseIf TypeOf c Is WinForm.TabControl Then
@@ -193,11 +205,13 @@ Public Module Shell
         End Select
     End Sub
 
+    ' Moves to a row; "2-4" selects rows 2 to 4, the cursor on row 2.
     Private Function Go(table As String, row As String, col As String) As Table
         Dim t = GlobalProperties.Tables(table)
         Host.Focus(t)
         If col <> "" Then t.ColSel = t.Cols(col).Index
-        t.Position = RowIndex(row)
+        t.Position = RowIndex(row.Split("-"c)(0))
+        If row.Contains("-") Then t.RowSel = RowIndex(row.Split("-"c)(1))
         Return t
     End Function
 

@@ -47,7 +47,9 @@ Namespace WinForm
         End Property
 
         Public Sub Expand()
+            If Expanded Then Exit Sub
             Expanded = True
+            TreeView?.Raise("AfterExpandNode", Me)
         End Sub
 
         Public Sub Collapse()

@@ -57,7 +57,15 @@ Namespace WinForm
         Public Property Kind As String
         Public Property Form As Form
         Public Property Enabled As Boolean = True
-        Public Property Visible As Boolean = True
+        Private _visible As Boolean = True
+        Public Overridable Property Visible As Boolean
+            Get
+                Return _visible
+            End Get
+            Set(value As Boolean)
+                _visible = value
+            End Set
+        End Property
         Public Property [ReadOnly] As Boolean
         Public Property ToolTip As String = ""
         Public Property Cursor As Object
@@ -402,6 +410,15 @@ Namespace WinForm
             Get
                 Return Host.Tables(TableName)
             End Get
+        End Property
+        ' The grid control shows or hides the table itself.
+        Public Overrides Property Visible As Boolean
+            Get
+                Return Table.Visible
+            End Get
+            Set(value As Boolean)
+                Table.Visible = value
+            End Set
         End Property
     End Class
 End Namespace

@@ -59,7 +59,7 @@ Friend Module HostWindows
         Dim f As New System.Windows.Forms.Form With {.Name = name, .Text = name}
         Dim inner As New SplitContainer With {.Name = "SplitContainer1"}
         Dim code As New SplitContainer With {.Name = "SplitContainer2"}
-        code.Panel1.Controls.Add(New RichTextBox With {.Name = "Editor", .Multiline = True})
+        code.Panel1.Controls.Add(New RichTextBox With {.Name = "Editor", .Multiline = True, .WordWrap = False})
         inner.Panel1.Controls.Add(code)
         Dim editor As New UserControl With {.Name = If(name = "frmCommand", "MyCodeEditor21", "MyCodeEditor1")}
         editor.Controls.Add(inner)
