@@ -6,15 +6,18 @@ Public Class AdminTests
     Public Sub UsersAreAddedChangedAndDeleted()
         Dim out = Harness.Run("管理员", "open 用户管理", "click 用户管理.Button3", "click 增加用户.Button1",
             "set 增加用户.UserName 张三", "set 增加用户.UserGroup 销售顾问", "set 增加用户.PassWord 123", "click 增加用户.Button1",
-            "sql SELECT 姓名, 系统密码 FROM 人事档案 WHERE 姓名 = '张三'",
-            "click 用户管理.Button4", "set 更改用户.UserName 张三丰", "set 更改用户.UserGroup 服务顾问", "set 更改用户.PassWord 456", "click 更改用户.Button2",
-            "get 用户管理.ListBox1", "sql SELECT 姓名, 岗位, 系统密码 FROM 人事档案 WHERE 姓名 LIKE '张%'")
+            "sql SELECT 姓名, 系统密码 FROM 人事档案 WHERE 姓名 = '张三'", "click 用户管理.Button3", "get 增加用户.UserName",
+            "set 增加用户.UserName 李四", "set 增加用户.UserGroup 销售顾问", "click 增加用户.Button1",
+            "close 用户管理", "open 用户管理", "set 用户管理.ListBox1 张三", "click 用户管理.Button4", "set 更改用户.UserName 张三丰", "set 更改用户.UserGroup 服务顾问", "set 更改用户.PassWord 456", "click 更改用户.Button2",
+            "get 用户管理.ListBox1", "sql SELECT 姓名, 岗位, 系统密码 FROM 人事档案 WHERE 姓名 LIKE '张%' OR 姓名 = '李四'")
         Assert.Contains("MESSAGE: 请输入用户名和用户分组!", out)
-        Assert.Contains("用户管理.ListBox1 = 管理员, 张三丰 ; selected=张三丰", out)
+        Assert.Contains("用户管理.ListBox1 = 管理员, 张三丰, 李四 ; selected=张三丰", out)
+        Assert.Contains("李四 | 销售顾问 | " & vbLf, out.Replace(vbCr, ""))
+        Assert.Contains("增加用户.UserName =  |", out)
         Assert.Contains("张三 | 123", out)
         Assert.Contains("张三丰 | 服务顾问 | 456", out)
         out = Harness.Again("管理员", "open 用户管理", "set 用户管理.ListBox1 张三丰", "click 用户管理.Button5", "sql SELECT count(*) FROM 人事档案")
-        Assert.Contains("count(*)" & vbLf & "1", out.Replace(vbCr, ""))
+        Assert.Contains("count(*)" & vbLf & "2", out.Replace(vbCr, ""))
     End Sub
 
     <Fact>

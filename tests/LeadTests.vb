@@ -39,8 +39,8 @@ Public Class LeadTests
     <Fact>
     Public Sub CardIsFilledByPickersSavedAndLocked()
         Dim out = Leads("管理员", "go A卡录入与审查_A卡录入与审查table2 2", "click ERP界面.A卡录入与审查打开",
-            "open 地区选择", "node 地区选择.TreeView1 江苏省\扬州市\邗江区 click",
-            "open 客户来源选择", "node 客户来源选择.TreeView1 展厅\来店 click",
+            "click A卡录入.Dropbox4", "node 地区选择.TreeView1 江苏省\扬州市\邗江区 click",
+            "click A卡录入.Dropbox3", "node 客户来源选择.TreeView1 展厅\来店 click",
             "set A卡录入.combobox1 H", "click A卡录入.button2",
             "sql SELECT 联系地址, 客户来源, 意向级别, 下次回访日期, 客户资料锁定 FROM 销售意向客户进度管制 WHERE 编号 = 'XQ2'",
             "sql SELECT count(*) FROM 意向客户历史回访情况 WHERE 编号 = 'XQ2' AND 意向级别 = 'H'", "get A卡录入.button2")
@@ -69,7 +69,7 @@ Public Class LeadTests
     Public Sub ConsultantIsReassignedAndLeadDeletedWithHistory()
         Dim out = Leads("管理员", "menu A卡录入与审查_A卡录入与审查table2 2 客户名称", "pick 业务员更名",
             "set 业务员改名.combobox1 管理员", "click 业务员改名.Button1", "sql SELECT 编号, 销售顾问 FROM 销售意向客户进度管制",
-            "open A卡录入与审查", "go A卡录入与审查_A卡录入与审查table2 1", "go A卡录入与审查_A卡录入与审查table2 2", "answer Yes",
+            "go A卡录入与审查_A卡录入与审查table2 1", "go A卡录入与审查_A卡录入与审查table2 2", "answer Yes",
             "click ERP界面.A卡录入与审查删除", "sql SELECT 编号 FROM 意向客户历史回访情况", "sql SELECT count(*) FROM 销售意向客户进度管制")
         Assert.Contains("XQ1 | 王五" & vbLf & "XQ2 | 管理员" & vbLf & "编号" & vbLf & "XQ1" & vbLf & "count(*)" & vbLf & "1", String.Join(vbLf, out.Replace(vbCr, "").Split(vbLf).Where(Function(l) Not l.StartsWith(">") AndAlso Not l.StartsWith("STATUS") AndAlso Not l.StartsWith("FORM") AndAlso Not l.StartsWith("MESSAGE") AndAlso Not l.StartsWith("ANSWER") AndAlso Not l.StartsWith("MENU"))))
     End Sub

@@ -13,7 +13,7 @@ Public Class PerformanceTests
 
     <Fact>
     Public Sub CheckIsEnteredWithRequiredFieldsAndSaved()
-        Dim out = Checks("管理员", "open 绩效录入与审查", "dblclick 绩效录入与审查_绩效录入与审查table1 1 责任人",
+        Dim out = Checks("管理员", "dblclick 绩效录入与审查_绩效录入与审查table1 1 责任人",
             "click 绩效考核录入.button04", "set 绩效考核录入.datetimepicker1 2026-12-01", "set 绩效考核录入.combobox7 管理员",
             "set 绩效考核录入.textbox8 张三", "set 绩效考核录入.combobox02 未接待", "set 绩效考核录入.combobox11 管理员",
             "click 绩效考核录入.button07", "click 绩效考核录入.dropbox5", "set 详细内容.textbox1 未接待客户", "click 详细内容.Button1",
@@ -26,7 +26,7 @@ Public Class PerformanceTests
 
     <Fact>
     Public Sub ApprovedCheckIsLockedUntilReopened()
-        Dim out = Checks("管理员", "open 绩效录入与审查", "dblclick 绩效录入与审查_绩效录入与审查table1 2 责任人",
+        Dim out = Checks("管理员", "dblclick 绩效录入与审查_绩效录入与审查table1 2 责任人",
             "get 绩效考核录入.textbox8", "get 绩效考核录入.button11", "click 绩效考核录入.button11",
             "get 绩效考核录入.textbox8", "sql SELECT 审核状态, 审核时间 FROM 绩效考核 WHERE 考核序号 = 'K1' ORDER BY 检查日期")
         Assert.Contains("textbox8 = 张三 | text=张三 | enabled=False", out)

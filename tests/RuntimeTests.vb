@@ -152,7 +152,7 @@ Public Class RuntimeTests
     <Fact>
     Public Sub StockTimeAndDefectsFollowTheDates()
         Harness.Run("管理员", "sql INSERT INTO 车辆出入库 (底盘号) VALUES ('LJ001')")
-        Dim out = Harness.Again("管理员", "go 车辆出入库_车辆出入库table1 1", "click ERP界面.车辆出入库添加", "open 库存车录入",
+        Dim out = Harness.Again("管理员", "go 车辆出入库_车辆出入库table1 1", "click ERP界面.车辆出入库添加", "dblclick 车辆出入库_车辆出入库table1 2 底盘号",
             "set 库存车录入.datetimepicker3 2024-01-15", "set 库存车录入.datetimepicker4 2024-03-20",
             "get 库存车录入.textbox4")
         Assert.Contains("textbox4 = 2.05 |", out)
@@ -165,7 +165,7 @@ Public Class RuntimeTests
 
     <Fact>
     Public Sub FilterConditionsBuildTheirFormulaAndKeepOneRow()
-        Dim out = Harness.Run("管理员", "go 人事档案_人事档案Table1 1", "open 高级筛选",
+        Dim out = Harness.Run("管理员", "go 人事档案_人事档案Table1 1", "click ERP界面.人事档案高级筛选",
             "edit 高级筛选_Table1 1 查询项目 姓名", "edit 高级筛选_Table1 1 比较 Like", "edit 高级筛选_Table1 1 查询内容 管",
             "remove 高级筛选_Table1 2", "remove 高级筛选_Table1 1", "show 高级筛选_Table1")
         Dim r = Foxtable.Tables("高级筛选_Table1").Rows(0)

@@ -53,10 +53,11 @@ Public Class StaffTests
         Dim out = Staff("click ERP界面.人事档案添加", "get 人事档案录入.label16", "set 人事档案录入.textbox1 王五", "answer OK " & photo,
             "click 人事档案录入.PictureViewer1", "set 人事档案录入.ComboBox10 扬州", "set 人事档案录入.ComboBox8 销售部",
             "set 人事档案录入.ComboBox9 销售顾问", "answer OK " & photo, "click 人事档案录入.PictureViewer1",
-            "click 人事档案录入.增加工作经历", "edit 人事档案录入_Table4 1 工作经历_单位 某公司", "click 人事档案录入.button8",
+            "click 人事档案录入.CheckBox2", "get 人事档案录入.Table2", "click 人事档案录入.增加工作经历", "edit 人事档案录入_Table4 1 工作经历_单位 某公司", "click 人事档案录入.button8",
             "set 人事档案录入.textbox1 王六", "answer Yes", "click 人事档案录入.关闭",
             "sql SELECT 工号, 姓名, 员工照片 FROM 人事档案 WHERE 姓名 LIKE '王%'", "sql SELECT 工作经历_编号 FROM 工作经历")
         Assert.Contains("label16 = 6.25% |", out)
+        Assert.Contains("Table2 =  | text= | enabled=True | visible=True", out)
         Assert.Contains("MESSAGE: 【区域】未填写", out)
         Assert.Contains("MESSAGE: 【岗位】未填写", out)
         Assert.Contains("GH4 | 王五 | 扬州\销售部\销售顾问\" & IO.Path.GetFileName(photo), out)
@@ -85,19 +86,21 @@ Public Class StaffTests
         Shell("set ERP界面.合同管理TextBox1 GH2") : Shell("click ERP界面.合同管理查询")
         Assert.Equal(1, Foxtable.Tables("合同管理_合同管理Table1").Count)
         Shell("edit 合同管理_合同管理Table1 1 劳动合同_合同类型 固定期限")
-        Shell("open 合同管理") : Shell("close 合同管理")
+        Shell("click ERP界面.退出")
         Assert.False(Foxtable.DataTables("合同管理_合同管理Table1").HasChanges)
     End Sub
 
     <Fact>
     Public Sub TransferPicksThePostAndUpdatesTheStaff()
-        Dim out = Staff("dblclick 人事档案_人事档案Table1 3 调", "add 人事调动录入_Table1", "open 岗位选择",
+        Dim out = Staff("dblclick 人事档案_人事档案Table1 3 调", "button 人事调动录入_Table1 1 调动后岗位",
             "set 岗位选择.TextBox1 销售", "node 岗位选择.TreeView1 扬州\销售部\销售顾问 click",
-            "edit 人事调动录入_Table1 1 调动类别 平调", "edit 人事调动录入_Table1 1 工号 GH3", "click 人事调动录入.确定",
-            "edit 人事调动录入_Table1 1 调动日期 2026-03-01", "click 人事调动录入.确定",
-            "sql SELECT 部门, 岗位, 调 FROM 人事档案 WHERE 工号 = 'GH3'", "set ERP界面.人事调动TextBox1 平调", "click ERP界面.人事调动查询")
+            "edit 人事调动录入_Table1 1 调动类别 平调", "click 人事调动录入.确定",
+            "edit 人事调动录入_Table1 1 调动日期 2026-03-01", "click 人事调动录入.确定", "click 人事调动录入.关闭",
+            "dblclick 人事档案_人事档案Table1 2 调", "button 人事调动录入_Table1 1 调动后部门", "node 岗位选择.TreeView1 扬州\售后部\服务顾问 click",
+            "edit 人事调动录入_Table1 1 调动类别 调岗", "edit 人事调动录入_Table1 1 调动日期 2026-03-02", "click 人事调动录入.确定",
+            "sql SELECT 工号, 调动前部门, 部门, 岗位, 调 FROM 人事档案 JOIN 人事调动 USING (工号) ORDER BY 工号", "set ERP界面.人事调动TextBox1 平调", "click ERP界面.人事调动查询")
         Assert.Contains("MESSAGE: 【调动日期】未填写", out)
-        Assert.Contains("销售部 | 销售顾问 | 1", out)
+        Assert.Contains("GH2 | 销售部 | 售后部 | 服务顾问 | 1" & vbLf & "GH3 | 售后部 | 销售部 | 销售顾问 | 1", out.Replace(vbCr, ""))
         Assert.Equal(0, Foxtable.Tables("人事调动_人事调动Table1").Count)
         Shell("click ERP界面.人事调动刷新")
         Assert.Equal(1, Foxtable.Tables("人事调动_人事调动Table1").Count)

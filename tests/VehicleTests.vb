@@ -9,7 +9,7 @@ Public Class VehicleTests
 
     <Fact>
     Public Sub VehicleIsEnteredCheckedAndLockedAfterExit()
-        Dim out = Stock("click ERP界面.车辆出入库添加", "open 库存车录入", "set 库存车录入.TextBox3 LJ002",
+        Dim out = Stock("click ERP界面.车辆出入库添加", "dblclick 车辆出入库_车辆出入库table1 2 底盘号", "set 库存车录入.TextBox3 LJ002",
             "answer OK", "click 库存车录入.Button2", "set 库存车录入.combobox2 和悦A30",
             "set 库存车录入.datetimepicker3 2026-10-01", "set 库存车录入.datetimepicker4 2026-09-01",
             "set 库存车录入.datetimepicker3 2026-09-10", "set 库存车录入.datetimepicker4 2026-11-01", "click 库存车录入.Button2", "click 库存车录入.重算库存时间",
@@ -41,14 +41,14 @@ Public Class VehicleTests
 
     <Fact>
     Public Sub DefectCheckLogsItsRowsByStockAge()
-        Dim out = Stock("open 库存车录入", "click 库存车录入.重算库存时间", "set 库存车录入.checkedcombobox1 轮胎", "set 库存车录入.checkedcombobox1 漆面,轮胎", "click 库存车录入.Button2",
+        Dim out = Stock("dblclick 车辆出入库_车辆出入库table1 1 底盘号", "click 库存车录入.重算库存时间", "set 库存车录入.checkedcombobox1 轮胎", "set 库存车录入.checkedcombobox1 漆面,轮胎", "click 库存车录入.Button2",
             "sql SELECT 缺陷项目, a1, a2 FROM 车辆出入库", "sql SELECT 第几次检查, 缺陷项目简要, 缺陷项目, 项目序号 FROM 库存车检查",
-            "go 库存车录入_table1 1", "open 缺陷详细", "get 缺陷详细.textbox1")
+            "button 库存车录入_table1 1 缺陷项目", "get 缺陷详细.textbox1")
         Assert.Contains(" | 2 | 1" & vbLf, out.Replace(vbCr, ""))
         Assert.Contains("2 | 漆面 | 漆面划伤 | 1", out)
         Assert.Contains("1 | 轮胎 | 轮胎磨损 | 2", out)
         Assert.Contains("textbox1 = 漆面  【第2次检查】", out)
-        out = Harness.Again("管理员", "open 库存车录入", "enter 库存车录入.checkedcombobox1")
+        out = Harness.Again("管理员", "dblclick 车辆出入库_车辆出入库table1 1 底盘号", "enter 库存车录入.checkedcombobox1")
         Assert.Equal("漆面|轮胎", CType(Foxtable.Forms("库存车录入").Controls("checkedcombobox1"), Foxtable.WinForm.Control).ComboList)
     End Sub
 End Class

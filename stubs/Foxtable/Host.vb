@@ -85,12 +85,13 @@ Public Module Host
         Next
         For Each f In root.Elements("Form")
             Dim form As New WinForm.Form With {.Name = f.@name, .Id = f.@id, .Text = If(f.@text, f.@name), .Definition = f}
-            For Each c In f.Descendants("Control")
-                form.Controls.All.Add(MakeControl(form, c))
-            Next
+            Build(form)
             FormMap(form.Name) = form
         Next
         For Each t In root.Elements("Table")
+            For Each c In t.Elements("Col").Where(Function(x) x.@dropdown IsNot Nothing)
+                DropDowns(t.@name & "." & c.@name) = c.@dropdown
+            Next
             If t.@form IsNot Nothing Then FormTables.Add(t) : Continue For
             Dim dt As New DataTable(t.@name)
             dt.Source = t.@source
@@ -101,7 +102,7 @@ Public Module Host
             ElseIf dt.Source IsNot Nothing Then
                 dt.Replace(Db.Query(dt.Connection, "SELECT * FROM [" & dt.Source & "] WHERE 0"))
             End If
-            For Each c In t.Elements("Col")
+            For Each c In t.Elements("Col").Where(Function(x) x.@dropdown Is Nothing)
                 If Not dt.Base.Columns.Contains(c.@name) Then dt.Base.Columns.Add(c.@name, If(Db.ColumnType(c.@type), GetType(String)))
             Next
             AddDataTable(dt, True)
@@ -142,7 +143,7 @@ Public Module Host
         For Each w In HostWindows.Open.Keys.ToList()
             HostWindows.Close(w)
         Next
-        For Each d As IDictionary In New IDictionary() {TableMap, DataTableMap, FormMap, Parts, Handlers, Ribbon, Plans, Routes, Db.Files, Functions.Members, ContextMenus.List}
+        For Each d As IDictionary In New IDictionary() {TableMap, DataTableMap, FormMap, Parts, Handlers, Ribbon, Plans, Routes, DropDowns, Db.Files, Functions.Members, ContextMenus.List}
             d.Clear()
         Next
         Answers.Clear() : Errors.Clear()
@@ -166,7 +167,7 @@ Public Module Host
                 c = tc
             Case Else : c = New WinForm.Control()
         End Select
-        c.Name = x.@name : c.Id = x.@id : c.Kind = x.@kind
+        c.Name = x.@name : c.Id = x.@id : c.Kind = x.@kind : c.DropDown = x.@dropdown
         If x.@field IsNot Nothing Then c.BindingField = x.@field
         If x.@items IsNot Nothing Then c.ComboList = x.@items
         If x.@text IsNot Nothing Then c.Text = x.@text
@@ -176,10 +177,23 @@ Public Module Host
 
     Friend ReadOnly FormTables As New List(Of XElement)
 
-    ' What the host does as a form opens, before its AfterLoad: it (re)creates the form's own
-    ' tables (their filter may name a value of another table's current row as {表.列}), builds the
-    ' trees and fills the lists declared for its controls.
+    ' The drop-down form a grid column names ("表.列" to the form), opened by its "…" button.
+    Friend ReadOnly DropDowns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+    ' The form's controls as its definition declares them.
+    Private Sub Build(form As WinForm.Form)
+        If Active IsNot Nothing AndAlso Active.Form Is form Then Active = Nothing
+        form.Controls.All.Clear()
+        For Each c In form.Definition.Descendants("Control")
+            form.Controls.All.Add(MakeControl(form, c))
+        Next
+    End Sub
+
+    ' What the host does as a form opens, before its AfterLoad: it builds the form afresh from its
+    ' definition, (re)creates the form's own tables (their filter may name a value of another
+    ' table's current row as {表.列}), builds the trees and fills the lists declared for its controls.
     Friend Sub Opening(form As WinForm.Form)
+        Build(form)
         For Each t In FormTables.Where(Function(x) x.@form = form.Name)
             Dim filter = Fields(t.@filter, "''")
             Dim dt As New DataTable(t.@name) With {.Source = t.@source, .Connection = Db.Main}
@@ -193,6 +207,7 @@ Public Module Host
             End If
         Next
         For Each c In form.Controls.All
+            If TypeOf c Is WinForm.Table AndAlso TableMap.ContainsKey(CType(c, WinForm.Table).TableName) Then c.Visible = True
             Dim x = form.Definition.Descendants("Control").First(Function(d) d.@name = c.Name)
             If x.@list IsNot Nothing Then c.ComboList = String.Join("|", Db.Query(Db.Main, x.@list).Rows.Cast(Of System.Data.DataRow)().Select(Function(r) r(0) & "").Where(Function(v) v <> ""))
             If TypeOf c Is WinForm.TreeView AndAlso (x.@sql IsNot Nothing OrElse x.Elements("Node").Any()) Then

@@ -92,6 +92,7 @@ Public Module Shell
                 If c.Kind = "PictureViewer" Then Host.AttachFile(c)
                 If c.Kind = "CheckBox" Then c.Checked = Not c.Checked
                 If c.Kind = "DropBox" Then c.Raise("ModalButtonClick")
+                If c.DropDown IsNot Nothing Then GlobalProperties.Forms(c.DropDown).Open()
             Case "enter" : Ctl(rest).Focus()
             Case "node" : NodeAction(rest)
             Case "tick"
@@ -125,6 +126,7 @@ Public Module Shell
                 If a(0).Contains(".") Then Ctl(a(0)).Raise("DoubleClick") : Exit Sub
                 Dim t = Go(a(0), a(1), a(2))
                 Host.RaiseTable(t.DataTable, If(w(0).ToLower() = "button", "CellButtonClick", "DoubleClick"), New RowColEventArgs(t, t.Current, t.Cols(a(2))))
+                If w(0).ToLower() = "button" AndAlso Host.DropDowns.ContainsKey(t.Name & "." & a(2)) Then GlobalProperties.Forms(Host.DropDowns(t.Name & "." & a(2))).Open()
             Case "menu"
                 Dim a = Words(rest, 3)
                 Dim head = a(1).ToLower() = "head"

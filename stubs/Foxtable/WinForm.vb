@@ -18,13 +18,24 @@ Namespace WinForm
             Host.Opening(Me)
             Host.RaiseForm(Me, Id, "AfterLoad", New FormEventArgs(Me))
             Host.Say("FORM: " & Name & " opened" & If(Text = Name, "", " (" & Text & ")"))
+            For Each page In Pages()
+                page.Open()
+            Next
         End Sub
+
+        ' The forms shown as pages of this one (page="<this form>"): they open and close with it.
+        Private Function Pages() As List(Of Form)
+            Return Host.FormMap.Values.Where(Function(f) f.Definition.@page = Name).ToList()
+        End Function
 
         Public Sub Close()
             If Not Opened Then Exit Sub
             Dim e As New FormEventArgs(Me)
             Host.RaiseForm(Me, Id, "BeforeClose", e)
             If e.Cancel Then Exit Sub
+            For Each page In Pages()
+                page.Close()
+            Next
             Opened = False
             TimerEnabled = False
             Host.RaiseForm(Me, Id, "AfterClose", New FormEventArgs(Me))
@@ -74,6 +85,7 @@ Namespace WinForm
         Public Property BorderStyle As Object
         Public Property AllowEditValue As Boolean = True
         Public Property Panel2Collapsed As Boolean
+        Friend DropDown As String
         Public ReadOnly Property Focused As Boolean
             Get
                 Return Host.Active Is Me
