@@ -1,6 +1,6 @@
-' Stand-in for the host platform: the TreeView control and its nodes. Checking, selecting and
-' double-clicking a node raise the parts' AfterCheckNode_, AfterSelectNode_ and
-' NodeMouseDoubleClick_ handlers.
+' Stand-in for the host platform: the TreeView control and its nodes. Checking, selecting,
+' expanding and double-clicking a node raise the parts' AfterCheckNode_, AfterSelectNode_,
+' AfterExpandNode_ and NodeMouseDoubleClick_ handlers.
 Namespace WinForm
 
     Public Class TreeNode
