@@ -120,7 +120,7 @@ Public Class DataTable
     ' The rows the filter takes, in the table's own order unless a sort is given.
     Public Function [Select](filter As String, Optional sort As String = "") As List(Of DataRow)
         Dim rows As IEnumerable(Of System.Data.DataRow) = Base.Select(filter, sort)
-        If sort = "" Then rows = rows.OrderBy(Function(r) Base.Rows.IndexOf(r))
+        If sort = "" Then rows = Base.Rows.Cast(Of System.Data.DataRow)().Where(AddressOf New HashSet(Of System.Data.DataRow)(rows).Contains)
         Return rows.Select(Function(r) Wrap(r)).ToList()
     End Function
 

@@ -102,7 +102,7 @@ Public Module Host
             ElseIf dt.Source IsNot Nothing Then
                 dt.Replace(Db.Query(dt.Connection, "SELECT * FROM [" & dt.Source & "] WHERE 0"))
             End If
-            For Each c In t.Elements("Col").Where(Function(x) x.@dropdown Is Nothing)
+            For Each c In t.Elements("Col")
                 If Not dt.Base.Columns.Contains(c.@name) Then dt.Base.Columns.Add(c.@name, If(Db.ColumnType(c.@type), GetType(String)))
             Next
             AddDataTable(dt, True)

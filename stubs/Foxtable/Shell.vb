@@ -126,7 +126,8 @@ Public Module Shell
                 If a(0).Contains(".") Then Ctl(a(0)).Raise("DoubleClick") : Exit Sub
                 Dim t = Go(a(0), a(1), a(2))
                 Host.RaiseTable(t.DataTable, If(w(0).ToLower() = "button", "CellButtonClick", "DoubleClick"), New RowColEventArgs(t, t.Current, t.Cols(a(2))))
-                If w(0).ToLower() = "button" AndAlso Host.DropDowns.ContainsKey(t.Name & "." & a(2)) Then GlobalProperties.Forms(Host.DropDowns(t.Name & "." & a(2))).Open()
+                Dim dropDown As String = Nothing
+                If w(0).ToLower() = "button" AndAlso Host.DropDowns.TryGetValue(t.Name & "." & a(2), dropDown) Then GlobalProperties.Forms(dropDown).Open()
             Case "menu"
                 Dim a = Words(rest, 3)
                 Dim head = a(1).ToLower() = "head"
