@@ -35,10 +35,14 @@ Public Class AdminTests
     <Fact>
     Public Sub GroupEditorAddsTheFirstFreeRight()
         Harness.Run("管理员", "sql UPDATE 授权 SET 分组 = '销售', 权限 = 流程 WHERE 导航分组 = '销售管理'")
-        Dim out = Harness.Again("管理员", "open 权限管理", "node 权限管理.TreeView2 销售\A卡录入 click", "answer OK 权限甲",
-            "click 权限管理.添加权限", "get 权限管理.TreeView2", "click ERP界面.授权保存", "sql SELECT 分组, 权限 FROM 授权 WHERE 权限 LIKE '权限%'")
+        Dim out = Harness.Again("管理员", "click ERP界面.授权保存", "open 权限管理", "node 权限管理.TreeView2 销售\A卡录入 click", "answer OK 权限甲",
+            "click 权限管理.添加权限", "get 权限管理.TreeView2", "click ERP界面.授权保存", "answer Cancel", "click 权限管理.添加分组",
+            "node 权限管理.TreeView1 销售\数据合并 click", "click 权限管理.删除", "click ERP界面.授权保存", "sql SELECT 分组, 权限 FROM 授权 WHERE 分组 <> ''")
         Assert.Contains("销售\权限甲", out)
         Assert.Contains("销售 | 权限1", out)
+        Assert.Contains("分组1 | " & vbLf, out.Replace(vbCr, ""))
+        Assert.DoesNotContain("销售 | 数据合并", out)
+        Assert.DoesNotContain("DISABLED", out)
     End Sub
 
     <Fact>
@@ -63,15 +67,15 @@ Public Class AdminTests
         Harness.Run("管理员", "sql INSERT INTO 人事档案 (工号, 姓名, 部门) VALUES ('GH2', '张三', '销售部'), ('GH3', '张四', '综合部')")
         Dim out = Harness.Again("管理员", "click ERP界面.人事档案高级筛选",
             "edit 高级筛选_Table1 1 查询项目 姓名", "edit 高级筛选_Table1 1 比较 Like", "edit 高级筛选_Table1 1 查询内容 张",
-            "edit 高级筛选_Table1 2 查询项目 部门", "edit 高级筛选_Table1 2 查询内容 销售部", "click 高级筛选.筛选",
+            "edit 高级筛选_Table1 2 逻辑 Or", "edit 高级筛选_Table1 2 查询项目 部门", "edit 高级筛选_Table1 2 查询内容 销售部",
+            "edit 高级筛选_Table1 3 查询项目 姓名", "edit 高级筛选_Table1 3 查询内容 张四", "click 高级筛选.筛选",
             "answer OK 张姓销售", "click 高级筛选.保存设置", "click 高级筛选.清空")
-        Assert.Equal("[姓名] Like '%张%'And[部门] = '销售部'", Foxtable.Tables("人事档案_人事档案Table1").Filter)
+        Assert.Equal("[姓名] Like '%张%'Or[部门] = '销售部'And[姓名] = '张四'", Foxtable.Tables("人事档案_人事档案Table1").Filter)
         Assert.Equal("GH2", Foxtable.Tables("人事档案_人事档案Table1").Rows(0)("工号"))
         Assert.Equal(1, Foxtable.Tables("高级筛选_Table1").Count)
         out = Harness.Again("管理员", "click ERP界面.人事档案高级筛选", "node 高级筛选.TreeView1 张姓销售 double",
             "click 高级筛选.取消筛选", "show 高级筛选_Table1")
-        Assert.Contains("| 姓名 |", out)
-        Assert.Contains("And | 部门 | = | 销售部", out)
+        Assert.Contains("1:  | 姓名 | Like | 张" & vbLf & "2: Or | 部门 | = | 销售部" & vbLf & "3: And | 姓名 | = | 张四", out.Replace(vbCr, ""))
         Assert.Equal("", Foxtable.Tables("人事档案_人事档案Table1").Filter)
     End Sub
 

@@ -309,6 +309,7 @@ restart:
             Dim thisNode As Foxtable.WinForm.TreeNode
             thisNode = Tv.Nodes.Add(thisName) '向Tv控件中添加一个节点
             row.Item("分组") = thisName '将树分组的信息存放到DataTable中
+            GlobalProperties.Forms("ERP界面").Controls("授权保存").Enabled = True
             Tv.SelectedNode = thisNode
             ' Edit mode starts on the new node so its name can be changed at once.
             Tv.BeginEdit()

@@ -215,6 +215,7 @@ Partial Public Module UserCode
                 Dim dr As DataRow = DataTables("授权_授权table1").AddNew(1)
                 dr("分组") = nodeup.Name
                 dr("权限") = s
+                GlobalProperties.Forms("ERP界面").Controls("授权保存").Enabled = True
                 tree.SelectedNode = newnode
                 ' Starts an in-place rename of the new node.
                 tree.BeginEdit()

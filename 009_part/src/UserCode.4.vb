@@ -219,6 +219,7 @@ Partial Public Module UserCode
                 Next
                 '删除本身节点
                 selectedNode.delete()
+                GlobalProperties.Forms("ERP界面").Controls("授权保存").Enabled = True
             End If
         ElseIf selectedNode.Level = 1 Then
             ' Deleting a leaf removes the single row keyed by its parent group name and its own
@@ -231,6 +232,7 @@ Partial Public Module UserCode
             dr = 授权_授权table1.Find("分组 = '" & fzstr & "' And 权限 = '" & selectedNode.Name & "'") '删除
             dr.delete  '删除子数据行
             selectedNode.delete()
+            GlobalProperties.Forms("ERP界面").Controls("授权保存").Enabled = True
         End If
 
     End Sub

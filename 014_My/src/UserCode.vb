@@ -77,15 +77,15 @@ Public Module UserCode
     Public Sub DataRowAdded(ByVal e As DataRowEventArgs)
         Dim strTableName As String = ProjectConfig.GetConfigValue("bm", "")
 
-        ' Defaults go to the row before the new one. With exactly two rows that is the first row,
-        ' which gets no joining word.
+        ' Defaults go to the row before the new one, in the cells still empty (a loaded preset
+        ' fills its rows first). With exactly two rows that is the first row, which gets no joining word.
         If e.DataTable.DataRows.Count > 2 Then
-            e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("比较") = "="
-            e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("逻辑") = "And"
+            If e.DataTable.DataRows(e.DataTable.DataRows.Count - 2).IsNull("比较") Then e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("比较") = "="
+            If e.DataTable.DataRows(e.DataTable.DataRows.Count - 2).IsNull("逻辑") Then e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("逻辑") = "And"
             e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("工号") = Functions.Execute("登录用户人事信息")("工号")
             e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("表名") = strTableName
         ElseIf e.DataTable.DataRows.Count = 2 Then
-            e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("比较") = "="
+            If e.DataTable.DataRows(e.DataTable.DataRows.Count - 2).IsNull("比较") Then e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("比较") = "="
             e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("工号") = Functions.Execute("登录用户人事信息")("工号")
             e.DataTable.DataRows(e.DataTable.DataRows.Count - 2)("表名") = strTableName
         End If
