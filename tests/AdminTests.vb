@@ -22,14 +22,16 @@ Public Class AdminTests
 
     <Fact>
     Public Sub TickingRightsGrantsAndRevokesThem()
-        Harness.Run("管理员", "sql INSERT INTO 人事档案 (工号, 姓名, 部门) VALUES ('GH2', '张三', '销售部')")
-        Dim out = Harness.Again("管理员", "node ERP界面.授权TreeView1 销售部\张三 click",
+        Harness.Run("管理员", "open 用户管理", "click 用户管理.Button3", "set 增加用户.UserName 张三", "set 增加用户.UserGroup 销售顾问", "click 增加用户.Button1")
+        Dim out = Harness.Again("管理员", "node ERP界面.授权TreeView1 销售顾问\张三 click",
             "node ERP界面.授权TreeView2 销售管理\A卡管理 check", "node ERP界面.授权TreeView2 销售管理\A卡管理\A卡审核 uncheck",
-            "click ERP界面.授权保存", "node ERP界面.授权TreeView2 销售管理\A卡管理\数据合并 uncheck", "click ERP界面.授权保存",
-            "sql SELECT 流程 FROM 授权 WHERE 用户 LIKE '%张三%'",
-            "node ERP界面.授权TreeView1 综合部\管理员 click", "get ERP界面.授权TreeView2")
+            "click ERP界面.授权保存", "node ERP界面.授权TreeView2 销售管理\A卡管理\数据合并 uncheck",
+            "node ERP界面.授权TreeView1 销售顾问\张三 click", "click ERP界面.授权保存", "sql SELECT 流程 FROM 授权 WHERE 用户 LIKE '%张三%'",
+            "node ERP界面.授权TreeView1 系统管理员\管理员 click", "get ERP界面.授权TreeView2")
         Assert.Contains("流程" & vbLf & "A卡录入" & vbLf & "业务员更名" & vbLf & "> node", out.Replace(vbCr, ""))
         Assert.Contains("综合管理\人事档案\人事档案录入[x]", out)
+        Assert.DoesNotContain("NO NODE", out)
+        Assert.Contains("ERP界面TabControl1 = 综合管理(hidden), 销售管理, ERP项目管理(hidden)", Harness.Again("张三", "get ERP界面.ERP界面TabControl1"))
     End Sub
 
     <Fact>

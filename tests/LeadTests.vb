@@ -4,9 +4,8 @@ Imports Xunit
 Public Class LeadTests
     Private Shared Function Leads(user As String, ParamArray actions As String()) As String
         Harness.Run("管理员",
-            "sql INSERT INTO 销售意向客户进度管制 (编号, 客户名称, 联系号码, 客户来源, 欲购车型, 意向级别, 建档日期, 最后联系日期, 最后一次回访情况, 下次回访日期, 销售顾问, 业务员申请, 客户资料锁定) VALUES ('XQ1', '张三', '111', '展厅', '瑞风', 'A', date('now','localtime'), date('now','localtime'), '初访', '2026-01-05', '王五', '申请战胜', 1), ('XQ2', '李四', '222', '网络', '和悦', 'B', '2026-01-01', '2026-01-01', '电话', '2026-01-16', '赵六', NULL, 0)",
+            "sql INSERT INTO 销售意向客户进度管制 (编号, 客户名称, 联系号码, 客户来源, 欲购车型, 意向级别, 建档日期, 最后联系日期, 最后一次回访情况, 下次回访日期, 销售顾问, 业务员申请, 客户资料锁定) VALUES ('XQ1', '张三', '111', '展厅', '瑞风', 'A', date('now','localtime'), date('now','localtime'), '初访', '2026-01-05', '王五', '申请战胜', 1), ('XQ2', '李四', '222', '报纸 | 扬州晚报', '和悦', 'B', '2026-01-01', '2026-01-01', '电话', '2026-01-16', '赵六', NULL, 0)",
             "sql INSERT INTO 意向客户历史回访情况 (编号, 意向级别, 最后联系日期, 最后一次回访情况) VALUES ('XQ1', 'H', '2026-12-01', '首次'), ('XQ2', 'B', '2026-01-01', '电话')",
-            "sql INSERT INTO 编码 (省市, 县市, 区域) VALUES ('江苏省', '扬州市', '广陵区'), ('江苏省', '扬州市', '邗江区')",
             "sql INSERT INTO 人事档案 (工号, 姓名) VALUES ('GH2', '顾问')",
             "sql UPDATE 授权 SET 用户 = '管理员,顾问' WHERE 流程 = 'A卡录入'")
         Return Harness.Again(user, actions)
@@ -66,11 +65,30 @@ Public Class LeadTests
     End Sub
 
     <Fact>
-    Public Sub ConsultantIsReassignedAndLeadDeletedWithHistory()
-        Dim out = Leads("管理员", "menu A卡录入与审查_A卡录入与审查table2 2 客户名称", "pick 业务员更名",
-            "set 业务员改名.combobox1 管理员", "click 业务员改名.Button1", "sql SELECT 编号, 销售顾问 FROM 销售意向客户进度管制",
-            "go A卡录入与审查_A卡录入与审查table2 1", "go A卡录入与审查_A卡录入与审查table2 2", "answer Yes",
-            "click ERP界面.A卡录入与审查删除", "sql SELECT 编号 FROM 意向客户历史回访情况", "sql SELECT count(*) FROM 销售意向客户进度管制")
-        Assert.Contains("XQ1 | 王五" & vbLf & "XQ2 | 管理员" & vbLf & "编号" & vbLf & "XQ1" & vbLf & "count(*)" & vbLf & "1", String.Join(vbLf, out.Replace(vbCr, "").Split(vbLf).Where(Function(l) Not l.StartsWith(">") AndAlso Not l.StartsWith("STATUS") AndAlso Not l.StartsWith("FORM") AndAlso Not l.StartsWith("MESSAGE") AndAlso Not l.StartsWith("ANSWER") AndAlso Not l.StartsWith("MENU"))))
+    Public Sub RangeIsReassignedAndOnlyAnApprovedLeadDeletedWithItsHistory()
+        Dim out = Leads("管理员", "show A卡录入与审查_A卡录入与审查Table1",
+            "go A卡录入与审查_A卡录入与审查table2 1-2", "menu A卡录入与审查_A卡录入与审查table2 2 客户名称", "pick 业务员更名",
+            "set 业务员改名.combobox1 管理员", "click 业务员改名.Button1",
+            "go A卡录入与审查_A卡录入与审查table2 1", "menu A卡录入与审查_A卡录入与审查table2 2 客户名称", "pick 申请删除",
+            "menu A卡录入与审查_A卡录入与审查table2 2 客户名称", "pick 批准申请",
+            "go A卡录入与审查_A卡录入与审查table2 1", "click ERP界面.A卡录入与审查Button17",
+            "click ERP界面.A卡录入与审查B级", "answer Yes", "click ERP界面.A卡录入与审查Button17",
+            "sql SELECT 编号, 销售顾问 FROM 销售意向客户进度管制", "sql SELECT 编号 FROM 意向客户历史回访情况")
+        Assert.Contains("TABLE: A卡录入与审查_A卡录入与审查Table1 (1 rows, filter 编号 = 'XQ1')", out)
+        Assert.Contains("DISABLED: ERP界面.A卡录入与审查Button17", out)
+        Assert.Contains("编号 | 销售顾问" & vbLf & "XQ1 | 管理员" & vbLf & "> sql SELECT 编号 FROM 意向客户历史回访情况" & vbLf & "编号" & vbLf & "XQ1" & vbLf, out.Replace(vbCr, ""))
+    End Sub
+
+    <Fact>
+    Public Sub NewLeadIsNumberedAndTreeReachesSubsources()
+        Dim out = Leads("顾问", "add A卡录入与审查_A卡录入与审查table2", "dblclick A卡录入与审查_A卡录入与审查table2 3 客户名称",
+            "click A卡录入.Dropbox3", "node 客户来源选择.TreeView1 展厅\来店 click", "set A卡录入.textbox3 钱七", "set A卡录入.textbox2 444",
+            "set A卡录入.combobox2 瑞风", "set A卡录入.combobox1 A", "set A卡录入.datetimepicker2 2026-12-15", "set A卡录入.dropbox1 来电",
+            "click A卡录入.button2", "close A卡录入", "show A卡录入与审查_A卡录入与审查Table1")
+        Assert.Contains("1: XQ3 | A | 2026-12-15 | 来电 |", out)
+        out = Harness.Again("管理员", "node ERP界面.A卡录入与审查TreeView1 客户来源\报纸\扬州晚报 double")
+        Assert.Equal("XQ2", Shown())
+        Foxtable.Shell.Act("node ERP界面.A卡录入与审查TreeView1 欲购车型\瑞风\瑞风 double")
+        Assert.Equal("XQ1,XQ3", Shown())
     End Sub
 End Class

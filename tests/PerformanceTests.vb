@@ -6,7 +6,8 @@ Public Class PerformanceTests
         Harness.Run("管理员",
             "sql INSERT INTO 人事档案 (工号, 姓名, 部门, 岗位) VALUES ('GH2', '张三', '销售部', '销售顾问')",
             "sql INSERT INTO 考核项目 (序号, 考核分类, 大类, 部门, 岗位, 考核项, 考核内容, 分值, 连带责任, 详细规定) VALUES ('K1', '纪律', '考勤', '销售部', '全部门', '迟到', '迟到', -3, -2, '迟到扣分'), ('K2', '服务', '接待', '售后部', '销售顾问', '接待', '未接待', -5, 0, '未及时接待')",
-            "sql INSERT INTO 绩效考核 (检查日期, 检查人员, 责任人, 部门, 岗位, 考核序号, 考核内容, 检查结果, 应审核者, 审核状态, 审核时间, 录入时间) VALUES (date('now','localtime'), '管理员', '张三', '销售部', '销售顾问', 'K1', '迟到', '迟到5分钟', '管理员', 0, NULL, date('now','localtime')), ('2020-05-01', '管理员', '张三', '销售部', '销售顾问', 'K1', '迟到', '迟到', '管理员', 1, '2020-05-02', '2020-05-01')",
+            "sql INSERT INTO 绩效考核 (检查日期, 检查人员, 责任人, 部门, 岗位, 考核序号, 考核内容, 检查结果, 应审核者, 录入时间) VALUES (date('now','localtime'), '管理员', '张三', '销售部', '销售顾问', 'K1', '迟到', '迟到5分钟', '管理员', date('now','localtime'))",
+            "sql INSERT INTO 绩效考核 (检查日期, 检查人员, 责任人, 部门, 岗位, 考核序号, 考核内容, 检查结果, 应审核者, 审核状态, 审核时间, 录入时间) VALUES ('2020-05-01', '管理员', '张三', '销售部', '销售顾问', 'K1', '迟到', '迟到', '管理员', 1, '2020-05-02', '2020-05-01')",
             "sql INSERT INTO 人事档案 (工号, 姓名) VALUES ('GH3', '访客')")
         Return Harness.Again(user, actions)
     End Function
@@ -17,11 +18,12 @@ Public Class PerformanceTests
             "click 绩效考核录入.button04", "set 绩效考核录入.datetimepicker1 2026-12-01", "set 绩效考核录入.combobox7 管理员",
             "set 绩效考核录入.textbox8 张三", "set 绩效考核录入.combobox02 未接待", "set 绩效考核录入.combobox11 管理员",
             "click 绩效考核录入.button07", "click 绩效考核录入.dropbox5", "set 详细内容.textbox1 未接待客户", "click 详细内容.Button1",
-            "click 绩效考核录入.button07", "sql SELECT 部门, 考核序号, 奖罚, 检查结果 FROM 绩效考核 WHERE 考核序号 = 'K2'")
+            "click 绩效考核录入.button07", "sql SELECT 部门, 考核序号, 奖罚, 检查结果 FROM 绩效考核 WHERE 考核序号 = 'K2'", "click ERP界面.绩效录入与审查往日未审核")
         Assert.Contains("MESSAGE: 【检查结果】未填写,无法保存!", out)
         Assert.Contains("FORM: 详细内容 opened (检查结果)", out)
         Assert.Contains("销售部 | K2 | -5 | 未接待客户", out)
         Assert.Equal("1", CType(Foxtable.Forms("ERP界面").Controls("绩效录入与审查Label40"), Foxtable.WinForm.Control).Text)
+        Assert.Equal("K2", Foxtable.Tables("绩效录入与审查_绩效录入与审查table1").Rows.Single()("考核序号"))
     End Sub
 
     <Fact>
@@ -34,11 +36,13 @@ Public Class PerformanceTests
         Assert.Contains("textbox8 = 张三 | text=张三 | enabled=True", out)
         Assert.Contains("审核时间" & vbLf & "False | " & vbLf, out.Replace(vbCr, ""))
         out = Harness.Again("访客", "dblclick 绩效录入与审查_绩效录入与审查table1 1 责任人", "get 绩效考核录入.button04", "click 绩效考核录入.dropbox5",
-            "set 绩效考核录入.textbox8 李四", "set 绩效考核录入.dropbox5 改写")
+            "set 绩效考核录入.textbox8 李四", "set 绩效考核录入.dropbox5 改写", "answer OK " & IO.Path.GetTempFileName(), "click 绩效考核录入.PictureViewer1")
         Assert.Contains("button04 = 添加 | text=添加 | enabled=False", out)
         Assert.Contains("READONLY: 绩效考核录入.textbox8", out)
         Assert.Contains("READONLY: 绩效考核录入.dropbox5", out)
         Assert.Contains("FORM: 详细内容readonly opened (检查结果)", out)
+        Assert.Contains("NO ADD: 绩效考核录入.PictureViewer1", out)
+        Assert.DoesNotContain("ATTACHED", out)
     End Sub
 
     <Fact>
@@ -76,8 +80,8 @@ Public Class PerformanceTests
         Assert.Equal("K2", t.Rows(0)("序号"))
         out = Harness.Again("管理员", "click ERP界面.考核项目定义添加", "edit 考核项目定义_考核项目定义table1 3 序号 K3",
             "edit 考核项目定义_考核项目定义table1 3 考核内容 早退", "click ERP界面.考核项目定义保存",
-            "go 考核项目定义_考核项目定义table1 1", "answer Yes", "click ERP界面.考核项目定义删除",
+            "go 考核项目定义_考核项目定义table1 2", "answer Yes", "click ERP界面.考核项目定义删除", "answer Yes", "click ERP界面.考核项目定义删除",
             "sql SELECT 序号 FROM 考核项目")
-        Assert.Contains("序号" & vbLf & "K2" & vbLf & "K3" & vbLf, out.Replace(vbCr, ""))
+        Assert.EndsWith("序号" & vbLf & "K1" & vbLf, out.Replace(vbCr, ""))
     End Sub
 End Class

@@ -99,13 +99,13 @@ Public Class RuntimeTests
     Public Sub AttendanceCodesKeepTheTallies()
         Dim out = Harness.Run("管理员", "add 考勤管理_考勤管理Table1", "edit 考勤管理_考勤管理Table1 1 一 早",
             "edit 考勤管理_考勤管理Table1 1 二 事", "edit 考勤管理_考勤管理Table1 1 三 事", "edit 考勤管理_考勤管理Table1 1 三 早",
-            "edit 考勤管理_考勤管理Table1 1 四 X", "edit 考勤管理_考勤管理Table1 1 事假1 5")
+            "edit 考勤管理_考勤管理Table1 1 四 X", "edit 考勤管理_考勤管理Table1 1 人员 赵六")
         Dim r = Foxtable.Tables("考勤管理_考勤管理Table1").Current
         Assert.Equal(Date.Today.Year, CInt(r("年份")))
         Assert.Equal(Date.Today.Month, CInt(r("月份")))
         Assert.Equal({2, 1}, {CInt(r("早退")), CInt(r("事假1"))})
         Assert.Contains("NOT IN LIST: X", out)
-        Assert.Contains("NOT IN LIST: 5", out)
+        Assert.Equal("赵六", r("人员"))
         Assert.True(r.IsNull("四"))
         Harness.Again("管理员", "add 考勤管理_考勤管理Table1", "edit 考勤管理_考勤管理Table1 1 一 早", "edit 考勤管理_考勤管理Table1 1 一 旷")
         Assert.True(Foxtable.Tables("考勤管理_考勤管理Table1").Current.IsNull("早退"))

@@ -1,6 +1,7 @@
 ' Stand-in for the host platform: DataTable, DataRow and DataCol over System.Data. Values read
 ' from an empty cell come back as the column type's default ("" / 0 / #12:00:00 AM# / False),
-' as the parts compare them directly; setting a value raises DataColChanging and DataColChanged.
+' as the parts compare them directly; a Yes/No cell holds False, never Null; setting a value
+' raises DataColChanging and DataColChanged.
 Imports System.Data
 
 Public Enum DataRowState
@@ -21,6 +22,8 @@ Public Class DataTable
     Public Property LoadFilter As String = ""
     Public Property AllowEdit As Boolean = True
     Private ReadOnly styles As New Dictionary(Of String, CellStyle)(StringComparer.OrdinalIgnoreCase)
+    ' Columns a new row numbers as the prefix and its key (Project.xml: <Col prefix=>).
+    Friend ReadOnly Prefixes As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
     Public ReadOnly Property SysStyles(name As String) As CellStyle
         Get
@@ -88,6 +91,12 @@ Public Class DataTable
     Public Function AddNew(Optional count As Integer = 1) As DataRow
         Dim r = Base.NewRow()
         r("_Identify") = NextId()
+        For Each c In Base.Columns.Cast(Of DataColumn)().Where(Function(x) x.DataType Is GetType(Boolean))
+            r(c) = False
+        Next
+        For Each p In Prefixes
+            r(p.Key) = p.Value & r("_Identify")
+        Next
         Dim w = New DataRow(Me, r)
         Dim e As New DataRowEventArgs(Me, w)
         Host.RaiseTable(Me, "DataRowAdding", e)
@@ -352,7 +361,7 @@ Public Class DataRow
     End Function
 
     Friend Shared Function Store(value As Object, t As Type) As Object
-        If value Is Nothing OrElse IsDBNull(value) Then Return DBNull.Value
+        If value Is Nothing OrElse IsDBNull(value) Then Return If(t Is GetType(Boolean), CObj(False), DBNull.Value)
         If TypeOf value Is String AndAlso (CStr(value) = "" OrElse t IsNot GetType(String) AndAlso CStr(value).Trim() = "") Then Return DBNull.Value
         If t Is GetType(Date) AndAlso TypeOf value Is Date AndAlso CDate(value) = Date.MinValue Then Return DBNull.Value
         If t Is GetType(Boolean) AndAlso TypeOf value Is String Then Return CBool(value)

@@ -90,6 +90,7 @@ Public Class Table
         Me.Name = name : DataTable = table
         Shown = DataTable.Select("", "")
         _position = If(Shown.Count > 0, 0, -1)
+        _row = Current?.DataRow
     End Sub
 
     Public Property Filter As String
@@ -117,12 +118,14 @@ Public Class Table
         _filter = ""
     End Sub
 
-    ' Rebuilds the shown rows from the filter and sort; keeps the current row where it can.
+    ' Rebuilds the shown rows from the filter and sort; keeps the current row where it can. When
+    ' the current row was deleted, the row that takes its place (or the new last row) is current.
     Friend Sub Refresh()
         Dim cur = Current
         Shown = DataTable.Select(_filter, _sort)
         Dim i = If(cur Is Nothing, -1, Shown.IndexOf(cur.DataRow))
-        If i < 0 Then i = If(Shown.Count > 0, 0, -1)
+        Dim gone = cur IsNot Nothing AndAlso (cur.RowState = DataRowState.Deleted OrElse cur.RowState = DataRowState.Detached)
+        If i < 0 Then i = If(gone, Math.Min(_position, Shown.Count - 1), If(Shown.Count > 0, 0, -1))
         MoveTo(i, True)
     End Sub
 
@@ -156,15 +159,20 @@ Public Class Table
         End Set
     End Property
 
+    ' The row the events were last raised for: another row at the same index raises them again.
+    Private _row As DataRow
+
     Private Sub MoveTo(i As Integer, quiet As Boolean)
         If i >= Shown.Count Then i = Shown.Count - 1
         If i < -1 Then i = -1
         Dim old = _position
-        If old = i AndAlso quiet Then Exit Sub
+        Dim row = If(i >= 0, Shown(i), Nothing)
+        If old = i AndAlso quiet AndAlso row Is _row Then Exit Sub
         Dim e As New CellRangeChangeEventArgs(Me, old, i)
         If Not quiet Then Host.RaiseTable(DataTable, "BeforeSelChange", e)
         If e.Cancel Then Exit Sub
         _position = i
+        _row = row
         RowSel = i
         Host.RaiseTable(DataTable, "PositionChanged", New TableEventArgs(Me))
         Host.RaiseTable(DataTable, "CurrentChanged", New TableEventArgs(Me))

@@ -104,6 +104,7 @@ Public Module Host
             End If
             For Each c In t.Elements("Col")
                 If Not dt.Base.Columns.Contains(c.@name) Then dt.Base.Columns.Add(c.@name, If(Db.ColumnType(c.@type), GetType(String)))
+                If c.@prefix IsNot Nothing Then dt.Prefixes(c.@name) = c.@prefix
             Next
             AddDataTable(dt, True)
         Next
@@ -131,6 +132,11 @@ Public Module Host
         HostWindows.Definitions = root.Elements("HostWindow").ToList()
         Dim main = root.@main
         If main IsNot Nothing Then Forms(main).Open()
+        ' Each grid with a current row tells its part once it is shown.
+        For Each t In TableMap.Values.Where(Function(x) x.Current IsNot Nothing).ToList()
+            RaiseTable(t.DataTable, "PositionChanged", New TableEventArgs(t))
+            RaiseTable(t.DataTable, "CurrentChanged", New TableEventArgs(t))
+        Next
     End Sub
 
     ' Forgets a project started before, so a new start begins clean.
@@ -171,6 +177,7 @@ Public Module Host
         If x.@field IsNot Nothing Then c.BindingField = x.@field
         If x.@items IsNot Nothing Then c.ComboList = x.@items
         If x.@text IsNot Nothing Then c.Text = x.@text
+        If x.@enabled = "false" Then c.Enabled = False
         c.Form = form
         Return c
     End Function
@@ -232,9 +239,13 @@ Public Module Host
         For Each n In x.Elements("Node")
             Dim node = nodes.Add(n.@text)
             AddNodes(node.Nodes, n)
+            ' Each column of the node's query is one level further down.
             If n.@sql IsNot Nothing Then
                 For Each r As System.Data.DataRow In Db.Query(Db.Main, n.@sql).Rows
-                    If r(0) & "" <> "" Then node.Nodes.Add(r(0) & "")
+                    Dim level = node.Nodes
+                    For Each v In r.ItemArray.Select(Function(o) o & "").TakeWhile(Function(o) o <> "")
+                        level = If(level(v), level.Add(v)).Nodes
+                    Next
                 Next
             End If
         Next

@@ -85,6 +85,7 @@ Public Module Shell
             Case "click"
                 Dim c = Ctl(rest)
                 If Not c.Enabled Then Host.Say("DISABLED: " & rest) : Exit Sub
+                If TypeOf c Is WinForm.PictureViewer AndAlso Not CType(c, WinForm.PictureViewer).AddCommand.Visible Then Host.Say("NO ADD: " & rest) : Exit Sub
                 c.Focus()
                 c.Raise("MouseEnter")
                 c.Raise("MouseDown", New ControlMouseEventArgs(c.Form, c, System.Windows.Forms.MouseButtons.Left, 0, 0))
@@ -106,7 +107,7 @@ Public Module Shell
                 Host.RaiseTable(t.DataTable, "PrepareEdit", e)
                 If e.Cancel OrElse Not t.AllowEdit OrElse Not t.Cols(a(2)).AllowEdit Then Host.Say("READONLY: " & a(2)) : Exit Sub
                 Dim list = t.Cols(a(2)).ComboList
-                If Not t.Cols(a(2)).AllowDirectType AndAlso a(3) <> "" AndAlso Not list.Split("|"c).Contains(a(3)) Then Host.Say("NOT IN LIST: " & a(3)) : Exit Sub
+                If Not t.Cols(a(2)).AllowDirectType AndAlso list <> "" AndAlso a(3) <> "" AndAlso Not list.Split("|"c).Contains(a(3)) Then Host.Say("NOT IN LIST: " & a(3)) : Exit Sub
                 Dim row = t.Current
                 Host.RaiseTable(t.DataTable, "ChangeEdit", New ChangeEditEventArgs(t, row, t.Cols(a(2)), a(3)))
                 t.Position = row.Index
@@ -131,7 +132,15 @@ Public Module Shell
             Case "menu"
                 Dim a = Words(rest, 3)
                 Dim head = a(1).ToLower() = "head"
-                Dim t = If(head, Go(a(0), "1", a(2)), Go(a(0), a(1), a(2)))
+                ' A right-click on a selected row keeps the selection (taking the column clicked);
+                ' elsewhere it moves the cursor.
+                Dim t = GlobalProperties.Tables(a(0))
+                If Not head AndAlso RowIndex(a(1)) >= t.TopRow AndAlso RowIndex(a(1)) <= t.BottomRow Then
+                    Host.Focus(t)
+                    t.ColSel = t.Cols(a(2)).Index
+                Else
+                    t = Go(a(0), If(head, "1", a(1)), a(2))
+                End If
                 Dim e As New BeforeShowContextMenuEventArgs(t, t.Current, t.Cols(a(2)), If(head, HitTypeEnum.ColHead, HitTypeEnum.Cell))
                 Host.RaiseTable(t.DataTable, "BeforeShowContextMenu", e)
                 If e.ContextMenu IsNot Nothing Then e.ContextMenu.Show()
@@ -192,9 +201,9 @@ Public Module Shell
         If k > 0 AndAlso {"click", "double", "check", "uncheck", "expand"}.Contains(path.Substring(k + 1).ToLower()) Then
             act = path.Substring(k + 1).ToLower() : path = path.Substring(0, k)
         End If
+        tv.Focus()
         Dim node = tv.AllNodes.FirstOrDefault(Function(n) n.FullPath = path)
         If node Is Nothing Then Host.Say("NO NODE: " & path) : Exit Sub
-        tv.Focus()
         Select Case act
             Case "check" : tv.SelectedNode = node : node.Checked = True
             Case "uncheck" : tv.SelectedNode = node : node.Checked = False
