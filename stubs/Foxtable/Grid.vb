@@ -174,9 +174,14 @@ Public Class Table
         _position = i
         _row = row
         RowSel = i
+        RaiseCurrent()
+        If Not quiet Then Host.RaiseTable(DataTable, "AfterSelChange", e)
+    End Sub
+
+    ' Tells the table's part where the cursor is now.
+    Friend Sub RaiseCurrent()
         Host.RaiseTable(DataTable, "PositionChanged", New TableEventArgs(Me))
         Host.RaiseTable(DataTable, "CurrentChanged", New TableEventArgs(Me))
-        If Not quiet Then Host.RaiseTable(DataTable, "AfterSelChange", e)
     End Sub
 
     Public ReadOnly Property Current As Row

@@ -134,8 +134,7 @@ Public Module Host
         If main IsNot Nothing Then Forms(main).Open()
         ' Each grid with a current row tells its part once it is shown.
         For Each t In TableMap.Values.Where(Function(x) x.Current IsNot Nothing).ToList()
-            RaiseTable(t.DataTable, "PositionChanged", New TableEventArgs(t))
-            RaiseTable(t.DataTable, "CurrentChanged", New TableEventArgs(t))
+            t.RaiseCurrent()
         Next
     End Sub
 
@@ -242,10 +241,7 @@ Public Module Host
             ' Each column of the node's query is one level further down.
             If n.@sql IsNot Nothing Then
                 For Each r As System.Data.DataRow In Db.Query(Db.Main, n.@sql).Rows
-                    Dim level = node.Nodes
-                    For Each v In r.ItemArray.Select(Function(o) o & "").TakeWhile(Function(o) o <> "")
-                        level = If(level(v), level.Add(v)).Nodes
-                    Next
+                    node.Nodes.AddPath(r.ItemArray.Select(Function(o) CStr(o & "")))
                 Next
             End If
         Next

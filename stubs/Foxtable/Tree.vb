@@ -115,6 +115,14 @@ Namespace WinForm
         Public Sub Clear()
             List.Clear()
         End Sub
+        ' Adds the values as a path of nodes, one level each, down to the first empty one; nodes
+        ' already there are reused.
+        Friend Sub AddPath(values As IEnumerable(Of String))
+            Dim level = Me
+            For Each v In values.TakeWhile(Function(x) x <> "")
+                level = If(level(v), level.Add(v)).Nodes
+            Next
+        End Sub
         Friend Function Flatten() As List(Of TreeNode)
             Dim all As New List(Of TreeNode)
             For Each n In List
@@ -190,14 +198,7 @@ Namespace WinForm
                 rows = CType(table, DataTable).Select(filter, If(sort = "", String.Join(",", names.Select(Function(n) "[" & n & "]")), sort))
             End If
             For Each r In rows
-                Dim level = Nodes
-                For Each n In names
-                    Dim v = CStr(r(n) & "")
-                    If v = "" Then Exit For
-                    Dim node = level(v)
-                    If node Is Nothing Then node = level.Add(v)
-                    level = node.Nodes
-                Next
+                Nodes.AddPath(names.Select(Function(n) CStr(r(n) & "")))
             Next
         End Sub
 
