@@ -75,10 +75,13 @@ Public Class AdminTests
         Assert.Equal("[姓名] Like '%张%'Or[部门] = '销售部'And[姓名] = '张四'", Foxtable.Tables("人事档案_人事档案Table1").Filter)
         Assert.Equal("GH2", Foxtable.Tables("人事档案_人事档案Table1").Rows(0)("工号"))
         Assert.Equal(1, Foxtable.Tables("高级筛选_Table1").Count)
-        out = Harness.Again("管理员", "click ERP界面.人事档案高级筛选", "node 高级筛选.TreeView1 张姓销售 double",
+        out = Harness.Again("管理员", "go 人事档案_人事档案Table1 3", "click ERP界面.人事档案高级筛选", "node 高级筛选.TreeView1 张姓销售 double",
             "click 高级筛选.取消筛选", "show 高级筛选_Table1")
         Assert.Contains("1:  | 姓名 | Like | 张" & vbLf & "2: Or | 部门 | = | 销售部" & vbLf & "3: And | 姓名 | = | 张四", out.Replace(vbCr, ""))
         Assert.Equal("", Foxtable.Tables("人事档案_人事档案Table1").Filter)
+        Foxtable.Shell.Act("edit 高级筛选_Table1 1 查询内容 四")
+        Foxtable.Shell.Act("click 高级筛选.筛选")
+        Assert.Equal("[姓名] Like '%四%'Or[部门] = '销售部'And[姓名] = '张四'", Foxtable.Tables("人事档案_人事档案Table1").Filter)
     End Sub
 
     <Fact>

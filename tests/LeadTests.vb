@@ -17,7 +17,10 @@ Public Class LeadTests
 
     <Fact>
     Public Sub ListFiltersByLevelDateRequestAndConsultant()
-        Dim out = Leads("管理员", "click ERP界面.A卡录入与审查B级")
+        Dim out = Leads("管理员", "go A卡录入与审查_A卡录入与审查table2 2", "click ERP界面.A卡录入与审查战胜", "show A卡录入与审查_A卡录入与审查Table1",
+            "click ERP界面.A卡录入与审查B级", "click ERP界面.A卡录入与审查打开", "get A卡录入.textbox2", "close A卡录入")
+        Assert.Contains("(0 rows, filter False)", out)
+        Assert.Contains("textbox2 = 222 |", out)
         Assert.Equal("XQ2", Shown())
         For Each c In {("今日新增", "XQ1"), ("逾期回访", "XQ1,XQ2"), ("战胜审查", "XQ1"), ("全部显示", "XQ1,XQ2")}
             Foxtable.Shell.Act("click ERP界面.A卡录入与审查" & c.Item1)
@@ -72,7 +75,7 @@ Public Class LeadTests
             "go A卡录入与审查_A卡录入与审查table2 1", "menu A卡录入与审查_A卡录入与审查table2 2 客户名称", "pick 申请删除",
             "menu A卡录入与审查_A卡录入与审查table2 2 客户名称", "pick 批准申请",
             "go A卡录入与审查_A卡录入与审查table2 1", "click ERP界面.A卡录入与审查Button17",
-            "click ERP界面.A卡录入与审查B级", "answer Yes", "click ERP界面.A卡录入与审查Button17",
+            "click ERP界面.A卡录入与审查B级", "go A卡录入与审查_A卡录入与审查table2 1", "answer Yes", "click ERP界面.A卡录入与审查Button17",
             "sql SELECT 编号, 销售顾问 FROM 销售意向客户进度管制", "sql SELECT 编号 FROM 意向客户历史回访情况")
         Assert.Contains("TABLE: A卡录入与审查_A卡录入与审查Table1 (1 rows, filter 编号 = 'XQ1')", out)
         Assert.Contains("DISABLED: ERP界面.A卡录入与审查Button17", out)
@@ -81,11 +84,15 @@ Public Class LeadTests
 
     <Fact>
     Public Sub NewLeadIsNumberedAndTreeReachesSubsources()
-        Dim out = Leads("顾问", "add A卡录入与审查_A卡录入与审查table2", "dblclick A卡录入与审查_A卡录入与审查table2 3 客户名称",
+        Leads("顾问", "sql UPDATE 销售意向客户进度管制 SET 最后联系日期 = NULL WHERE 编号 = 'XQ1'")
+        Dim out = Harness.Again("顾问", "add A卡录入与审查_A卡录入与审查table2", "dblclick A卡录入与审查_A卡录入与审查table2 3 客户名称",
             "click A卡录入.Dropbox3", "node 客户来源选择.TreeView1 展厅\来店 click", "set A卡录入.textbox3 钱七", "set A卡录入.textbox2 444",
             "set A卡录入.combobox2 瑞风", "set A卡录入.combobox1 A", "set A卡录入.datetimepicker2 2026-12-15", "set A卡录入.dropbox1 来电",
-            "click A卡录入.button2", "close A卡录入", "show A卡录入与审查_A卡录入与审查Table1")
+            "click A卡录入.button2", "close A卡录入", "show A卡录入与审查_A卡录入与审查Table1",
+            "dblclick A卡录入与审查_A卡录入与审查table2 2 客户名称", "set A卡录入.combobox1 H", "click A卡录入.button2",
+            "sql SELECT count(*) FROM 意向客户历史回访情况 WHERE 编号 = 'XQ1'")
         Assert.Contains("1: XQ3 | A | 2026-12-15 | 来电 |", out)
+        Assert.Contains("count(*)" & vbLf & "2" & vbLf, out.Replace(vbCr, ""))
         out = Harness.Again("管理员", "node ERP界面.A卡录入与审查TreeView1 客户来源\报纸\扬州晚报 double")
         Assert.Equal("XQ2", Shown())
         Foxtable.Shell.Act("node ERP界面.A卡录入与审查TreeView1 欲购车型\瑞风\瑞风 double")

@@ -52,7 +52,7 @@ Public Module UserCode
         End If
 
         ' Rows after the first default to "And" once a field is picked.
-        If e.DataCol.Name = "查询项目" And e.DataRow("逻辑") = Nothing And CurrentTable.Position <> 0 Then
+        If e.DataCol.Name = "查询项目" And e.DataRow("逻辑") = Nothing And Tables(e.DataTable.Name).Position <> 0 Then
             e.DataRow("逻辑") = "And"
         End If
 

@@ -279,11 +279,13 @@ Public Module Host
 
     Friend Active As WinForm.Control
 
-    ' Moves the focus to a control: the one that had it gets Leave, this one Enter.
+    ' Moves the focus to a control: the one that had it gets Leave, this one Enter; the grid
+    ' that had it is no longer focused, but stays CurrentTable.
     Friend Sub Activate(c As WinForm.Control)
         If Active Is c Then Exit Sub
         Dim old = Active
         Active = c
+        If c IsNot Nothing AndAlso Current IsNot Nothing Then Current.Focused = False
         old?.Raise("Leave")
         c?.Raise("Enter")
     End Sub
