@@ -262,9 +262,10 @@ Public Class Filler
         Dim dc = If(DataCols = "", SourceCols, DataCols).Split(","c).Select(Function(s) s.Trim()).ToArray()
         If Not Append Then DataTable.DataRows.Clear()
         Dim key = Function(vals As IEnumerable(Of Object)) String.Join(ChrW(1), vals.Select(Function(v) v & ""))
-        Dim have As New HashSet(Of String)(DataTable.DataRows.Select(Function(r) key(dc.Select(Function(c) If(r.IsNull(c), Nothing, r(c))))))
+        Dim cell = Function(r As DataRow, c As String) If(r.IsNull(c), Nothing, r(c))
+        Dim have As New HashSet(Of String)(DataTable.DataRows.Select(Function(r) key(dc.Select(Function(c) cell(r, c)))))
         For Each r In src.Select(Filter)
-            Dim vals = sc.Select(Function(c) If(r.IsNull(c), Nothing, r(c))).ToList()
+            Dim vals = sc.Select(Function(c) cell(r, c)).ToList()
             If ExcludeNullValue AndAlso vals.Any(Function(v) v Is Nothing) Then Continue For
             Dim k = key(vals)
             If (ExcludeExistValue OrElse Distinct) AndAlso have.Contains(k) Then Continue For
