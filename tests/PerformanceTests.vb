@@ -22,7 +22,7 @@ Public Class PerformanceTests
         Assert.Contains("MESSAGE: 【检查结果】未填写,无法保存!", out)
         Assert.Contains("FORM: 详细内容 opened (检查结果)", out)
         Assert.Contains("销售部 | K2 | -5 | 未接待客户", out)
-        Assert.Equal("1", CType(Foxtable.Forms("ERP界面").Controls("绩效录入与审查Label40"), Foxtable.WinForm.Control).Text)
+        Assert.Equal("2", CType(Foxtable.Forms("ERP界面").Controls("绩效录入与审查Label40"), Foxtable.WinForm.Control).Text)
         Assert.Equal("K2", Foxtable.Tables("绩效录入与审查_绩效录入与审查table1").Rows.Single()("考核序号"))
     End Sub
 

@@ -270,7 +270,7 @@ Partial Public Module UserCode
         monthstart = New Date(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, 1)
         monthend = New Date(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, DateTime.DaysInMonth(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").Month))
 
-        go.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] = #" & Functions.Execute("服务器时间") & "#")
+        go.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] >= #" & Functions.Execute("服务器时间") & "#")
         back.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] < #" & Functions.Execute("服务器时间") & "#")
         no.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] = #" & Functions.Execute("服务器时间") & "#")
         ' Shifting the bounds one day out lets the strict comparisons include the first and last

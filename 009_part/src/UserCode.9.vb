@@ -44,7 +44,7 @@ Partial Public Module UserCode
         ' DaysInMonth gives the true last day of the month, for example 29 for February of a leap
         ' year.
         Dim Date4 As Date = New Date(GlobalProperties.Functions.Execute("服务器时间").Year, GlobalProperties.Functions.Execute("服务器时间").month, DateTime.DaysInMonth(GlobalProperties.Functions.Execute("服务器时间").Year, GlobalProperties.Functions.Execute("服务器时间").Month))
-        T1Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] = #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '日inf
+        T1Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] >= #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '日inf
         T2Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] < #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '历史inf
         T3Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] = #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '日累计
         ' Both comparisons are strict, so each bound is moved out by one day to take in all of

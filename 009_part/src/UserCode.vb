@@ -69,7 +69,7 @@ Partial Public Module UserCode
             Dim Label4 As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label40")
             Dim Label6 As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label41")
             Label4.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
-                                                                                               "审核状态 = 0 and [录入时间] = #" & Functions.Execute("服务器时间") & "#")
+                                                                                               "审核状态 = 0 and [录入时间] >= #" & Functions.Execute("服务器时间") & "#")
             Label6.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
                                                                                                "审核状态 = 0 and [录入时间] < #" & Functions.Execute("服务器时间") & "#")
             GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current.Save()
@@ -92,7 +92,7 @@ Partial Public Module UserCode
         KsMonthDate = New Date(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, 1)
         JsMonthDate = New Date(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, Date.DaysInMonth(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").Month))
         Label40.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
-                                                                                           "审核状态 = 0 and [录入时间] = #" & Functions.Execute("服务器时间") & "#")
+                                                                                           "审核状态 = 0 and [录入时间] >= #" & Functions.Execute("服务器时间") & "#")
         Label41.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
                                                                                            "审核状态 = 0 and [录入时间] < #" & Functions.Execute("服务器时间") & "#")
         LabelA.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
