@@ -45,10 +45,11 @@ Public Class LeadTests
             "click A卡录入.Dropbox3", "node 客户来源选择.TreeView1 展厅\来店 click",
             "set A卡录入.combobox1 H", "click A卡录入.button2",
             "sql SELECT 联系地址, 客户来源, 意向级别, 下次回访日期, 客户资料锁定 FROM 销售意向客户进度管制 WHERE 编号 = 'XQ2'",
-            "sql SELECT count(*) FROM 意向客户历史回访情况 WHERE 编号 = 'XQ2' AND 意向级别 = 'H'", "get A卡录入.button2")
+            "sql SELECT count(*) FROM 意向客户历史回访情况 WHERE 编号 = 'XQ2' AND 意向级别 = 'H'", "get A卡录入.button2", "get A卡录入.button7")
         Assert.Contains("江苏省扬州市邗江区 | 展厅 | 来店 | H | 2026-01-04 | True", out)
         Assert.Contains("count(*)" & vbLf & "1", out.Replace(vbCr, ""))
         Assert.Contains("button2 = 保存并锁定 | text=保存并锁定 | enabled=False", out)
+        Assert.Contains("button7 = 删除 | text=删除 | enabled=False", out)
         out = Harness.Again("管理员", "go A卡录入与审查_A卡录入与审查table2 1", "click ERP界面.A卡录入与审查打开", "get A卡录入.textbox2",
             "set A卡录入.textbox02 本区", "answer Yes", "click A卡录入.button3", "sql SELECT 区域区分 FROM 销售意向客户进度管制 WHERE 编号 = 'XQ1'")
         Assert.Contains("textbox2 = 111 | text=111 | enabled=False", out)
@@ -63,6 +64,11 @@ Public Class LeadTests
             "sql SELECT 意向级别, 业务员申请 FROM 销售意向客户进度管制 WHERE 编号 = 'XQ1'")
         Assert.Contains("O | 批准战胜", out)
         Assert.Contains("A | 驳回 战胜申请", out)
+        out = Harness.Again("管理员", "menu A卡录入与审查_A卡录入与审查table2 1 客户名称", "pick 申请修改", "menu A卡录入与审查_A卡录入与审查table2 1 客户名称", "pick 批准申请",
+            "menu A卡录入与审查_A卡录入与审查table2 1 客户名称", "pick 驳回申请", "sql SELECT 业务员申请, 客户资料锁定 FROM 销售意向客户进度管制 WHERE 编号 = 'XQ1'",
+            "menu A卡录入与审查_A卡录入与审查table2 1 客户名称", "pick 批准申请", "click ERP界面.A卡录入与审查打开", "click A卡录入.button02",
+            "sql SELECT 业务员申请, 客户资料锁定 FROM 销售意向客户进度管制 WHERE 编号 = 'XQ1'")
+        Assert.Equal(2, out.Split({"驳回 修改申请 | True"}, StringSplitOptions.None).Length - 1)
         out = Harness.Again("顾问", "go A卡录入与审查_A卡录入与审查table2 1", "click ERP界面.A卡录入与审查打开", "get A卡录入.button11")
         Assert.Contains("button11 = 批准 | text=批准 | enabled=False", out)
     End Sub

@@ -43,6 +43,10 @@ Public Class PerformanceTests
         Assert.Contains("FORM: 详细内容readonly opened (检查结果)", out)
         Assert.Contains("NO ADD: 绩效考核录入.PictureViewer1", out)
         Assert.DoesNotContain("ATTACHED", out)
+        out = Checks("管理员", "dblclick 绩效录入与审查_绩效录入与审查table1 2 责任人", "go 绩效录入与审查_绩效录入与审查table1 1",
+            "set 绩效考核录入.dropbox4 改写", "set 绩效考核录入.dropbox5 改写", "click ERP界面.绩效录入与审查往日未审核", "click 绩效考核录入.button04")
+        Assert.DoesNotContain("READONLY", out)
+        Assert.DoesNotContain("ERROR", out)
     End Sub
 
     <Fact>

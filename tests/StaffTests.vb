@@ -26,10 +26,14 @@ Public Class StaffTests
         Assert.Equal("GH1", Foxtable.Tables("人事档案_人事档案Table1").Rows(0)("工号"))
         Shell("node ERP界面.人事档案TreeView1 员工\全部员工 double")
         Assert.Equal(3, Foxtable.Tables("人事档案_人事档案Table1").Count)
-        Shell("sql UPDATE 人事档案 SET 空白单元格 = 30 WHERE 工号 = 'GH2'")
+        Shell("sql UPDATE 人事档案 SET 空白单元格 = 30, 入职时间 = '2014-01-01' WHERE 工号 = 'GH2'")
         Shell("click ERP界面.人事档案刷新")
         Shell("node ERP界面.人事档案TreeView1 完善信息 double")
         Assert.Equal("GH1,GH2", String.Join(",", Foxtable.Tables("人事档案_人事档案Table1").Rows.Select(Function(r) r("工号"))))
+        For Each c In {("1年以内", "GH3"), ("1年以上", "GH2"), ("3年以上", "GH2")}
+            Shell("node ERP界面.人事档案TreeView1 工龄\" & c.Item1 & " double")
+            Assert.Equal(c.Item2, String.Join(",", Foxtable.Tables("人事档案_人事档案Table1").Rows.Select(Function(r) r("工号"))))
+        Next
         Shell("dblclick ERP界面.人事档案合同提醒")
         Assert.Equal("1", CType(Foxtable.Forms("ERP界面").Controls("人事档案Label9"), Foxtable.WinForm.Control).Text)
     End Sub
@@ -63,6 +67,10 @@ Public Class StaffTests
         Assert.Contains("GH4 | 王五 | 扬州\销售部\销售顾问\" & IO.Path.GetFileName(photo), out)
         Assert.True(IO.File.Exists(IO.Path.Combine(Foxtable.ProjectPath, "Attachments", "扬州", "销售部", "销售顾问", IO.Path.GetFileName(photo))))
         Assert.Contains("工作经历_编号" & vbLf & "GH4", out.Replace(vbCr, ""))
+        out = Harness.Again("管理员", "set ERP界面.人事档案TextBox1 无此人", "click ERP界面.人事档案查询", "click ERP界面.人事档案添加") &
+            Harness.Again("管理员", "dblclick 人事档案_人事档案Table1 1 姓名", "set ERP界面.人事档案TextBox1 无此人", "click ERP界面.人事档案查询", "click 人事档案录入.添加")
+        Assert.DoesNotContain("ERROR", out)
+        Assert.Contains("FORM: 人事档案录入 opened", out)
     End Sub
 
     <Fact>

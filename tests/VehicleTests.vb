@@ -20,6 +20,9 @@ Public Class VehicleTests
         Assert.Contains("TextBox3 = LJ002 | text=LJ002 | enabled=False", out)
         out = Harness.Again("管理员", "go 车辆出入库_车辆出入库table1 2", "dblclick 车辆出入库_车辆出入库table1 2 底盘号", "get 库存车录入.datetimepicker3")
         Assert.Contains("datetimepicker3 = 2026-09-10 | text=2026-09-10 | enabled=False", out)
+        out = Harness.Again("管理员", "click ERP界面.车辆出入库添加", "dblclick 车辆出入库_车辆出入库table1 3 底盘号",
+            "set 库存车录入.datetimepicker4 2026-09-01", "set 库存车录入.datetimepicker4", "get 库存车录入.textbox4")
+        Assert.Contains("textbox4 =  |", out)
     End Sub
 
     <Fact>
@@ -37,6 +40,8 @@ Public Class VehicleTests
         Assert.Equal(1, Foxtable.Tables("车辆出入库_车辆出入库table1").Count)
         Foxtable.Shell.Act("node ERP界面.车辆出入库TreeView1 车辆型号\和悦 double")
         Assert.Equal(0, Foxtable.Tables("车辆出入库_车辆出入库table1").Count)
+        out = Harness.Again("管理员", "dblclick 车辆出入库_车辆出入库table1 1 底盘号", "node ERP界面.车辆出入库TreeView1 车辆型号\和悦 double", "click ERP界面.车辆出入库添加")
+        Assert.DoesNotContain("ERROR", out)
     End Sub
 
     <Fact>

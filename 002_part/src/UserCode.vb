@@ -40,7 +40,7 @@ Public Module UserCode
         Select Case e.DataCol.Name
             Case "考核内容"
                 ' An item matches on its content and on either this row's 岗位 or the 全部门 rows.
-                row1 = RWTable.Find("考核内容 = '" & e.DataRow("考核内容") & "' and (岗位 = '" & e.DataRow("岗位") & "' Or 岗位 = '全部门')")
+                row1 = RWTable.Find("考核内容 = '" & Replace(e.DataRow("考核内容"), "'", "''") & "' and (岗位 = '" & e.DataRow("岗位") & "' Or 岗位 = '全部门')")
                 If row1 IsNot Nothing Then
                     e.DataRow("考核序号") = row1("序号")
                     ' The score is 分值 plus 连带责任, so 3 and 2 give 5. Val turns a blank or
@@ -106,6 +106,8 @@ Public Module UserCode
                 Foxtable.GlobalProperties.Forms("绩效考核录入").Controls("DropBox5").AllowEditValue = False
             Else
                 Foxtable.GlobalProperties.Forms("绩效考核录入").Controls("DropBox3").AllowEditValue = True
+                Foxtable.GlobalProperties.Forms("绩效考核录入").Controls("DropBox4").AllowEditValue = True
+                Foxtable.GlobalProperties.Forms("绩效考核录入").Controls("DropBox5").AllowEditValue = True
             End If
         End If
 

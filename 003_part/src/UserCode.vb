@@ -125,6 +125,8 @@ Public Module UserCode
             Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("业务员申请") = "驳回 战胜申请"
         ElseIf Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("业务员申请") = "批准修改" Then
             Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("业务员申请") = "驳回 修改申请"
+            ' Rejecting an approved edit locks the card again.
+            Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("客户资料锁定") = True
         ElseIf Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("业务员申请") = "批准删除" Then
             Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("业务员申请") = "驳回 删除申请"
             ' Rejecting an approved deletion locks the card again.

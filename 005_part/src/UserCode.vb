@@ -9,7 +9,7 @@ Public Module UserCode
         Dim a1 As Date = CDate(e.DataRow("劳动合同_签订时间"))
         ' One day is added so that an end date on the last day of a year rolls into the next year,
         ' and that year is counted.
-        Dim a2 As Date = e.DataRow("劳动合同_结束时间").Adddays(1)
+        Dim a2 As Date = CDate(e.DataRow("劳动合同_结束时间")).Adddays(1)
         Dim a3 As Date = Execute("服务器时间").Adddays(1)
         Select Case e.DataCol.Name
             Case "劳动合同_签订时间"

@@ -40,7 +40,8 @@ Partial Public Module UserCode
 	    Dim mytable As Table = Tables("绩效录入与审查_绩效录入与审查table1")
 	    
 	    ' Moving is blocked while the current row has added or edited values, so those values must
-	    ' be saved or undone first.
+	    ' be saved or undone first. With no current row there is nothing to move from.
+	    If mytable.Current Is Nothing Then Exit Sub
 	    If mytable.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
 	        
 	        ' The last row sits at Count - 1.
@@ -81,7 +82,7 @@ Partial Public Module UserCode
 #Region " Foxtable 自动生成,请不要修改 Button控件16(ID:581777784)的Click 事件"
 	Public Sub Click_7a674050(ByVal e As Foxtable.ControlEventArgs)
 		Dim MyResult As DialogResult = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.yesno, MessageBoxIcon.question)
-		If MyResult = DialogResult.Yes then
+		If MyResult = DialogResult.Yes AndAlso Tables("绩效录入与审查_绩效录入与审查table1").Current IsNot Nothing then
 			Tables("绩效录入与审查_绩效录入与审查table1").Current.Delete()
 		End If
 	End Sub

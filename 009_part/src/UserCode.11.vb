@@ -70,9 +70,9 @@ Partial Public Module UserCode
             ' pick hides them.
             Tables("考勤管理_考勤管理Table1").Cols("三十一").Visible = False
             Tables("考勤管理_考勤管理Table1").Cols("三十").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("三十").Caption = "三十_" & Functions.Execute("数值转换", "三十")
+            Tables("考勤管理_考勤管理Table1").Cols("三十").Caption = "日一二三四五六"(lastday.AddDays(29).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十")
             Tables("考勤管理_考勤管理Table1").Cols("二十九").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "二十九_" & Functions.Execute("数值转换", "二十九")
+            Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(lastday.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
         ElseIf "|1|3|5|7|8|10|12|".Contains("|" & e.Sender.value & "|") Then
             Tables("考勤管理_考勤管理Table1").Fill("SELECT * From {考勤} where 年份 = " & CInt(Forms("ERP界面").Controls("考勤管理ComboBox1").value) & " and 月份 = " & CInt(e.Sender.value) & "", "华泰内控系统-ERP", False)
             Tables("考勤管理_考勤管理Table1").SetColVisibleWidth("部门|70|人员|60|一|30|二|30|三|30|四|30|五|30|六|30|七|30|八|30|九|30|十|30|十一|30|十二|30|十三|30|十四|30|十五|30|十六|30|十七|30|十八|30|十九|30|二十|30|二十一|30|二十二|30|二十三|30|二十四|30|二十五|30|二十六|30|二十七|30|二十八|30|二十九|30|三十|30|三十一|30|出勤|40|出勤率|40|早退|40|迟到1|40|迟到2|45|迟到3|40|迟到4|40|迟到5|45|事假1|40")
@@ -106,11 +106,11 @@ Partial Public Module UserCode
             Forms("ERP界面").Controls("考勤管理label3").text = "扬州华泰" & Forms("ERP界面").Controls("考勤管理ComboBox1").value & "年" & e.Sender.value & "月份员工考勤表"
             ' A 31-day month shows all three end columns, undoing what a shorter month hid.
             Tables("考勤管理_考勤管理Table1").Cols("三十一").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("三十一").Caption = "三十一_" & Functions.Execute("数值转换", "三十一")
+            Tables("考勤管理_考勤管理Table1").Cols("三十一").Caption = "日一二三四五六"(lastday.AddDays(30).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十一")
             Tables("考勤管理_考勤管理Table1").Cols("三十").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("三十").Caption = "三十_" & Functions.Execute("数值转换", "三十")
+            Tables("考勤管理_考勤管理Table1").Cols("三十").Caption = "日一二三四五六"(lastday.AddDays(29).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十")
             Tables("考勤管理_考勤管理Table1").Cols("二十九").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "二十九_" & Functions.Execute("数值转换", "二十九")
+            Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(lastday.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
         ElseIf e.Sender.value = 2 Then
             Tables("考勤管理_考勤管理Table1").Fill("SELECT * From {考勤} where 年份 = " & CInt(Forms("ERP界面").Controls("考勤管理ComboBox1").value) & " and 月份 = " & CInt(e.Sender.value) & "", "华泰内控系统-ERP", False)
             Tables("考勤管理_考勤管理Table1").SetColVisibleWidth("部门|70|人员|60|一|30|二|30|三|30|四|30|五|30|六|30|七|30|八|30|九|30|十|30|十一|30|十二|30|十三|30|十四|30|十五|30|十六|30|十七|30|十八|30|十九|30|二十|30|二十一|30|二十二|30|二十三|30|二十四|30|二十五|30|二十六|30|二十七|30|二十八|30|二十九|30|三十|30|三十一|30|出勤|40|出勤率|40|早退|40|迟到1|40|迟到2|45|迟到3|40|迟到4|40|迟到5|45|事假1|40")
@@ -146,7 +146,7 @@ Partial Public Module UserCode
             Tables("考勤管理_考勤管理Table1").Cols("三十").Visible = False
             ' February always hides days 30 and 31; day 29 is shown only in a leap year.
             If Date.IsLeapYear(Forms("ERP界面").Controls("考勤管理ComboBox1").value) Then
-                Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "二十九_" & Functions.Execute("数值转换", "二十九")
+                Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(lastday.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
                 Tables("考勤管理_考勤管理Table1").Cols("二十九").Visible = True
             Else
                 Tables("考勤管理_考勤管理Table1").Cols("二十九").Visible = False

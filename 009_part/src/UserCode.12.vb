@@ -36,7 +36,7 @@ Partial Public Module UserCode
         Dim datatable1 As Foxtable.DataTable = sqlcommand1.ExecuteReader
         ' The rule must match the content and either this post or the 全部门 entry. If nothing
         ' matches, textbox2 keeps its old text.
-        Dim DataRow1 As Foxtable.DataRow = datatable1.Find("考核内容 = '" & Tables("绩效录入与审查_绩效录入与审查table1").Current.Item("考核内容") & "' and (岗位 = '" & Tables("绩效录入与审查_绩效录入与审查table1").Current.Item("岗位") & "' Or 岗位 = '全部门')")
+        Dim DataRow1 As Foxtable.DataRow = datatable1.Find("考核内容 = '" & Replace(Tables("绩效录入与审查_绩效录入与审查table1").Current.Item("考核内容"), "'", "''") & "' and (岗位 = '" & Tables("绩效录入与审查_绩效录入与审查table1").Current.Item("岗位") & "' Or 岗位 = '全部门')")
         If Not DataRow1 Is Nothing Then
             e.Form.Controls("textbox2").value = DataRow1.Item("详细规定")
         End If

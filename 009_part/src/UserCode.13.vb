@@ -181,7 +181,7 @@ Partial Public Module UserCode
             ' the first term.
             If where > "" Then where = where & " Or "
 
-            where = where & "[" & col.Name & "] Like '*" & co & "*'"
+            where = where & "[" & col.Name & "] Like '*" & Replace(co, "'", "''") & "*'"
 
         Next
         GlobalProperties.Tables("人事档案_人事档案Table1").Filter = where
@@ -310,9 +310,9 @@ Partial Public Module UserCode
     End Sub
     Public Sub Click_a4c38e40(e As Foxtable.ControlEventArgs)
         Dim dt As Foxtable.Table = GlobalProperties.Tables("人事档案_人事档案Table1")
-        ' A new row is added only when the current row has no pending edits, so unsaved changes
-        ' are never left behind.
-        If dt.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
+        ' A new row is added only when there is no current row or it has no pending edits, so
+        ' unsaved changes are never left behind.
+        If dt.Current Is Nothing OrElse dt.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
             dt.AddNew()
             ' The staff number comes from the new row's identity value. Example: _Identify 57
             ' gives "GH57".

@@ -25,6 +25,7 @@ Partial Public Module UserCode
             Tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "驳回 战胜申请"
         ElseIf Tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "批准修改" Then
             Tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "驳回 修改申请"
+            Tables("A卡录入与审查_A卡录入与审查table2").Current("客户资料锁定") = True
         ElseIf Tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "批准删除" Then
             Tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "驳回 删除申请"
             ' Rejecting an approved deletion also locks the customer record.
@@ -254,7 +255,8 @@ Partial Public Module UserCode
 
     Public Sub Click_b1f44572(ByVal e As Foxtable.ControlEventArgs)
         Dim cs As String
-        cs = "Provider=SQLOLEDB.1;Password=<password>;Persist Security Info=True;User ID=sa;Initial Catalog=ERP数据库_西区;Data Source=db-west.example,1433"
+        ' The password is kept in the project's settings, not in the code.
+        cs = "Provider=SQLOLEDB.1;Password=" & ProjectConfig.GetConfigValue("西区数据库密码") & ";Persist Security Info=True;User ID=sa;Initial Catalog=ERP数据库_西区;Data Source=db-west.example,1433"
         If Connections.TryConnect(cs) Then           '测试能否连接数据源
             If Not Connections.Contains("华泰内控系统-ERP(西区)") Then
                 Connections.Add("华泰内控系统-ERP(西区)", cs)
@@ -285,16 +287,15 @@ Partial Public Module UserCode
                     For Each c1 As DataCol In t3.DataCols
                         r2(c1.Name) = r1(c1.Name)
                     Next
-                    ' This runs once per conflicting row, so the message repeats with a running
-                    ' total.
-                    If Tables("数据同步_数据同步table3").Count() > 0 Then
-                        MsgBox("共有" & Tables("数据同步_数据同步table3").Count() & "条冲突数据 未被合并!")
-                    End If
                     e.Form.Controls("数据同步label1").text = Tables("数据同步_数据同步table3").Count() & "条"
                     e.Form.Controls("数据同步button3").visible = True
 
                 End If
             Next
+            ' One message after the loop gives the final count of conflicts.
+            If Tables("数据同步_数据同步table3").Count() > 0 Then
+                MsgBox("共有" & Tables("数据同步_数据同步table3").Count() & "条冲突数据 未被合并!")
+            End If
             cmd.CommandText = "SELECT * From {意向客户历史回访情况}"
             Dim t21 As DataTable = cmd.ExecuteReader
             Dim f As New Filler

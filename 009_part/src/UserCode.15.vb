@@ -24,7 +24,7 @@ Partial Module UserCode
             "提示", _
             System.Windows.Forms.MessageBoxButtons.YesNo, _
             System.Windows.Forms.MessageBoxIcon.Question)
-        If result = System.Windows.Forms.DialogResult.Yes Then
+        If result = System.Windows.Forms.DialogResult.Yes AndAlso GlobalProperties.Tables("人事档案录入_Table5").Current IsNot Nothing Then
             '下面语句只能删除自身的记录，父表的记录请移步到父表窗体内删除
             GlobalProperties.Tables("人事档案录入_Table5").Current.Delete()
         End If
@@ -169,8 +169,11 @@ Partial Module UserCode
         ' Doubling single quotes keeps a value that contains an apostrophe inside the SQL literal.
         sql.CommandText = "Select * From {视图} WHERE 工号 = '" & Replace(Functions.Execute("登录用户人事信息")("工号") & "", "'", "''") & "' and 表名 = '人事档案_人事档案Table1' And 视图名 = '" & Replace(e.Sender.value & "", "'", "''") & "'"
         Dim dt As Foxtable.DataTable = sql.ExecuteReader()
-        ' The combo list is filled in Enter from the same 工号 and 表名, so the selected name is
-        ' expected to match at least one row.
+        ' A cleared selection or a typed name that matches no stored view changes nothing.
+        If dt.DataRows.Count = 0 Then
+            GlobalProperties.Tables("人事档案_人事档案Table1").ResumeRedraw()
+            Exit Sub
+        End If
         Dim dr As Foxtable.DataRow = dt.DataRows(0)
         GlobalProperties.Tables("人事档案_人事档案Table1").SetColVisibleWidth(dr("视图属性"))
         '设置不显示已隐藏的列
@@ -305,7 +308,8 @@ Partial Module UserCode
     Public Sub Click_bbd9fa0a(ByVal e As Foxtable.ControlEventArgs)
         Dim table As Foxtable.Table = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1")
         ' The position moves to the last row only when the current row has no unsaved edits, so
-        ' edits are never left behind silently.
+        ' edits are never left behind silently. With no current row there is nothing to move from.
+        If table.Current Is Nothing Then Exit Sub
         If table.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
             table.Position = table.Rows.Count - 1
         Else

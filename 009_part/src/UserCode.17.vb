@@ -98,7 +98,7 @@ Partial Module UserCode
     Public Sub Click_d2090dc2(ByVal e As Foxtable.ControlEventArgs)   '添加档案.Click
         '将以下代码复制到过程中，或将此过程改写为函数并在此调用
         Dim dt As Table = Tables("车辆出入库_车辆出入库table1")
-        If dt.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
+        If dt.Current Is Nothing OrElse dt.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
             dt.AddNew()
         Else
             MessageBox.Show("该记录已经被修改,若想保存结果请先<保存修改>,否则请<撤销修改>! ")

@@ -12,9 +12,9 @@ Partial Public Module UserCode
         Dim sa, s As String '定义字符串
         Dim t As Table
         t = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1")
-        ' A new record is added only when the current row has no pending edits, so unsaved changes
-        ' are never left behind. The entry controls are then enabled for input.
-        If t.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
+        ' A new record is added only when there is no current row or it has no pending edits, so
+        ' unsaved changes are never left behind. The entry controls are then enabled for input.
+        If t.Current Is Nothing OrElse t.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
             t.AddNew()
             sa = "DateTimePicker1|ComboBox02|ComboBox11|TextBox8|ComboBox7|ComboBox01"
             For Each s In sa.Split("|"c)
@@ -157,7 +157,7 @@ Partial Public Module UserCode
 
             ' A single saved filter spans several rows with the same 保存设置 value, so every matching
             ' row must be renamed.
-            rows = DataTables("保存设置").Select("[保存设置] = '" & lb.SelectedValue & "'")
+            rows = DataTables("保存设置").Select("[保存设置] = '" & Replace(CStr(lb.SelectedValue), "'", "''") & "'")
 
             For Each r In rows
                 r.item("保存设置") = strScreenName

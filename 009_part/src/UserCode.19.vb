@@ -97,15 +97,15 @@ Partial Public Module UserCode
                     End If
                     DataTables.Delete("离退")
                 ElseIf e.Node.Text = "1年以内" Then
-                    Tables("人事档案_人事档案Table1").Filter = " [工龄] < '1年'"
+                    Tables("人事档案_人事档案Table1").Filter = " [工龄] Like '0年*'"
                 ElseIf e.Node.Text = "1年以上" Then
-                    Tables("人事档案_人事档案Table1").Filter = " [工龄] >= '1年'"
+                    Tables("人事档案_人事档案Table1").Filter = " Not [工龄] Like '0年*'"
                 ElseIf e.Node.Text = "1-2年" Then
                     Tables("人事档案_人事档案Table1").Filter = " [工龄] >= '1年' and [工龄] < '2年' "
                 ElseIf e.Node.Text = "2-3年" Then
                     Tables("人事档案_人事档案Table1").Filter = " [工龄] >= '2年' and [工龄] < '3年' "
                 ElseIf e.Node.Text = "3年以上" Then
-                    Tables("人事档案_人事档案Table1").Filter = " [工龄] >= '3年'"
+                    Tables("人事档案_人事档案Table1").Filter = " [工龄] >= '3年' Or Substring([工龄], 2, 1) <> '年'"
                 End If
 
 
@@ -241,7 +241,7 @@ Partial Public Module UserCode
                 If s_Filter > "" Then
                     s_Filter = s_Filter & " Or "
                 End If
-                s_Filter = s_Filter & "[" & col.Name & "]" & " Like " & "'" & "*" & Str_MustJoin & "*" & "'"
+                s_Filter = s_Filter & "[" & col.Name & "]" & " Like " & "'" & "*" & Replace(Str_MustJoin, "'", "''") & "*" & "'"
             End If
         Next
         Tables("离退记录_离退记录Table1").Filter = s_Filter
@@ -287,7 +287,7 @@ Partial Public Module UserCode
                 If s_Filter > "" Then
                     s_Filter = s_Filter & " Or "
                 End If
-                s_Filter = s_Filter & "[" & col.Name & "]" & " Like " & "'" & "*" & Str_MustJoin & "*" & "'"
+                s_Filter = s_Filter & "[" & col.Name & "]" & " Like " & "'" & "*" & Replace(Str_MustJoin, "'", "''") & "*" & "'"
             End If
         Next
         Tables("合同管理_合同管理Table1").Filter = s_Filter

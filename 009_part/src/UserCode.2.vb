@@ -170,14 +170,16 @@ Partial Public Module UserCode
     Public Sub Click_078418eb(ByVal e As Foxtable.ControlEventArgs)
         Dim t As Table = Tables("车辆出入库_车辆出入库table1")
         ' Moving is refused while the current row has unsaved edits, so the user must save or undo
-        ' before leaving it.
+        ' before leaving it. With no current row there is nothing to move from.
+        If t.Current Is Nothing Then Exit Sub
         If t.Current.DataRow.RowState = DataRowState.Unchanged Then
             ' Position is zero-based, so the last row is at Count - 1; with 10 rows, position 9
             ' shows the bottom-reached message.
             If t.Position >= t.Rows.Count - 1 Then
                 MessageBox.Show("已经移动到最底部! ")
+            Else
+                t.Position = t.Position + 1
             End If
-            t.Position = t.Position + 1
         Else
             MessageBox.Show("该记录已经被修改,若想保存结果请先<保存修改>,否则请<撤销修改>! ")
         End If
@@ -231,8 +233,9 @@ Partial Public Module UserCode
             If mr = DialogResult.Yes Then
                 Dim selectIndex As Integer = listbox1.SelectedIndex
                 ' Single quotes are doubled so that a view name containing an apostrophe still
-                ' forms a valid filter expression.
-                DataTables("视图").Find("视图名 = '" & Replace(CStr(listbox1.SelectedValue), "'", "''") & "'").Delete()
+                ' forms a valid filter expression. With no item selected, or the view gone, nothing is deleted.
+                Dim view As DataRow = DataTables("视图").Find("视图名 = '" & Replace(CStr(listbox1.SelectedValue), "'", "''") & "'")
+                If view IsNot Nothing Then view.Delete()
                 ' The list is rebuilt from 视图 after the delete, so it is one item shorter.
                 e.Form.Controls("listbox1").Combolist = DataTables("视图").GetComboListString("视图名")
 

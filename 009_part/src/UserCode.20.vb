@@ -46,7 +46,7 @@ Partial Public Module UserCode
                 Dim dt As Foxtable.DataTable = cmd.ExecuteReader()
 
                 '删除重复行
-                For Each drj As Foxtable.DataRow In DataTables("考勤管理_考勤管理Table2").DataRows
+                For Each drj As Foxtable.DataRow In DataTables("考勤管理_考勤管理Table2").Select("")
                     ' A row counts as already stored when both 登记号码 and 日期 match a row in 考勤机; the
                     ' punch time is not compared.
                     Dim _d = dt.Find("登记号码 = '" & drj("登记号码") & "' And 日期= #" & drj("日期") & "#")
@@ -72,9 +72,9 @@ Partial Public Module UserCode
                             MessageBox.Show("当前表为" & Forms("ERP界面").Controls("考勤管理ComboBox1").value & "-" & Forms("ERP界面").Controls("考勤管理ComboBox2").value & ",导入的数据中有" & Left(row00("日期"), 4) & "-" & Functions.Execute("数值转换3", Mid(row00("日期"), 6, 2)) & "的数据" & ",请检查日期!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Question)
                             DataTables("考勤管理_考勤管理Table2").RejectChanges()
                             DataTables("考勤管理_考勤管理Table1").RejectChanges()
-                            ' This leaves only the inner loop, so the check runs again for each
-                            ' remaining person.
-                            Exit For
+                            ' The import stops here, so nothing more is written to the rolled-back tables.
+                            DataTables("考勤管理_考勤管理Table2").ResumeRedraw()
+                            Exit Sub
                         Else
 
                             If row0("人员") = row00("姓名") Then

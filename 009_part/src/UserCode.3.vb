@@ -71,7 +71,7 @@ Partial Public Module UserCode
                 e.Form.Controls("button02").enabled = 审查
             End If
             Dim 是否锁定 As Boolean
-            Dim ControlsList As String = "label11|TextBox2|DropBox3|label3|textbox3|label5|label4|DropBox4|label7|combobox2|button7"
+            Dim ControlsList As String = "label11|TextBox2|DropBox3|label3|textbox3|label5|label4|DropBox4|label7|combobox2"
             是否锁定 = Tables("A卡录入与审查_A卡录入与审查Table2").Current("客户资料锁定")
             ' A locked card disables its customer-detail controls.
             For Each a As String In ControlsList.Split("|")
@@ -172,6 +172,7 @@ Partial Public Module UserCode
                 Next
                 '清除Trace
                 GlobalProperties.Tables("人事档案_人事档案Table1").current("合") = Nothing
+                GlobalProperties.Tables("人事档案_人事档案Table1").current.save
                 '保存结果
                 GlobalProperties.DataTables("合同信息").save
                 ' The contract and leave tables are dropped once saved, so the next use reloads

@@ -165,7 +165,7 @@ Partial Public Module UserCode
             ' InputValue writes the typed text back into name. The old name is still read from
             ' lb.SelectedValue.
             If Foxtable.GlobalProperties.InputValue(name, "重命名", "请输入视图名称:") Then
-                vi = DataTables("视图").Find("视图名 = '" & lb.SelectedValue & "'")
+                vi = DataTables("视图").Find("视图名 = '" & Replace(CStr(lb.SelectedValue), "'", "''") & "'")
                 vi("视图名") = name
                 DataTables("视图").Save()
                 ' This reloads and then refills with only the logged-in user's views, matched by
@@ -338,9 +338,9 @@ Partial Public Module UserCode
     Public Sub Click_27047913(ByVal e As Foxtable.ControlEventArgs)
         Dim t As Table
         t = Tables("人事档案_人事档案Table1")
-        ' A new row is added only when the current row has no pending edits, so unsaved changes
-        ' are not left behind.
-        If t.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
+        ' A new row is added only when there is no current row or it has no pending edits, so
+        ' unsaved changes are not left behind.
+        If t.Current Is Nothing OrElse t.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
             t.AddNew() '新增行
             ' 工号 comes from the row's _Identify value, e.g. 57 gives "GH57".
             t.Current("工号") = "GH" & t.Current("_Identify")
@@ -364,8 +364,9 @@ Partial Public Module UserCode
         If t.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
             If t.Position >= t.Rows.Count - 1 Then
                 MessageBox.Show("已经移动到最底部! ")
+            Else
+                t.Position = t.Position + 1
             End If
-            t.Position = t.Position + 1
 
         Else
             MessageBox.Show("该记录已经被修改,若想保存结果请先<保存修改>,否则请<撤销修改>! ")

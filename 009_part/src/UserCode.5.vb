@@ -68,7 +68,8 @@ Partial Public Module UserCode
     ''' </summary>
     Public Sub Click_2b06c2f7(ByVal e As Foxtable.ControlEventArgs)
         Dim route As String
-        route = "Provider=SQLOLEDB;Password=YOUR_PASSWORD;Persist Security Info=True;User ID=sa;Initial Catalog=扬州华泰ERP信息管理系统数据库;Data Source=erp-server.example,1433"
+        ' The password is kept in the project's settings, not in the code.
+        route = "Provider=SQLOLEDB;Password=" & ProjectConfig.GetConfigValue("东区数据库密码") & ";Persist Security Info=True;User ID=sa;Initial Catalog=扬州华泰ERP信息管理系统数据库;Data Source=erp-server.example,1433"
 
         ' The connection is registered only after TryConnect succeeds, so a failed test leaves any
         ' existing entry untouched.

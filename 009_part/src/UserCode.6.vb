@@ -111,9 +111,9 @@ Partial Public Module UserCode
                 End If
             ElseIf e.Node.ParentNode.Text = "缺陷项目" Then
                 If e.Node.Text = "①外来有害物质" Then
-                    ' Only this defect child sets a filter. Other children under the defect node
-                    ' leave the current filter unchanged.
-                    Tables("车辆出入库_车辆出入库table1").Filter = "IIF(InStr([a1],1), '贵', '便宜')"
+                    ' Only this defect child sets a filter: the vehicles whose a1 holds a 1. Other
+                    ' children under the defect node leave the current filter unchanged.
+                    Tables("车辆出入库_车辆出入库table1").Filter = "[a1] Like '*1*'"
                 End If
             End If
         ElseIf e.Node.Level = 2 Then

@@ -10,7 +10,7 @@ Partial Public Module UserCode
         mysqlcmd = New Foxtable.SQLCommand
         mysqlcmd.ConnectionName = "华泰内控系统-ERP"
 
-        If Not GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current("库存时间") Is Nothing Then
+        If GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current IsNot Nothing AndAlso Not GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current("库存时间") Is Nothing Then
 
 
             Dim xx As Integer

@@ -9,6 +9,7 @@ Partial Public Module UserCode
             GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current.item(GlobalProperties.Vars.Var("xxnrbt")) = GlobalProperties.Vars.Var("xxnr")
             e.Form.Close()
         ElseIf GlobalProperties.CurrentTable.Name = "A卡录入与审查_A卡录入与审查Table1" Then
+            GlobalProperties.Vars.Var("xxnr") = e.Form.Controls("textbox1").value
             GlobalProperties.Tables("A卡录入与审查_A卡录入与审查table2").Current.item(GlobalProperties.Vars.Var("xxnrbt")) = GlobalProperties.Vars.Var("xxnr")
             e.Form.Close()
         ElseIf GlobalProperties.CurrentTable.Name = "A卡录入与审查_A卡录入与审查Table2" Then

@@ -94,7 +94,10 @@ End Sub
         Case "出库时间"
          	' Once the exit date is cleared, the vehicle counts as in stock again and is measured
          	' to the server time.
-         	If e.DataRow.IsNull("出库时间") Then
+         	If e.DataRow.IsNull("出库时间") And e.DataRow.IsNull("入库时间") Then
+				' With no entry date there is no storage duration.
+				e.DataRow("库存时间") = Nothing
+			ElseIf e.DataRow.IsNull("出库时间") Then
                 iYear1 = DateDiff("m", 入库时间, 截止时间)
                     比较时间 = 入库时间.AddMonths(iYear1)
                     iYear1 = iYear1 - IIf(截止时间 < 比较时间, 1, 0)
@@ -139,9 +142,7 @@ End Sub
                 Dim selectcommand As New Foxtable.SQLCommand
                 selectcommand.ConnectionName = "华泰内控系统-ERP"
 
-                ' The items are taken from the current row of 车辆出入库_车辆出入库table1, not from
-                ' e.DataRow.
-                Dim lines() As String = Tables("车辆出入库_车辆出入库table1").Current("缺陷项目简要").split(",")
+                Dim lines() As String = e.DataRow("缺陷项目简要").split(",")
                 dr("缺陷项目") = Nothing
                 '遍历lines数组
                 For i As Integer = 0 To lines.Length - 1
@@ -152,12 +153,13 @@ End Sub
                     Dim model As Foxtable.DataTable
                     model = selectcommand.ExecuteReader()
                     Dim model_dr As Foxtable.DataRow '记录行
-                    ' Only the first matching row is used, and each item is expected to exist in
-                    ' 参数设定.
+                    ' Only the first matching row is used; an item missing from 参数设定 is skipped.
+                    If model.DataRows.Count > 0 Then
                     model_dr = model.DataRows(0)
                     ' Items are joined with "|" and trimmed, so there is no leading separator on
                     ' the first one.
                     dr("缺陷项目") = (dr("缺陷项目") & "|" & model_dr("缺陷项目")).trim("|")
+                    End If
 
                 Next
             End If
@@ -169,8 +171,8 @@ End Sub
 	'正在改变选定行
 	Public Sub CurrentChanged(ByVal e As Foxtable.TableEventArgs) '参数e包含所需的事件信息，如e.Table是当前表，e.Position是当前行序号
 
-	' Controls are only touched while the form is open.
-	If Forms("库存车录入").Opened = True Then
+	' Controls are only touched while the form is open and a row is current.
+	If Forms("库存车录入").Opened = True AndAlso Tables("车辆出入库_车辆出入库table1").Current IsNot Nothing Then
 	Dim fields As String = "textbox3|combobox2|datetimepicker3|datetimepicker4|checkedcombobox1"
 	Dim strArr() As String = fields.Split("|")
 	Dim field As String

@@ -6,7 +6,7 @@ Public Module UserCode '用户代码模块名称不可改动。
     '将此方法声明为DataColChanged中的代码会在更改字段的值时发生。
     Public Sub DataColChanged(ByVal e As Foxtable.DataColEventArgs)        
         Dim StartData As Date = e.DataRow("劳动合同_签订时间")
-        Dim EndData As Date = e.DataRow("劳动合同_结束时间").Adddays(1)
+        Dim EndData As Date = CDate(e.DataRow("劳动合同_结束时间")).Adddays(1)
         Dim TodayDate As Date = Functions.Execute("服务器时间").Adddays(1)
         Select Case e.DataCol.Name
             Case "劳动合同_签订时间"
