@@ -309,8 +309,8 @@ Partial Public Module UserCode
         e.Form.Controls("datetimepicker4").BindingField = "车辆出入库_车辆出入库Table1.出库时间"
         e.Form.Controls("textbox4").BindingField = "车辆出入库_车辆出入库Table1.库存时间"
 
-        ' Once 出库时间 is filled in, the record's key fields can no longer be edited.
-        If Not Tables("车辆出入库_车辆出入库Table1").Current.IsNull("出库时间") Then
+        ' Once the current record's 出库时间 is filled in, its key fields can no longer be edited.
+        If Tables("车辆出入库_车辆出入库Table1").Current IsNot Nothing AndAlso Not Tables("车辆出入库_车辆出入库Table1").Current.IsNull("出库时间") Then
             S = "textbox3|combobox2|datetimepicker3|datetimepicker4" & "|" & "checkedcombobox1"
             For Each ss In S.Split("|"c)
                 e.Form.Controls(ss).Enabled = False

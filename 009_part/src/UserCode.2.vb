@@ -126,8 +126,8 @@ Partial Public Module UserCode
         Tables("人事档案录入_Table3").Visible = False
 
 
-        ' The status combo is locked unless the employee's current status is already 离职.
-        If Tables("人事档案_人事档案Table1").Current.Item("职位状态") <> "离职" Then
+        ' The status combo is locked unless there is a current employee whose status is already 离职.
+        If Tables("人事档案_人事档案Table1").Current Is Nothing OrElse Tables("人事档案_人事档案Table1").Current.Item("职位状态") <> "离职" Then
             e.Form.Controls("ComboBox2").Enabled = False
         End If
 
@@ -136,8 +136,8 @@ Partial Public Module UserCode
         DataTables("人事档案录入_Table1").DataCols("劳动合同_到期").RaiseDataColChanged()
 
         ' More than 8 blank cells turns the completeness label red and 8 or fewer turns it blue;
-        ' for example, 9 blanks gives red and 8 gives blue.
-        If Tables("人事档案_人事档案Table1").Current.Item("空白单元格") > 8 Then
+        ' for example, 9 blanks gives red and 8 gives blue. With no current employee it is blue.
+        If Tables("人事档案_人事档案Table1").Current IsNot Nothing AndAlso Tables("人事档案_人事档案Table1").Current.Item("空白单元格") > 8 Then
             e.Form.Controls("label16").ForeColor = Color.Red
         Else
             e.Form.Controls("label16").ForeColor = Color.Blue
