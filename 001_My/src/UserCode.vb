@@ -53,7 +53,6 @@ Public Module UserCode
         If Not (frm.Name = "frmCommand" Or frm.Name = "frmCodeEditor") Then Return Nothing
 
         Dim spt As SplitContainer
-        Dim codebox As RichTextBox
 
         '主分隔窗口
         If frm.Name = "frmCommand" Then
@@ -67,8 +66,7 @@ Public Module UserCode
         End If
         '代码分隔窗口
         spt = CType(spt.Panel1.Controls("SplitContainer2"), SplitContainer)
-        codebox = CType(spt.Panel1.Controls("Editor"), RichTextBox)
-        Return codebox
+        Return CType(spt.Panel1.Controls("Editor"), RichTextBox)
     End Function
 
     ''' <summary>
@@ -80,9 +78,7 @@ Public Module UserCode
         ' Option Compare Text makes this Like case-insensitive. It stops a second header being
         ' added.
         If cd.Text Like "'名称*" Then Exit Sub
-        Dim tmp As String
-        tmp = "'名称:" & vbCrLf & "'用途:" & vbCrLf & "'参数:" & vbCrLf & "'作者:" & vbTab & Environ("ComputerName") & vbCrLf & "'时间:" & vbTab & Date.Now & vbCrLf & vbCrLf
-        cd.Text = tmp + cd.Text
+        cd.Text = "'名称:" & vbCrLf & "'用途:" & vbCrLf & "'参数:" & vbCrLf & "'作者:" & vbTab & Environ("ComputerName") & vbCrLf & "'时间:" & vbTab & Date.Now & vbCrLf & vbCrLf & cd.Text
     End Sub
 
     ''' <summary>
@@ -96,9 +92,7 @@ Public Module UserCode
         Dim lastline As Long = cd.GetLineFromCharIndex(cd.SelectionStart + cd.SelectionLength)
         Dim cdlines() As String = cd.Lines
         ' The button's Name picks the action. Unknown names change nothing.
-        Dim btnName As String = sender.Name
-
-        Select Case btnName
+        Select Case sender.Name
             Case "BtnNote"  '批量注释、取消注释
                 For i As Long = firstline To lastline
                     ' Each line toggles on its own, so a mixed selection flips each line
