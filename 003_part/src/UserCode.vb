@@ -7,10 +7,10 @@ Public Module UserCode
 
     Public Sub Click_1a6af7d2(ByVal e As Foxtable.ContextCommandEventArgs)
         ' Uses the selected column of the current row, so a row and a column must be selected.
-        Dim fdc As Col = Tables("考勤管理_考勤管理Table1").Cols(Tables("考勤管理_考勤管理Table1").ColSel)
+        Dim column As Col = Tables("考勤管理_考勤管理Table1").Cols(Tables("考勤管理_考勤管理Table1").ColSel)
         ' The title is built as person(combo1-combo2-converted column name) 星期 plus the first
         ' character of the column caption. An empty caption makes Substring throw.
-        Vars.Var("xxnrbt") = Tables("考勤管理_考勤管理Table1").Current("人员") & "(" & Forms("ERP界面").Controls("考勤管理ComboBox1").value & "-" & Forms("ERP界面").Controls("考勤管理ComboBox2").value & "-" & Functions.Execute("数值转换4", fdc.Name) & ")" & " 星期" & fdc.Caption.Substring(0, 1)
+        Vars.Var("xxnrbt") = Tables("考勤管理_考勤管理Table1").Current("人员") & "(" & Forms("ERP界面").Controls("考勤管理ComboBox1").value & "-" & Forms("ERP界面").Controls("考勤管理ComboBox2").value & "-" & Functions.Execute("数值转换4", column.Name) & ")" & " 星期" & column.Caption.Substring(0, 1)
         Forms("详细内容").open()
     End Sub
 
@@ -148,7 +148,6 @@ Public Module UserCode
             Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("业务员申请") = "批准战败"
 
         ElseIf Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("业务员申请") = "申请战胜" Then
-            Vars.Var("YXJB") = Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("意向级别")
             Vars.Var("YXJB") = Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("意向级别")
             Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("意向级别") = "O"
             Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("业务员申请") = "批准战胜"
