@@ -28,21 +28,21 @@ Public Module UserCode
 	        ctrl.Controls("_btnAnd").Text = "与"
 
 	        Dim cmb As ComboBox
-	        Dim col(), col2() As String
-	        col = New String() {"(Not Set)", "Equals", "Does Not Equals", "Is Greater than", "Is Less than", _
+	        Dim englishOperators(), chineseOperators() As String
+	        englishOperators = New String() {"(Not Set)", "Equals", "Does Not Equals", "Is Greater than", "Is Less than", _
 	                            "Is Greater than or Equal to", "Is Less than or Equal to", "Contains", "Does Not Contain", _
 	                            "Begins with", "Ends with"}
-	        col2 = New String() {"(不设置)", "等于", "不等于", "大于", "小于", "大于等于", "小于等于", "包含", "不包含", "开始于", "结束于"}
+	        chineseOperators = New String() {"(不设置)", "等于", "不等于", "大于", "小于", "大于等于", "小于等于", "包含", "不包含", "开始于", "结束于"}
 	        Dim Num, Num1 As Integer
 	        cmb = ctrl.Controls("_cmbOp1")
-	        For Num = 0 To UBound(col2)
-	            ' Items are replaced by position, so the order of col2 must match the combo's
+	        For Num = 0 To UBound(chineseOperators)
+	            ' Items are replaced by position, so the order of chineseOperators must match the combo's
 	            ' existing operator order. Any extra entries are skipped by the error handler.
-	            cmb.Items(Num) = col2(Num)
+	            cmb.Items(Num) = chineseOperators(Num)
 	        Next
 	        cmb = ctrl.Controls("_cmbOp2")
-	        For Num1 = 0 To UBound(col2)
-	            cmb.Items(Num1) = col2(Num1)
+	        For Num1 = 0 To UBound(chineseOperators)
+	            cmb.Items(Num1) = chineseOperators(Num1)
 	        Next
 	        ctrl = Nothing
 
