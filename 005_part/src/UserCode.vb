@@ -6,11 +6,10 @@ Imports Foxtable.GlobalProperties
 Public Module UserCode
 
     Public Sub DataColChanged(ByVal e As DataColEventArgs)
-        Dim a1 As Date = CDate(e.DataRow("劳动合同_签订时间"))
+        Dim StartDate As Date = CDate(e.DataRow("劳动合同_签订时间"))
         ' One day is added so that an end date on the last day of a year rolls into the next year,
         ' and that year is counted.
-        Dim a2 As Date = CDate(e.DataRow("劳动合同_结束时间")).Adddays(1)
-        Dim a3 As Date = Execute("服务器时间").Adddays(1)
+        Dim EndDate As Date = CDate(e.DataRow("劳动合同_结束时间")).Adddays(1)
         Select Case e.DataCol.Name
             Case "劳动合同_签订时间"
                 If e.DataRow("劳动合同_签订时间") > Execute("服务器时间") Then
@@ -36,7 +35,7 @@ Public Module UserCode
                                 ' DateDiff with "yyyy" subtracts only the year parts and ignores
                                 ' month and day. A start in one year and an end in the next gives
                                 ' 1, whatever the months.
-                                e.DataRow("劳动合同_合同期") = DateDiff("yyyy", a1, a2)
+                                e.DataRow("劳动合同_合同期") = DateDiff("yyyy", StartDate, EndDate)
                             End If
                         End If
                     End If
@@ -62,7 +61,7 @@ Public Module UserCode
                             e.DataRow("劳动合同_到期") = False
                             Exit Sub
                         Else
-                            e.DataRow("劳动合同_合同期") = DateDiff("yyyy", a1, a2)
+                            e.DataRow("劳动合同_合同期") = DateDiff("yyyy", StartDate, EndDate)
                         End If
                     End If
                 End If
