@@ -64,93 +64,87 @@ Public Module UserCode
 
     Function A数值转换(ByVal Args() As Object)
         'A数值转换(D1)，D1为任意单元格
-        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim str, chineseNumerals(), digits() As String
         Dim I As Integer
-        Dim ST As Double
         str = CStr(Args(0))
-        RMBDaxie = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
-        RMBFormat = New String(30) {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
-        For I = 0 To RMBDaxie.Length - 1
-            If RMBDaxie(I) = Args(0) Then
-                Return RMBFormat(I)
+        chineseNumerals = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
+        digits = New String(30) {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
+        For I = 0 To chineseNumerals.Length - 1
+            If chineseNumerals(I) = Args(0) Then
+                Return digits(I)
             End If
         Next
 
     End Function
 
     Function A数值转换1(ByVal Args() As Object)
-        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim str, chineseNumerals(), paddedDigits() As String
         Dim I As Integer
-        Dim ST As Double
         str = CStr(Args(0))
-        RMBFormat = New String(30) {"01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
-        RMBDaxie = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
-        For I = 0 To RMBFormat.Length - 1
+        paddedDigits = New String(30) {"01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
+        chineseNumerals = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
+        For I = 0 To paddedDigits.Length - 1
             ' Only zero-padded input matches here: "05" gives "五" but "5" gives Nothing. A整数转换
             ' takes unpadded digits.
-            If RMBFormat(I) = Args(0) Then
-                Return RMBDaxie(I)
+            If paddedDigits(I) = Args(0) Then
+                Return chineseNumerals(I)
             End If
         Next
     End Function
 
     Function A数值转换2(ByVal Args() As Object)
-        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim str, digits(), paddedDigits() As String
         Dim I As Integer
-        Dim ST As Double
         str = CStr(Args(0))
-        RMBDaxie = New String(8) {"1", "2", "3", "4", "5", "6", "7", "8", "9"}
-        RMBFormat = New String(8) {"01", "02", "03", "04", "05", "06", "07", "08", "09"}
-        For I = 0 To RMBDaxie.Length - 1
+        digits = New String(8) {"1", "2", "3", "4", "5", "6", "7", "8", "9"}
+        paddedDigits = New String(8) {"01", "02", "03", "04", "05", "06", "07", "08", "09"}
+        For I = 0 To digits.Length - 1
             ' Only 1 to 9 are padded; "10" and above return Nothing instead of being passed
             ' through.
-            If RMBDaxie(I) = Args(0) Then
-                Return RMBFormat(I)
+            If digits(I) = Args(0) Then
+                Return paddedDigits(I)
             End If
         Next
     End Function
 
     Function A数值转换3(ByVal Args() As Object)
-        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim str, paddedDigits(), digits() As String
         Dim I As Integer
-        Dim ST As Double
         str = CStr(Args(0))
-        RMBDaxie = New String(8) {"01", "02", "03", "04", "05", "06", "07", "08", "09"}
-        RMBFormat = New String(8) {"1", "2", "3", "4", "5", "6", "7", "8", "9"}
-        For I = 0 To RMBDaxie.Length - 1
+        paddedDigits = New String(8) {"01", "02", "03", "04", "05", "06", "07", "08", "09"}
+        digits = New String(8) {"1", "2", "3", "4", "5", "6", "7", "8", "9"}
+        For I = 0 To paddedDigits.Length - 1
             ' Only "01" to "09" are mapped; "10" and above return Nothing.
-            If RMBDaxie(I) = Args(0) Then
-                Return RMBFormat(I)
+            If paddedDigits(I) = Args(0) Then
+                Return digits(I)
             End If
         Next
     End Function
 
     Function A数值转换4(ByVal Args() As Object)
-        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim str, chineseNumerals(), paddedDigits() As String
         Dim I As Integer
-        Dim ST As Double
         str = CStr(Args(0))
-        RMBDaxie = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
-        RMBFormat = New String(30) {"01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
-        For I = 0 To RMBDaxie.Length - 1
+        chineseNumerals = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
+        paddedDigits = New String(30) {"01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
+        For I = 0 To chineseNumerals.Length - 1
             ' Always yields two digits, for example "三" gives "03" and "二十" gives "20".
-            If RMBDaxie(I) = Args(0) Then
-                Return RMBFormat(I)
+            If chineseNumerals(I) = Args(0) Then
+                Return paddedDigits(I)
             End If
         Next
     End Function
 
     Function A整数转换(ByVal Args() As Object)
-        Dim str, RMBDaxie(), RMBFormat() As String
+        Dim str, chineseNumerals(), digits() As String
         Dim I As Integer
-        Dim ST As Double
         str = CStr(Args(0))
-        RMBFormat = New String(30) {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
-        RMBDaxie = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
-        For I = 0 To RMBFormat.Length - 1
+        digits = New String(30) {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12", "13", "14", "15", "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", "31"}
+        chineseNumerals = New String(30) {"一", "二", "三", "四", "五", "六", "七", "八", "九", "十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "二十一", "二十二", "二十三", "二十四", "二十五", "二十六", "二十七", "二十八", "二十九", "三十", "三十一"}
+        For I = 0 To digits.Length - 1
             ' Only unpadded digits match: "5" gives "五", while "05" gives Nothing.
-            If RMBFormat(I) = Args(0) Then
-                Return RMBDaxie(I)
+            If digits(I) = Args(0) Then
+                Return chineseNumerals(I)
             End If
         Next
     End Function
