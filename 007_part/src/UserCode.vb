@@ -44,9 +44,9 @@ Public Module UserCode
 				Dim Dt As DataTable = sql.ExecuteReader
 				' The region is matched on the first six digits of the ID number. If nothing
 				' matches, 籍贯 keeps its old value.
-				Dim NewRow As DataRow = Dt.Find("身份证前六位 = '" & Strings.Left(e.DataRow.Item("身份证号码"), 6) & "'")
-				If NewRow IsNot Nothing Then
-					e.DataRow.Item("籍贯") = NewRow.Item("省") & NewRow.Item("市") & NewRow.Item("区县")
+				Dim RegionRow As DataRow = Dt.Find("身份证前六位 = '" & Strings.Left(e.DataRow.Item("身份证号码"), 6) & "'")
+				If RegionRow IsNot Nothing Then
+					e.DataRow.Item("籍贯") = RegionRow.Item("省") & RegionRow.Item("市") & RegionRow.Item("区县")
 				End If
 			End If
 		End If
@@ -59,14 +59,14 @@ Public Module UserCode
 			e.DataRow.Item("工龄") = Nothing
 		Else
 
-			Dim sDate1 As Date = e.DataRow.Item("入职时间")
+			Dim HireDate As Date = e.DataRow.Item("入职时间")
 			' Adding one day counts the leave day itself in the service length.
-			Dim sDate2 As Date = e.DataRow.Item("离职时间").Adddays(1)
-			Dim sDate3 As Date
-			Dim sdate5 As String
-			Dim TempInt, TempInt2, TempInt3 As Integer
+			Dim LeaveDate As Date = e.DataRow.Item("离职时间").Adddays(1)
+			Dim TodayDate As Date
+			Dim Seniority As String
+			Dim Years, Months, Days As Integer
 			' Adding one day counts today as served while the employee has not left.
-			sDate3 = Functions.Execute("服务器时间").Adddays(1)
+			TodayDate = Functions.Execute("服务器时间").Adddays(1)
 
 			Select Case e.DataCol.Name
 				Case "入职时间"
@@ -82,38 +82,38 @@ Public Module UserCode
 							' Whole years and months are stepped back by one when adding them
 							' overshoots the end date, and the days are what is left after that.
 							' For example, 1 year, 2 months and 6 days gives "1年2月6天".
-							TempInt = DateDiff("yyyy", sDate1, sDate2)
-							TempInt2 = DateDiff("m", sDate1, sDate2)
-							TempInt3 = DateDiff("d", sDate1, sDate2)
-							If sDate1.AddYears(TempInt) > sDate2 Then
-								TempInt = TempInt - 1
+							Years = DateDiff("yyyy", HireDate, LeaveDate)
+							Months = DateDiff("m", HireDate, LeaveDate)
+							Days = DateDiff("d", HireDate, LeaveDate)
+							If HireDate.AddYears(Years) > LeaveDate Then
+								Years = Years - 1
 							End If
-							If sDate1.AddMonths(TempInt2) > sDate2 Then
-								TempInt2 = TempInt2 - 1
+							If HireDate.AddMonths(Months) > LeaveDate Then
+								Months = Months - 1
 							End If
-							TempInt2 = TempInt2 - 12 * TempInt
-							TempInt3 = TempInt3 - DateDiff("d", sDate1, sDate1.AddMonths(TempInt * 12 + TempInt2))
+							Months = Months - 12 * Years
+							Days = Days - DateDiff("d", HireDate, HireDate.AddMonths(Years * 12 + Months))
 
-							sdate5 = TempInt & "年" & TempInt2 & "月"
-							sdate5 = sdate5 & TempInt3 & "天"
-							e.DataRow.item("工龄") = sdate5
+							Seniority = Years & "年" & Months & "月"
+							Seniority = Seniority & Days & "天"
+							e.DataRow.item("工龄") = Seniority
 						End If
 					ElseIf Not e.DataRow.isnull("入职时间") And e.DataRow.isnull("离职时间") Then
-						TempInt = DateDiff("yyyy", sDate1, sDate3)
-						TempInt2 = DateDiff("m", sDate1, sDate3)
-						TempInt3 = DateDiff("d", sDate1, sDate3)
-						If sDate1.AddYears(TempInt) > sDate3 Then
-							TempInt = TempInt - 1
+						Years = DateDiff("yyyy", HireDate, TodayDate)
+						Months = DateDiff("m", HireDate, TodayDate)
+						Days = DateDiff("d", HireDate, TodayDate)
+						If HireDate.AddYears(Years) > TodayDate Then
+							Years = Years - 1
 						End If
-						If sDate1.AddMonths(TempInt2) > sDate3 Then
-							TempInt2 = TempInt2 - 1
+						If HireDate.AddMonths(Months) > TodayDate Then
+							Months = Months - 1
 						End If
-						TempInt2 = TempInt2 - 12 * TempInt
-						TempInt3 = TempInt3 - DateDiff("d", sDate1, sDate1.AddMonths(TempInt * 12 + TempInt2))
+						Months = Months - 12 * Years
+						Days = Days - DateDiff("d", HireDate, HireDate.AddMonths(Years * 12 + Months))
 
-						sdate5 = TempInt & "年" & TempInt2 & "月"
-						sdate5 = sdate5 & TempInt3 & "天"
-						e.DataRow.item("工龄") = sdate5
+						Seniority = Years & "年" & Months & "月"
+						Seniority = Seniority & Days & "天"
+						e.DataRow.item("工龄") = Seniority
 					End If
 
 				Case "离职时间"
@@ -125,38 +125,38 @@ Public Module UserCode
 							e.DataRow.Item("离职时间") = Nothing
 							e.DataRow.Item("工龄") = Nothing
 						Else
-							TempInt = DateDiff("yyyy", sDate1, sDate2)
-							TempInt2 = DateDiff("m", sDate1, sDate2)
-							TempInt3 = DateDiff("d", sDate1, sDate2)
-							If sDate1.AddYears(TempInt) > sDate2 Then
-								TempInt = TempInt - 1
+							Years = DateDiff("yyyy", HireDate, LeaveDate)
+							Months = DateDiff("m", HireDate, LeaveDate)
+							Days = DateDiff("d", HireDate, LeaveDate)
+							If HireDate.AddYears(Years) > LeaveDate Then
+								Years = Years - 1
 							End If
-							If sDate1.AddMonths(TempInt2) > sDate2 Then
-								TempInt2 = TempInt2 - 1
+							If HireDate.AddMonths(Months) > LeaveDate Then
+								Months = Months - 1
 							End If
-							TempInt2 = TempInt2 - 12 * TempInt
-							TempInt3 = TempInt3 - DateDiff("d", sDate1, sDate1.AddMonths(TempInt * 12 + TempInt2))
+							Months = Months - 12 * Years
+							Days = Days - DateDiff("d", HireDate, HireDate.AddMonths(Years * 12 + Months))
 
-							sdate5 = TempInt & "年" & TempInt2 & "月"
-							sdate5 = sdate5 & TempInt3 & "天"
-							e.DataRow.item("工龄") = sdate5
+							Seniority = Years & "年" & Months & "月"
+							Seniority = Seniority & Days & "天"
+							e.DataRow.item("工龄") = Seniority
 						End If
 					ElseIf e.DataRow.isnull("离职时间") And Not e.DataRow.isnull("入职时间") Then
-						TempInt = DateDiff("yyyy", sDate1, sDate3)
-						TempInt2 = DateDiff("m", sDate1, sDate3)
-						TempInt3 = DateDiff("d", sDate1, sDate3)
-						If sDate1.AddYears(TempInt) > sDate3 Then
-							TempInt = TempInt - 1
+						Years = DateDiff("yyyy", HireDate, TodayDate)
+						Months = DateDiff("m", HireDate, TodayDate)
+						Days = DateDiff("d", HireDate, TodayDate)
+						If HireDate.AddYears(Years) > TodayDate Then
+							Years = Years - 1
 						End If
-						If sDate1.AddMonths(TempInt2) > sDate3 Then
-							TempInt2 = TempInt2 - 1
+						If HireDate.AddMonths(Months) > TodayDate Then
+							Months = Months - 1
 						End If
-						TempInt2 = TempInt2 - 12 * TempInt
-						TempInt3 = TempInt3 - DateDiff("d", sDate1, sDate1.AddMonths(TempInt * 12 + TempInt2))
+						Months = Months - 12 * Years
+						Days = Days - DateDiff("d", HireDate, HireDate.AddMonths(Years * 12 + Months))
 
-						sdate5 = TempInt & "年" & TempInt2 & "月"
-						sdate5 = sdate5 & TempInt3 & "天"
-						e.DataRow.item("工龄") = sdate5
+						Seniority = Years & "年" & Months & "月"
+						Seniority = Seniority & Days & "天"
+						e.DataRow.item("工龄") = Seniority
 					End If
 
 				' The 离 flag is 1 only while the status is 离职.
@@ -218,28 +218,28 @@ Public Module UserCode
 	Sub CurrentChanged(e As TableEventArgs)
 		If Foxtable.GlobalProperties.Forms("人事档案录入").Opened Then
 
-			Dim MaterialTable As Table = GlobalProperties.Tables("人事档案录入_Table1")
-			Dim RewardTable As Table = GlobalProperties.Tables("人事档案录入_Table2")
+			Dim ContractTable As Table = GlobalProperties.Tables("人事档案录入_Table1")
+			Dim MaterialTable As Table = GlobalProperties.Tables("人事档案录入_Table2")
 			Dim ViolationTable As Table = GlobalProperties.Tables("人事档案录入_Table3")
-			Dim WorkTabel As Table = GlobalProperties.Tables("人事档案录入_Table4")
+			Dim WorkTable As Table = GlobalProperties.Tables("人事档案录入_Table4")
 			Dim EducationTable As Table = GlobalProperties.Tables("人事档案录入_Table5")
 			Dim FamilyTable As Table = GlobalProperties.Tables("人事档案录入_Table6")
 
 			With e.Table
 				If .Current Is Nothing Then
 					' A filter of "False" shows no detail rows when there is no current record.
+					ContractTable.Filter = "False"
 					MaterialTable.Filter = "False"
-					RewardTable.Filter = "False"
 					ViolationTable.Filter = "False"
-					WorkTabel.Filter = "False"
+					WorkTable.Filter = "False"
 					EducationTable.Filter = "False"
 					FamilyTable.Filter = "False"
 				Else
 					' Every detail table is filtered by the current 工号 through its own key column.
-					RewardTable.Filter = "物品领用_编号 = '" & .Current("工号") & "'"
-					MaterialTable.Filter = "劳动合同_工号 = '" & .Current("工号") & "'"
+					MaterialTable.Filter = "物品领用_编号 = '" & .Current("工号") & "'"
+					ContractTable.Filter = "劳动合同_工号 = '" & .Current("工号") & "'"
 					ViolationTable.Filter = "交通违章记录_编号 = '" & .Current("工号") & "'"
-					WorkTabel.Filter = "工作经历_编号 = '" & .Current("工号") & "'"
+					WorkTable.Filter = "工作经历_编号 = '" & .Current("工号") & "'"
 					EducationTable.Filter = "教育经历_编号 = '" & .Current("工号") & "'"
 					FamilyTable.Filter = "家庭关系_编号 = '" & .Current("工号") & "'"
 				End If
@@ -263,30 +263,30 @@ Public Module UserCode
 
 	Sub DoubleClick(e As RowColEventArgs)
 		If e.Col.Name = "合" Then
-			GlobalProperties.Forms("劳动合同").Open(2147483647, 2147483647)
+			GlobalProperties.Forms("劳动合同").Open(Integer.MaxValue, Integer.MaxValue)
 
 		ElseIf e.Col.Name = "离" Then
 			If GlobalProperties.Tables("人事档案_人事档案Table1").Current("职位状态") = "离职" Then
 				MessageBox.Show("该员工已离职!")
 			Else
-				GlobalProperties.Forms("离退录入").Open(2147483647, 2147483647)
+				GlobalProperties.Forms("离退录入").Open(Integer.MaxValue, Integer.MaxValue)
 			End If
 		ElseIf e.Col.Name = "调" Then
-			GlobalProperties.Forms("人事调动录入").Open(2147483647, 2147483647)
+			GlobalProperties.Forms("人事调动录入").Open(Integer.MaxValue, Integer.MaxValue)
 		Else
-			GlobalProperties.Forms("人事档案录入").Open(2147483647, 2147483647)
+			GlobalProperties.Forms("人事档案录入").Open(Integer.MaxValue, Integer.MaxValue)
 		End If
 	End Sub
 
 	Sub BeforeAttachFile(e As BeforeAttachFileEvents)
-		Dim FileColName,Difference As String
+		Dim FileColName,RequiredFields As String
 		Dim MyDataRow As Row
 		FileColName = e.DataCol.Name
 		Select Case FileColName
 			Case "员工照片"
-				Difference = "区域|部门|岗位"
+				RequiredFields = "区域|部门|岗位"
 				MyDataRow = GlobalProperties.Tables("人事档案_人事档案Table1").Current
-				For Each StrName As String In Difference.Split("|")
+				For Each StrName As String In RequiredFields.Split("|")
 					' Every missing field is reported, not just the first one.
 					If MyDataRow.IsNull(StrName) Then
 						MessageBox.Show("【" & StrName & "】未填写", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
