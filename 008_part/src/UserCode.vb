@@ -61,19 +61,15 @@ Public Module UserCode
             ' This exits the whole handler, so the detail filters below are left as they are.
             If e.Table.Current Is Nothing Then Exit Sub
             If Forms("ERP界面").Controls("ERP界面tabcontrol3").Selectedpage.name = "A卡录入与审查" Then
-                Dim btnenabled As Boolean
-                btnenabled = Functions.Execute("shouquan", "销售管理", "A卡管理", "A卡录入") And Tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "批准删除"
-                Forms("ERP界面").Controls("A卡录入与审查Button17").enabled = btnenabled
+                Forms("ERP界面").Controls("A卡录入与审查Button17").enabled = Functions.Execute("shouquan", "销售管理", "A卡管理", "A卡录入") And Tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "批准删除"
             End If
         End If
         If Forms("A卡录入").Opened = True Then
             If Tables("A卡录入与审查_A卡录入与审查table2").Current IsNot Nothing Then
                 s = "label11|TextBox2|DropBox3|label3|textbox3|label5|label4|DropBox4|label7|combobox2|button7"
                 lock = CBool(Tables("A卡录入与审查_A卡录入与审查table2").Current("客户资料锁定"))
-                ' For Each splits s only once, so reusing s as the loop variable does not change
-                ' the list.
-                For Each s In s.Split("|"c)
-                    Forms("A卡录入").Controls(s).Enabled = Not lock
+                For Each name As String In s.Split("|"c)
+                    Forms("A卡录入").Controls(name).Enabled = Not lock
                 Next
                 '各个按钮状态
                 If Tables("A卡录入与审查_A卡录入与审查table2").Current.IsNull("业务员申请") = True Then
