@@ -44,7 +44,7 @@ End Sub
 	Dim 截止时间 As Date = Functions.Execute("服务器时间")
 
     Dim 比较时间 As Date
-	Dim iYear1 As Integer
+	Dim 月数 As Integer
 
     Select Case e.DataCol.Name
         Case "入库时间"
@@ -63,31 +63,31 @@ End Sub
 					' gives 2, but Mar 15 is past Mar 10, so the months become 1.
 					' A vehicle that has left is measured to its exit date.
 					截止时间 = 出库时间
-					iYear1 = DateDiff("m", 入库时间, 截止时间)
-					比较时间 =入库时间.AddMonths( iYear1)
-					iYear1 = iYear1-IIf(截止时间 < 比较时间, 1, 0)
-					If (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays = 0 Then
-						e.DataRow("库存时间") = iYear1
-					ElseIf (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays > 9 Then
+					月数 = DateDiff("m", 入库时间, 截止时间)
+					比较时间 =入库时间.AddMonths( 月数)
+					月数 = 月数-IIf(截止时间 < 比较时间, 1, 0)
+					If (截止时间 - 入库时间.AddMonths(月数)).TotalDays = 0 Then
+						e.DataRow("库存时间") = 月数
+					ElseIf (截止时间 - 入库时间.AddMonths(月数)).TotalDays > 9 Then
 						' Stored as months.days. Jan 15 to Mar 20 gives 2 months and 5 days, which
 						' becomes 2.05.
-						e.DataRow("库存时间") = CSng(iYear1 & "." & (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays)
+						e.DataRow("库存时间") = CSng(月数 & "." & (截止时间 - 入库时间.AddMonths(月数)).TotalDays)
 					Else
 						' Days 1 to 9 are padded with 0, so 5 days reads as .05, not .5, and
 						' cannot be mistaken for 50 days.
-						e.DataRow("库存时间") = CSng(iYear1 & ".0" & (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays)
+						e.DataRow("库存时间") = CSng(月数 & ".0" & (截止时间 - 入库时间.AddMonths(月数)).TotalDays)
 					End If
 				End If
 				ElseIf e.DataRow.IsNull("入库时间")=False And e.DataRow.IsNull("出库时间")=True Then
-                    iYear1 = DateDiff("m", 入库时间, 截止时间)
-                    比较时间 = 入库时间.AddMonths(iYear1)
-                    iYear1 = iYear1 - IIf(截止时间 < 比较时间, 1, 0)
-                    If (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays = 0 Then
-                        e.DataRow("库存时间") = iYear1
-                    ElseIf (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays > 9 Then
-                        e.DataRow("库存时间") = CSng(iYear1 & "." & (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays)
+                    月数 = DateDiff("m", 入库时间, 截止时间)
+                    比较时间 = 入库时间.AddMonths(月数)
+                    月数 = 月数 - IIf(截止时间 < 比较时间, 1, 0)
+                    If (截止时间 - 入库时间.AddMonths(月数)).TotalDays = 0 Then
+                        e.DataRow("库存时间") = 月数
+                    ElseIf (截止时间 - 入库时间.AddMonths(月数)).TotalDays > 9 Then
+                        e.DataRow("库存时间") = CSng(月数 & "." & (截止时间 - 入库时间.AddMonths(月数)).TotalDays)
                     Else
-                        e.DataRow("库存时间") = CSng(iYear1 & ".0" & (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays)
+                        e.DataRow("库存时间") = CSng(月数 & ".0" & (截止时间 - 入库时间.AddMonths(月数)).TotalDays)
                     End If
                 End If
 
@@ -98,15 +98,15 @@ End Sub
 				' With no entry date there is no storage duration.
 				e.DataRow("库存时间") = Nothing
 			ElseIf e.DataRow.IsNull("出库时间") Then
-                iYear1 = DateDiff("m", 入库时间, 截止时间)
-                    比较时间 = 入库时间.AddMonths(iYear1)
-                    iYear1 = iYear1 - IIf(截止时间 < 比较时间, 1, 0)
-                    If (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays = 0 Then
-                        e.DataRow("库存时间") = iYear1
-                    ElseIf (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays > 9 Then
-                        e.DataRow("库存时间") = CSng(iYear1 & "." & (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays)
+                月数 = DateDiff("m", 入库时间, 截止时间)
+                    比较时间 = 入库时间.AddMonths(月数)
+                    月数 = 月数 - IIf(截止时间 < 比较时间, 1, 0)
+                    If (截止时间 - 入库时间.AddMonths(月数)).TotalDays = 0 Then
+                        e.DataRow("库存时间") = 月数
+                    ElseIf (截止时间 - 入库时间.AddMonths(月数)).TotalDays > 9 Then
+                        e.DataRow("库存时间") = CSng(月数 & "." & (截止时间 - 入库时间.AddMonths(月数)).TotalDays)
                     Else
-                        e.DataRow("库存时间") = CSng(iYear1 & ".0" & (截止时间 - 入库时间.AddMonths(iYear1)).TotalDays)
+                        e.DataRow("库存时间") = CSng(月数 & ".0" & (截止时间 - 入库时间.AddMonths(月数)).TotalDays)
                     End If
 				ElseIf e.DataRow.IsNull("出库时间")=False And e.DataRow.IsNull("入库时间")=False Then
                 If e.DataRow("出库时间") < e.DataRow("入库时间") Then
@@ -117,15 +117,15 @@ End Sub
 
                     ' With an exit date, storage is measured to that date instead of the server
                     ' time.
-                    iYear1 = DateDiff("m", 入库时间, 出库时间)
-                    比较时间 = 入库时间.AddMonths(iYear1)
-                    iYear1 = iYear1 - IIf(出库时间 < 比较时间, 1, 0)
-                    If (出库时间 - 入库时间.AddMonths(iYear1)).TotalDays = 0 Then
-                        e.DataRow("库存时间") = iYear1
-                    ElseIf (出库时间 - 入库时间.AddMonths(iYear1)).TotalDays > 9 Then
-                        e.DataRow("库存时间") = CSng(iYear1 & "." & (出库时间 - 入库时间.AddMonths(iYear1)).TotalDays)
+                    月数 = DateDiff("m", 入库时间, 出库时间)
+                    比较时间 = 入库时间.AddMonths(月数)
+                    月数 = 月数 - IIf(出库时间 < 比较时间, 1, 0)
+                    If (出库时间 - 入库时间.AddMonths(月数)).TotalDays = 0 Then
+                        e.DataRow("库存时间") = 月数
+                    ElseIf (出库时间 - 入库时间.AddMonths(月数)).TotalDays > 9 Then
+                        e.DataRow("库存时间") = CSng(月数 & "." & (出库时间 - 入库时间.AddMonths(月数)).TotalDays)
                     Else
-                        e.DataRow("库存时间") = CSng(iYear1 & ".0" & (出库时间 - 入库时间.AddMonths(iYear1)).TotalDays)
+                        e.DataRow("库存时间") = CSng(月数 & ".0" & (出库时间 - 入库时间.AddMonths(月数)).TotalDays)
                     End If
                 End If
 				ElseIf e.DataRow.IsNull("出库时间")=False And e.DataRow.IsNull("入库时间")=True Then
