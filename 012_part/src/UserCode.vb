@@ -6,11 +6,11 @@ Public Module UserCode
 
     Public Sub PrepareEdit(ByVal e As Foxtable.RowColEventArgs)
         If Not "|工号|年份|月份|人员|部门|出勤|事假1|迟到1|迟到2|迟到3|迟到4|迟到5|早退|出勤率|".Contains("|"+e.Col.Name+"|") Then
-            CType(Foxtable.GlobalProperties.Tables("考勤管理_考勤管理Table1").Cols(e.Col.Name),Foxtable.Col).ComboList = "事|旷|迟|早|公|补|调"
+            Foxtable.GlobalProperties.Tables("考勤管理_考勤管理Table1").Cols(e.Col.Name).ComboList = "事|旷|迟|早|公|补|调"
         End If        
         ' Typing is turned off in every column, so values come only from the list.
         For Each DataCol As Foxtable.DataCol In Foxtable.GlobalProperties.DataTables("考勤管理_考勤管理Table1").DataCols
-           CType(Foxtable.GlobalProperties.Tables("考勤管理_考勤管理Table1").Cols(DataCol.Name),Foxtable.Col).AllowDirectType =False    
+           Foxtable.GlobalProperties.Tables("考勤管理_考勤管理Table1").Cols(DataCol.Name).AllowDirectType =False    
         Next
     End Sub
     Public Sub DataColChanging(ByVal e As Foxtable.DataColEventArgs)
@@ -57,9 +57,9 @@ Public Module UserCode
         End if
     End Sub
     Public Sub BeforeShowContextMenu(ByVal e As Foxtable.BeforeShowContextMenuEventArgs)
-      If e.HitType=2 Then
+      If e.HitType=Foxtable.HitTypeEnum.Cell Then
         e.ContextMenu = Foxtable.GlobalProperties.ContextMenus("考勤右键功能") 
-      ElseIf e.HitType=0 Then
+      ElseIf e.HitType=Foxtable.HitTypeEnum.None Then
         e.ContextMenu = Foxtable.GlobalProperties.ContextMenus("考勤右键功能")
       End If
     End Sub
