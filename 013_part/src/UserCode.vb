@@ -5,9 +5,8 @@ Public Module UserCode '用户代码模块名称不可改动。
 
     '将此方法声明为DataColChanged中的代码会在更改字段的值时发生。
     Public Sub DataColChanged(ByVal e As Foxtable.DataColEventArgs)        
-        Dim StartData As Date = e.DataRow("劳动合同_签订时间")
-        Dim EndData As Date = CDate(e.DataRow("劳动合同_结束时间")).Adddays(1)
-        Dim TodayDate As Date = Functions.Execute("服务器时间").Adddays(1)
+        Dim StartDate As Date = e.DataRow("劳动合同_签订时间")
+        Dim EndDate As Date = CDate(e.DataRow("劳动合同_结束时间")).Adddays(1)
         Select Case e.DataCol.Name
             Case "劳动合同_签订时间"
                 If e.DataRow("劳动合同_签订时间") > Functions.Execute("服务器时间") Then
@@ -29,7 +28,7 @@ Public Module UserCode '用户代码模块名称不可改动。
                     ' one day to the end date makes a term ending the day before an anniversary
                     ' count fully. Example: 2020-07-01 to 2023-06-30 becomes 2023-07-01, which
                     ' gives 3.
-                    e.DataRow("劳动合同_合同期") = DateDiff("yyyy",StartData ,EndData)'计算合同期
+                    e.DataRow("劳动合同_合同期") = DateDiff("yyyy",StartDate ,EndDate)'计算合同期
                 End If
                 
             Case "劳动合同_结束时间"
@@ -53,7 +52,7 @@ Public Module UserCode '用户代码模块名称不可改动。
                             ' Leaving here skips enabling button3 for a rejected end date.
                             Exit Sub
                         End If
-                        e.DataRow("劳动合同_合同期") = DateDiff("yyyy",StartData, EndData) '计算合同期
+                        e.DataRow("劳动合同_合同期") = DateDiff("yyyy",StartDate, EndDate) '计算合同期
                     End If
                 End If
                 
