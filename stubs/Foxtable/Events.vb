@@ -209,8 +209,8 @@ Public Class RibbonButtonEventArgs
 End Class
 
 Namespace Global
-    ' Part 009's UserCode.20.vb imports System.Windows.Forms and Foxtable and names the argument
-    ' ControlEventArgs bare: the host's own type, found first in the global namespace.
+    ' Part 009's UserCode.ff1e8970-ffca6f96.vb imports System.Windows.Forms and Foxtable and names
+    ' the argument ControlEventArgs bare: the host's own type, found first in the global namespace.
     Public Class ControlEventArgs
         Inherits Foxtable.ControlEventArgs
         Public Sub New(f As Foxtable.WinForm.Form, sender As Object)
