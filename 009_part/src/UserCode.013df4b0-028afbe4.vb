@@ -45,8 +45,8 @@ Partial Public Module UserCode
     Sub AfterLoad_0210864e(ByVal e As Foxtable.FormEventArgs)
         Dim bm As String = ProjectConfig.GetConfigValue("bm", "")
 
-        Dim dbrz As New DataTableBuilder("视图")
-        dbrz.Build()
+        Dim builder As New DataTableBuilder("视图")
+        builder.Build()
         GlobalProperties.DataTables("视图").Fill("Select * From {视图} where 工号 = '" & Replace(Functions.Execute("登录用户人事信息")("工号") & "", "'", "''") & "' And 表名 = '" & Replace(bm, "'", "''") & "'", "华泰内控系统-ERP", False)
 
         e.Form.Controls("listbox1").Combolist = GlobalProperties.DataTables("视图").GetComboListString("视图名", "", "")
@@ -58,22 +58,22 @@ Partial Public Module UserCode
     End Sub
 
     Sub Click_028afbe4(ByVal e As Foxtable.ControlEventArgs)
-        Dim DataString As String = "检查日期|检查人员|责任人|考核序号|考核内容|检查结果|应审核者"
-        For Each StrTmp As String In DataString.Split("|")
-            If GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current.IsNull(StrTmp) = True Then
-                MessageBox.Show("【" & StrTmp & "】未填写,无法保存!")
+        Dim RequiredFields As String = "检查日期|检查人员|责任人|考核序号|考核内容|检查结果|应审核者"
+        For Each field As String In RequiredFields.Split("|")
+            If GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current.IsNull(field) = True Then
+                MessageBox.Show("【" & field & "】未填写,无法保存!")
                 Exit Sub
             End If
         Next
         If GlobalProperties.Forms("绩效录入与审查").Opened = True Then
-            Dim Label4 As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label40")
-            Dim Label6 As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label41")
-            Label4.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
+            Dim TodayLabel As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label40")
+            Dim EarlierLabel As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label41")
+            TodayLabel.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
                                                                                                "审核状态 = 0 and [录入时间] >= #" & Functions.Execute("服务器时间") & "#")
-            Label6.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
+            EarlierLabel.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
                                                                                                "审核状态 = 0 and [录入时间] < #" & Functions.Execute("服务器时间") & "#")
             GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current.Save()
-            e.Sender.Enabled = 0
+            e.Sender.Enabled = False
         End If
         Dim Label40 As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label40")
         Dim Label41 As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label41")
@@ -81,14 +81,14 @@ Partial Public Module UserCode
         Dim Label50 As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label50")
         Dim Label51 As WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label51")
 
-        Dim DayReally As Integer
-        Dim KssweekDate As Date
+        Dim wk As Integer
+        Dim KsWeekDate As Date
         Dim JsweekDate As Date
         Dim KsMonthDate As Date
         Dim JsMonthDate As Date
-        DayReally = Functions.Execute("服务器时间").DayOfWeek
-        KssweekDate = IIf(DayReally = 0, Functions.Execute("服务器时间").Adddays(DayReally - 6), Functions.Execute("服务器时间").Adddays(1 - DayReally))
-        JsweekDate = IIf(DayReally = 0, Functions.Execute("服务器时间").Adddays(DayReally), Functions.Execute("服务器时间").Adddays(7 - DayReally))
+        wk = Functions.Execute("服务器时间").DayOfWeek
+        KsWeekDate = IIf(wk = 0, Functions.Execute("服务器时间").Adddays(wk - 6), Functions.Execute("服务器时间").Adddays(1 - wk))
+        JsweekDate = IIf(wk = 0, Functions.Execute("服务器时间").Adddays(wk), Functions.Execute("服务器时间").Adddays(7 - wk))
         KsMonthDate = New Date(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, 1)
         JsMonthDate = New Date(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, Date.DaysInMonth(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").Month))
         Label40.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
@@ -98,7 +98,7 @@ Partial Public Module UserCode
         LabelA.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
                                                                                              "[审核时间] = #" & Functions.Execute("服务器时间") & "#")
         Label50.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
-                                                                                               "[审核时间] > #" & KssweekDate.AddDays(-1) & "# And [审核时间] < #" & JsweekDate.AddDays(1) & "#")
+                                                                                               "[审核时间] > #" & KsWeekDate.AddDays(-1) & "# And [审核时间] < #" & JsweekDate.AddDays(1) & "#")
         Label51.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", _
                                                              "[审核时间] > #" & KsMonthDate.AddDays(-1) & "# And [审核时间] < #" & JsMonthDate.AddDays(1) & "#")
     End Sub

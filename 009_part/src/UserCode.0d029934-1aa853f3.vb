@@ -226,7 +226,6 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_14ef7ed8(ByVal e As Foxtable.ControlEventArgs) '绩效考核录入 - 筛选
-        Dim DayOfWeek As Integer = Functions.Execute("服务器时间").DayOfWeek
         Dim FirstDate As New DateTime(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, 1)
         Dim LastDate As New DateTime(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, DateTime.DaysInMonth(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").Month))
         ' The bounds are exclusive, so widening by one day on each side keeps the whole month. For

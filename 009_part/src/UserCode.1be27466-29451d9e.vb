@@ -28,26 +28,26 @@ Partial Public Module UserCode
 
     '在各文本列中模糊查找并筛选
     Public Sub Click_1c58d843(ByVal e As Foxtable.ControlEventArgs)
-        Dim splistwywc As String
-        Dim textboxfl As String
-        Dim sushezhi As Foxtable.Col
-        splistwywc = Forms("ERP界面").Controls("人事调动TextBox1").Value
-        For Each sushezhi In Tables("人事调动_人事调动Table1").Cols
+        Dim searchText As String
+        Dim filter As String
+        Dim col As Foxtable.Col
+        searchText = Forms("ERP界面").Controls("人事调动TextBox1").Value
+        For Each col In Tables("人事调动_人事调动Table1").Cols
             ' Date, boolean and numeric columns are skipped, so only text columns join the Like
             ' filter.
-            If sushezhi.DataCol.IsDate OrElse sushezhi.DataCol.IsBoolean Then
+            If col.DataCol.IsDate OrElse col.DataCol.IsBoolean Then
                 Continue For
-            ElseIf sushezhi.DataCol.IsNumeric Then
+            ElseIf col.DataCol.IsNumeric Then
                 Continue For
             End If
             ' The first text column adds no leading " Or ", because the uninitialised string
             ' compares as empty.
-            If textboxfl > "" Then textboxfl = textboxfl + " Or "
+            If filter > "" Then filter = filter + " Or "
             ' Single quotes in the search text are doubled so the text stays inside the quoted
             ' Like pattern.
-            textboxfl = textboxfl + "[" & sushezhi.Name & "] Like '*" & Replace(splistwywc, "'", "''") & "*'"
+            filter = filter + "[" & col.Name & "] Like '*" & Replace(searchText, "'", "''") & "*'"
         Next
-        Tables("人事调动_人事调动Table1").Filter = textboxfl
+        Tables("人事调动_人事调动Table1").Filter = filter
     End Sub
 
 #End Region
@@ -98,26 +98,26 @@ Partial Public Module UserCode
 
         ' 设置“直接审核”通过之后的审核人员只能看到简洁内容
 
-        Dim ccc, textvaluerecs As String
+        Dim lockedInputs, readOnlyInputs As String
 
         ' A reviewed record is locked for everyone through enabled. An unreviewed one is made
         ' read-only only for users without 绩效录入.
         If Tables("绩效录入与审查_绩效录入与审查Table1").Current.Item("审核状态") = True Then
 
-            ccc = "DateTimePicker1|ComboBox02|ComboBox11|ComboBox10|TextBox8|TextBox5|ComboBox7|ComboBox9|ComboBox01"   ' 这一步只通过设置enabled状态来实现类似表单锁定的功能，可灵活保留其他通用设置
+            lockedInputs = "DateTimePicker1|ComboBox02|ComboBox11|ComboBox10|TextBox8|TextBox5|ComboBox7|ComboBox9|ComboBox01"   ' 这一步只通过设置enabled状态来实现类似表单锁定的功能，可灵活保留其他通用设置
 
-            For Each textvaluesupz In ccc.Split("|"c)
-                e.Form.Controls(textvaluesupz).enabled = False
+            For Each controlName In lockedInputs.Split("|"c)
+                e.Form.Controls(controlName).enabled = False
             Next
             ' 设置条件会变的设置单独设置
             e.Form.Controls("DropBox3").AllowEditValue = False
             e.Form.Controls("DropBox4").AllowEditValue = False
             e.Form.Controls("DropBox5").AllowEditValue = False
         Else
-            textvaluerecs = "DateTimePicker1|ComboBox02|ComboBox11|ComboBox10|TextBox8|TextBox5|ComboBox7|ComboBox9|ComboBox01"   ' 这一步只通过设置enabled状态来实现类似表单锁定的功能，可灵活保留其他通用设置
+            readOnlyInputs = "DateTimePicker1|ComboBox02|ComboBox11|ComboBox10|TextBox8|TextBox5|ComboBox7|ComboBox9|ComboBox01"   ' 这一步只通过设置enabled状态来实现类似表单锁定的功能，可灵活保留其他通用设置
             If Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效录入") = False Then
-                For Each textvaluesupz In textvaluerecs.Split("|"c)
-                    e.Form.Controls(textvaluesupz).readonly = BooleanEnum.True   '   readonly 1 是不可编辑，并且背景是默认非编辑背景
+                For Each controlName In readOnlyInputs.Split("|"c)
+                    e.Form.Controls(controlName).readonly = BooleanEnum.True   '   readonly 1 是不可编辑，并且背景是默认非编辑背景
                 Next
             End If
             ' 设置条件会变的设置单独设置
@@ -153,7 +153,7 @@ Partial Public Module UserCode
         Dim lb As WinForm.ListBox
         lb = e.Form.Controls("ListBox1")
         If lb.Items.count > 0 Then
-            Dim vi As Foxtable.DataRow
+            Dim view As Foxtable.DataRow
             Dim index As Integer
             Dim name As String
 
@@ -165,8 +165,8 @@ Partial Public Module UserCode
             ' InputValue writes the typed text back into name. The old name is still read from
             ' lb.SelectedValue.
             If Foxtable.GlobalProperties.InputValue(name, "重命名", "请输入视图名称:") Then
-                vi = DataTables("视图").Find("视图名 = '" & Replace(CStr(lb.SelectedValue), "'", "''") & "'")
-                vi("视图名") = name
+                view = DataTables("视图").Find("视图名 = '" & Replace(CStr(lb.SelectedValue), "'", "''") & "'")
+                view("视图名") = name
                 DataTables("视图").Save()
                 ' This reloads and then refills with only the logged-in user's views, matched by
                 ' 工号 with single quotes doubled.

@@ -7,14 +7,14 @@ Imports Foxtable.Util
 Partial Public Module UserCode
 
     Public Sub Click_294c90e6(ByVal e As Foxtable.ControlEventArgs)
-        Dim i As DialogResult, mymustinput As String, colname As String
-        Dim x As Foxtable.Row
-        x = Tables("车辆出入库_车辆出入库table1").Current
+        Dim result As DialogResult, mymustinput As String, colname As String
+        Dim row As Foxtable.Row
+        row = Tables("车辆出入库_车辆出入库table1").Current
         mymustinput = "底盘号|车辆型号|入库时间"
         ' As on close in the performance form, required fields are checked before the prompt to
         ' discard changes.
         For Each colname In mymustinput.Split("|")
-            If x.IsNull(colname) Then
+            If row.IsNull(colname) Then
                 MessageBox.Show("【" & colname & "】未填写", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End If
@@ -23,8 +23,8 @@ Partial Public Module UserCode
             If .Current.DataRow.RowState = DataRowState.Unchanged Then
                 e.Form.Close()
             Else
-                i = MessageBox.Show("没有保存,是否放弃保存?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-                If i = DialogResult.Yes Then
+                result = MessageBox.Show("没有保存,是否放弃保存?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                If result = DialogResult.Yes Then
                     .Current.Reject()
                     e.Form.Close()
                 End If
@@ -67,20 +67,20 @@ Partial Public Module UserCode
     ''' east-site connection. Restart afterwards for the new data to take effect.
     ''' </summary>
     Public Sub Click_2b06c2f7(ByVal e As Foxtable.ControlEventArgs)
-        Dim route As String
+        Dim connectionString As String
         ' The password is kept in the project's settings, not in the code.
-        route = "Provider=SQLOLEDB;Password=" & ProjectConfig.GetConfigValue("东区数据库密码") & ";Persist Security Info=True;User ID=sa;Initial Catalog=扬州华泰ERP信息管理系统数据库;Data Source=erp-server.example,1433"
+        connectionString = "Provider=SQLOLEDB;Password=" & ProjectConfig.GetConfigValue("东区数据库密码") & ";Persist Security Info=True;User ID=sa;Initial Catalog=扬州华泰ERP信息管理系统数据库;Data Source=erp-server.example,1433"
 
         ' The connection is registered only after TryConnect succeeds, so a failed test leaves any
         ' existing entry untouched.
-        If Connections.TryConnect(route) Then
+        If Connections.TryConnect(connectionString) Then
             If Not Connections.Contains("华泰内控系统-ERP(东区)") Then
-                Connections.Add("华泰内控系统-ERP(东区)", route)
+                Connections.Add("华泰内控系统-ERP(东区)", connectionString)
             Else
-                ' An existing entry is deleted and re-added so that it always uses the route
-                ' string above.
+                ' An existing entry is deleted and re-added so that it always uses the
+                ' connection string above.
                 Connections.Delete("华泰内控系统-ERP(东区)")
-                Connections.Add("华泰内控系统-ERP(东区)", route)
+                Connections.Add("华泰内控系统-ERP(东区)", connectionString)
             End If
 
 
@@ -221,7 +221,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_360491f7(ByVal e As Foxtable.ControlEventArgs)
-        Dim mymustinput As String, colname As String, i As DialogResult
+        Dim mymustinput As String, colname As String, result As DialogResult
         mymustinput = "检查日期|检查人员|责任人|考核序号|考核内容|检查结果|应审核者"
 
         ' Required fields are checked before the unsaved-changes prompt, so a record with a blank
@@ -237,8 +237,8 @@ Partial Public Module UserCode
                 e.Form.Close()
                 Exit Sub
             Else
-                i = MessageBox.Show("没有保存,是否放弃保存?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-                If i = DialogResult.Yes Then
+                result = MessageBox.Show("没有保存,是否放弃保存?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                If result = DialogResult.Yes Then
                     ' Reject undoes the pending edits to the current row, so nothing discarded is
                     ' left to be saved later.
                     .Current.Reject()
@@ -250,34 +250,34 @@ Partial Public Module UserCode
         End With
 
 
-        Dim go As WinForm.Label
-        Dim back As WinForm.Label
-        Dim no As WinForm.Label
-        Dim thisweek As WinForm.Label
-        Dim thismonth As WinForm.Label
-        go = CType(Forms("ERP界面").Controls("绩效录入与审查Label40"), WinForm.Label)
-        back = CType(Forms("ERP界面").Controls("绩效录入与审查Label41"), WinForm.Label)
-        no = CType(Forms("ERP界面").Controls("绩效录入与审查LabelA"), WinForm.Label)
-        thisweek = CType(Forms("ERP界面").Controls("绩效录入与审查Label50"), WinForm.Label)
-        thismonth = CType(Forms("ERP界面").Controls("绩效录入与审查Label51"), WinForm.Label)
+        Dim Label40 As WinForm.Label
+        Dim Label41 As WinForm.Label
+        Dim LabelA As WinForm.Label
+        Dim Label50 As WinForm.Label
+        Dim Label51 As WinForm.Label
+        Label40 = CType(Forms("ERP界面").Controls("绩效录入与审查Label40"), WinForm.Label)
+        Label41 = CType(Forms("ERP界面").Controls("绩效录入与审查Label41"), WinForm.Label)
+        LabelA = CType(Forms("ERP界面").Controls("绩效录入与审查LabelA"), WinForm.Label)
+        Label50 = CType(Forms("ERP界面").Controls("绩效录入与审查Label50"), WinForm.Label)
+        Label51 = CType(Forms("ERP界面").Controls("绩效录入与审查Label51"), WinForm.Label)
         '判断是否为周日
-        Dim i1 As Integer, weekstart As Date, weekend As Date, monthstart As Date, monthend As Date
-        i1 = Functions.Execute("服务器时间").DayOfWeek
+        Dim wk As Integer, weekstart As Date, weekend As Date, monthstart As Date, monthend As Date
+        wk = Functions.Execute("服务器时间").DayOfWeek
         ' Weeks run Monday to Sunday. DayOfWeek gives 0 for Sunday, so a Sunday belongs to the
         ' week that began six days earlier. On a Wednesday (3) the week is today-2 to today+4; on
         ' a Sunday it is today-6 to today.
-        weekstart = IIf(i1 = 0, Functions.Execute("服务器时间").Adddays(i1 - 6), Functions.Execute("服务器时间").Adddays(1 - i1))
-        weekend = IIf(i1 = 0, Functions.Execute("服务器时间").Adddays(i1), Functions.Execute("服务器时间").Adddays(7 - i1))
+        weekstart = IIf(wk = 0, Functions.Execute("服务器时间").Adddays(wk - 6), Functions.Execute("服务器时间").Adddays(1 - wk))
+        weekend = IIf(wk = 0, Functions.Execute("服务器时间").Adddays(wk), Functions.Execute("服务器时间").Adddays(7 - wk))
         monthstart = New Date(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, 1)
         monthend = New Date(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").month, DateTime.DaysInMonth(Functions.Execute("服务器时间").Year, Functions.Execute("服务器时间").Month))
 
-        go.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] >= #" & Functions.Execute("服务器时间") & "#")
-        back.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] < #" & Functions.Execute("服务器时间") & "#")
-        no.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] = #" & Functions.Execute("服务器时间") & "#")
+        Label40.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] >= #" & Functions.Execute("服务器时间") & "#")
+        Label41.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] < #" & Functions.Execute("服务器时间") & "#")
+        LabelA.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] = #" & Functions.Execute("服务器时间") & "#")
         ' Shifting the bounds one day out lets the strict comparisons include the first and last
         ' days of the range.
-        thisweek.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] > #" & weekstart.AddDays(-1) & "# And [审核时间] < #" & weekend.AddDays(1) & "#")
-        thismonth.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] > #" & monthstart.AddDays(-1) & "# And [审核时间] < #" & monthend.AddDays(1) & "#")
+        Label50.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] > #" & weekstart.AddDays(-1) & "# And [审核时间] < #" & weekend.AddDays(1) & "#")
+        Label51.Text = Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] > #" & monthstart.AddDays(-1) & "# And [审核时间] < #" & monthend.AddDays(1) & "#")
 
     End Sub
 

@@ -187,7 +187,6 @@ Partial Public Module UserCode
             tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "批准战败"
         ElseIf tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "申请战胜" Then
             Vars("YXJB") = tables("A卡录入与审查_A卡录入与审查table2").Current("意向级别")
-            Vars("YXJB") = tables("A卡录入与审查_A卡录入与审查table2").Current("意向级别")
             tables("A卡录入与审查_A卡录入与审查table2").Current("意向级别") = "O"
             tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "批准战胜"
         ElseIf tables("A卡录入与审查_A卡录入与审查table2").Current("业务员申请") = "申请修改" Then

@@ -171,8 +171,8 @@ Partial Public Module UserCode
         Dim cmd As SQLCommand = New SQLCommand
         cmd.ConnectionName = "华泰内控系统-ERP"
         cmd.CommandText = "SELECT * From {考勤}" '能自己简洁出通用的那就切换之后它给考勤之前获取的年份也能切换了
-        Dim tmp_d As Foxtable.DataTable = cmd.ExecuteReader
-        e.Sender.ComboList = tmp_d.GetComboListString("年份", "", "")
+        Dim attendance As Foxtable.DataTable = cmd.ExecuteReader
+        e.Sender.ComboList = attendance.GetComboListString("年份", "", "")
     End Sub
     ''' <summary>
     ''' Any edit to the text box enables Button2. Nothing in this handler disables it again.

@@ -13,26 +13,26 @@ Partial Public Module UserCode
         If GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current IsNot Nothing AndAlso Not GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current("库存时间") Is Nothing Then
 
 
-            Dim xx As Integer
+            Dim months As Integer
             ' Int truncates, so a stored 3.7 is handled as 3.
-            xx = Int(GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current("库存时间"))
+            months = Int(GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current("库存时间"))
 
             ' Cases group by divisibility: multiples of 6 load every item, other multiples of 3
             ' add interval '3', other even values add '2', and the rest get interval '1' only.
             ' Values outside 1 to 12 leave the list unchanged.
-            If xx = 2 Or xx = 4 Or xx = 8 Or xx = 10 Then
+            If months = 2 Or months = 4 Or months = 8 Or months = 10 Then
                 mysqlcmd.CommandText = "Select * From {参数设定} where 检查间隔 = '1' or 检查间隔 = '2'"
                 mydt = mysqlcmd.ExecuteReader()
                 e.Form.Controls("CheckedComboBox1").Combolist = mydt.GetComboListString("缺陷项目简要", "", "")
-            ElseIf xx = 6 Or xx = 12 Then
+            ElseIf months = 6 Or months = 12 Then
                 mysqlcmd.CommandText = "Select * From {参数设定}"
                 mydt = mysqlcmd.ExecuteReader()
                 e.Form.Controls("CheckedComboBox1").Combolist = mydt.GetComboListString("缺陷项目简要", "", "")
-            ElseIf xx = 3 Or xx = 9 Then
+            ElseIf months = 3 Or months = 9 Then
                 mysqlcmd.CommandText = "Select * From {参数设定} where 检查间隔 = '1' or 检查间隔 = '3'"
                 mydt = mysqlcmd.ExecuteReader()
                 e.Form.Controls("CheckedComboBox1").Combolist = mydt.GetComboListString("缺陷项目简要", "", "")
-            ElseIf xx = 1 Or xx = 5 Or xx = 7 Or xx = 11 Then
+            ElseIf months = 1 Or months = 5 Or months = 7 Or months = 11 Then
                 mysqlcmd.CommandText = "Select * From {参数设定} where 检查间隔 = '1'"
                 mydt = mysqlcmd.ExecuteReader()
                 e.Form.Controls("CheckedComboBox1").Combolist = mydt.GetComboListString("缺陷项目简要", "", "")
@@ -114,7 +114,7 @@ Partial Public Module UserCode
         mysqlcmd.ConnectionName = "华泰内控系统-ERP"
 
         Dim Labelstring As String
-        Dim i As String
+        Dim labelName As String
         ' Thresholds of 30, 15 and 5 days are cumulative: a contract ending in 3 days counts
         ' toward all three labels, and past end dates also match the <= test.
         mysqlcmd.CommandText = "SELECT * From {劳动合同} where 劳动合同_到期 = false and [劳动合同_结束时间] <= #" & DateAdd("d", 30, GlobalProperties.Functions.Execute("服务器时间")) & "#"
@@ -145,19 +145,19 @@ Partial Public Module UserCode
 
         Labelstring = "人事档案Label8|人事档案Label9|人事档案Label11|人事档案Label17"
         ' Any label not showing exactly "0" turns red, so the text must be set before this loop.
-        For Each i In Labelstring.Split("|")
-            If GlobalProperties.Forms("ERP界面").Controls(i).text <> "0" Then
-                GlobalProperties.Forms("ERP界面").Controls(i).ForeColor = Color.Red
+        For Each labelName In Labelstring.Split("|")
+            If GlobalProperties.Forms("ERP界面").Controls(labelName).text <> "0" Then
+                GlobalProperties.Forms("ERP界面").Controls(labelName).ForeColor = Color.Red
             Else
-                GlobalProperties.Forms("ERP界面").Controls(i).ForeColor = Color.Blue
+                GlobalProperties.Forms("ERP界面").Controls(labelName).ForeColor = Color.Blue
             End If
         Next
         e.Sender.Cursor = Cursors.Arrow
     End Sub
 
     Public Sub Click_4c4ff84f(ByVal e As Foxtable.ControlEventArgs)
-        Dim temp As String
-        temp = ProjectConfig.GetConfigValue("bm", "")
+        Dim bm As String
+        bm = ProjectConfig.GetConfigValue("bm", "")
         Dim listbox1 As Foxtable.WinForm.ListBox = CType(e.Form.Controls("ListBox1"), Foxtable.WinForm.ListBox)
         If listbox1.Items.Count > 0 Then
             '选择删除
@@ -172,11 +172,11 @@ Partial Public Module UserCode
                 builder.Build()
                 ' Limiting the fill to this user and this table means DeleteFor only removes this
                 ' user's preset for this table.
-                GlobalProperties.DataTables("保存设置").Fill("Select * From {保存设置} where 工号 = " & QuoteLiteral(GlobalProperties.Functions.Execute("登录用户人事信息")("工号")) & " And 表名 = " & QuoteLiteral(temp), "华泰内控系统-ERP")
+                GlobalProperties.DataTables("保存设置").Fill("Select * From {保存设置} where 工号 = " & QuoteLiteral(GlobalProperties.Functions.Execute("登录用户人事信息")("工号")) & " And 表名 = " & QuoteLiteral(bm), "华泰内控系统-ERP")
                 GlobalProperties.DataTables("保存设置").DeleteFor("保存设置 = " & QuoteLiteral(listbox1.SelectedValue))
                 GlobalProperties.DataTables("保存设置").Save()
-                e.Form.Controls("listbox1").Combolist = GlobalProperties.DataTables("保存设置").GetComboListString("保存设置", "工号 = " & QuoteLiteral(GlobalProperties.Functions.Execute("登录用户人事信息")("工号")) & " And 表名 = " & QuoteLiteral(temp), "")
-                GlobalProperties.Forms("高级筛选").Controls("TreeView1").BuildTree(GlobalProperties.DataTables("保存设置"), "保存设置", "工号 = " & QuoteLiteral(GlobalProperties.Functions.Execute("登录用户人事信息")("工号")) & " And 表名 = " & QuoteLiteral(temp))
+                e.Form.Controls("listbox1").Combolist = GlobalProperties.DataTables("保存设置").GetComboListString("保存设置", "工号 = " & QuoteLiteral(GlobalProperties.Functions.Execute("登录用户人事信息")("工号")) & " And 表名 = " & QuoteLiteral(bm), "")
+                GlobalProperties.Forms("高级筛选").Controls("TreeView1").BuildTree(GlobalProperties.DataTables("保存设置"), "保存设置", "工号 = " & QuoteLiteral(GlobalProperties.Functions.Execute("登录用户人事信息")("工号")) & " And 表名 = " & QuoteLiteral(bm))
                 ' The index is taken before the delete; if the last item was removed, the old
                 ' index now equals Count and must step back one.
                 If num = listbox1.Items.Count Then
@@ -246,10 +246,10 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_517f8786(ByVal e As Foxtable.ControlEventArgs)
-        Dim temp As String
-        temp = ProjectConfig.GetConfigValue("bm", "")
+        Dim bm As String
+        bm = ProjectConfig.GetConfigValue("bm", "")
         ' Focus is set first so that CurrentTable refers to the configured table.
-        GlobalProperties.Tables(temp).Focus()
+        GlobalProperties.Tables(bm).Focus()
         Dim value As String
         Dim filter As String
         value = GlobalProperties.DataTables(e.Form.Name & "_Table1").GetComboListString("公式", "", "")

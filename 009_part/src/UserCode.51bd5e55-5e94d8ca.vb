@@ -49,8 +49,8 @@ Partial Public Module UserCode
     End Sub
 
     Sub Click_570a5f63(e As Foxtable.ControlEventArgs)
-        Dim dia As DialogResult = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-        If dia = DialogResult.Yes Then
+        Dim result As DialogResult = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        If result = DialogResult.Yes Then
             ' This deletes every row matching the current filter of A卡录入_table1, not only the
             ' selected row, and saves it before the current table2 row is deleted.
             GlobalProperties.DataTables("A卡录入_table1").DeleteFor(GlobalProperties.Tables("A卡录入_table1").Filter)
@@ -63,23 +63,23 @@ Partial Public Module UserCode
     End Sub
 
     Sub NodeMouseClick_591d4396(e As Foxtable.TreeViewEventArgs)
-        Dim row1 As Foxtable.Row = GlobalProperties.Tables("A卡录入与审查_A卡录入与审查table2").Current
+        Dim card As Foxtable.Row = GlobalProperties.Tables("A卡录入与审查_A卡录入与审查table2").Current
         Dim cmd As New SQLCommand
         cmd.ConnectionName = "华泰内控系统-ERP"
         cmd.CommandText = "SELECT DISTINCT 省市,县市,区域 From {编码}"
-        Dim dt1 As Foxtable.DataTable = cmd.ExecuteReader
-        '上面这部分代码是主要是将条件从{编码}里全部查找出来赋值到dt1里面
+        Dim codes As Foxtable.DataTable = cmd.ExecuteReader
+        '上面这部分代码是主要是将条件从{编码}里全部查找出来赋值到codes里面
 
         If e.Node.Level = 1 Then
             Dim fullpath() As String
             ' FullPath is split on backslashes. A level 1 node gives two parts and a level 2 node
             ' gives three, matching 省市, 县市 and 区域.
             fullpath = e.node.FullPath.Split("\")
-            Dim row10 As Foxtable.DataRow = dt1.Find("省市 = '" & fullpath(0) & "' and 县市 = '" & fullpath(1) & "'")
+            Dim region As Foxtable.DataRow = codes.Find("省市 = '" & fullpath(0) & "' and 县市 = '" & fullpath(1) & "'")
             ' If no row matches, 联系地址 is left unchanged but the form still closes. Clicking a
             ' level 0 node does nothing.
-            If Not row10 Is Nothing Then
-                row1("联系地址") = row10("省市") & row10("县市")
+            If Not region Is Nothing Then
+                card("联系地址") = region("省市") & region("县市")
             End If
             e.Form.Close()
         End If
@@ -87,9 +87,9 @@ Partial Public Module UserCode
         If e.Node.Level = 2 Then
             Dim fullpath() As String
             fullpath = e.node.FullPath.Split("\")
-            Dim row11 As Foxtable.DataRow = dt1.Find("省市 = '" & fullpath(0) & "' and 县市 = '" & fullpath(1) & "' and 区域 = '" & fullpath(2) & "'")
-            If Not row11 Is Nothing Then
-                row1("联系地址") = row11("省市") & row11("县市") & row11("区域")
+            Dim region As Foxtable.DataRow = codes.Find("省市 = '" & fullpath(0) & "' and 县市 = '" & fullpath(1) & "' and 区域 = '" & fullpath(2) & "'")
+            If Not region Is Nothing Then
+                card("联系地址") = region("省市") & region("县市") & region("区域")
             End If
             e.Form.Close()
         End If

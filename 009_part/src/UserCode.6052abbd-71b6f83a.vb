@@ -12,46 +12,46 @@ Partial Public Module UserCode
     ''' fields and refreshes the five counter labels.
     ''' </summary>
     Public Sub Click_6052abbd(ByVal e As Foxtable.ControlEventArgs)
-        Dim str As String
+        Dim controlName As String
         ' Every name in this list must match a control on the form.
-        For Each str In "DateTimePicker1|DateTimePicker2|DateTimePicker3|ComboBox02|ComboBox11|ComboBox10|TextBox8|TextBox5|ComboBox7|ComboBox9|ComboBox01".Split("|")
-            e.Form.Controls(str).enabled = 1
+        For Each controlName In "DateTimePicker1|DateTimePicker2|DateTimePicker3|ComboBox02|ComboBox11|ComboBox10|TextBox8|TextBox5|ComboBox7|ComboBox9|ComboBox01".Split("|")
+            e.Form.Controls(controlName).enabled = True
         Next '先将控件解锁
         ' Drop boxes are unlocked through AllowEditValue, not through Enabled.
-        e.Form.Controls("DropBox3").AllowEditValue = 1
-        e.Form.Controls("DropBox4").AllowEditValue = 1
-        e.Form.Controls("DropBox5").AllowEditValue = 1
+        e.Form.Controls("DropBox3").AllowEditValue = True
+        e.Form.Controls("DropBox4").AllowEditValue = True
+        e.Form.Controls("DropBox5").AllowEditValue = True
         GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current("审核状态") = 0 '审核状态未设置
 
         '上级审核不需要加锁管负责
-        e.Form.Controls("PictureBox6").visible = 0 '解锁后，将加锁图案隐藏
+        e.Form.Controls("PictureBox6").visible = False '解锁后，将加锁图案隐藏
         GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current("审核时间") = Nothing
         GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current("最终审核者") = Nothing
         '刷新数字
-        Dim T1Label As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label40")
-        Dim T2Label As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label41")
-        Dim T3Label As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查LabelA")
-        Dim T4Label As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label50")
-        Dim T5Label As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label51")
-        Dim Flag_week As Integer = GlobalProperties.Functions.Execute("服务器时间").DayOfWeek
+        Dim Label40 As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label40")
+        Dim Label41 As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label41")
+        Dim LabelA As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查LabelA")
+        Dim Label50 As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label50")
+        Dim Label51 As Foxtable.WinForm.Label = GlobalProperties.Forms("ERP界面").Controls("绩效录入与审查Label51")
+        Dim wk As Integer = GlobalProperties.Functions.Execute("服务器时间").DayOfWeek
         ' Monday of the current week, with Sunday (DayOfWeek 0) taken as the last day of the week.
         ' On a Wednesday (3) this is AddDays(-2); on a Sunday it is AddDays(-6).
-        Dim Date1 As Date = IIf(Flag_week = 0, GlobalProperties.Functions.Execute("服务器时间").Adddays(Flag_week - 6), GlobalProperties.Functions.Execute("服务器时间").Adddays(1 - Flag_week))
+        Dim weekstart As Date = IIf(wk = 0, GlobalProperties.Functions.Execute("服务器时间").Adddays(wk - 6), GlobalProperties.Functions.Execute("服务器时间").Adddays(1 - wk))
         ' Sunday of the same week. On a Wednesday this is AddDays(4); on a Sunday it is
         ' AddDays(0).
-        Dim Date2 As Date = IIf(Flag_week = 0, GlobalProperties.Functions.Execute("服务器时间").Adddays(Flag_week), GlobalProperties.Functions.Execute("服务器时间").Adddays(7 - Flag_week))
-        Dim Date3 As Date = New Date(GlobalProperties.Functions.Execute("服务器时间").Year, GlobalProperties.Functions.Execute("服务器时间").month, 1)
+        Dim weekend As Date = IIf(wk = 0, GlobalProperties.Functions.Execute("服务器时间").Adddays(wk), GlobalProperties.Functions.Execute("服务器时间").Adddays(7 - wk))
+        Dim monthstart As Date = New Date(GlobalProperties.Functions.Execute("服务器时间").Year, GlobalProperties.Functions.Execute("服务器时间").month, 1)
         ' DaysInMonth gives the true last day of the month, for example 29 for February of a leap
         ' year.
-        Dim Date4 As Date = New Date(GlobalProperties.Functions.Execute("服务器时间").Year, GlobalProperties.Functions.Execute("服务器时间").month, DateTime.DaysInMonth(GlobalProperties.Functions.Execute("服务器时间").Year, GlobalProperties.Functions.Execute("服务器时间").Month))
-        T1Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] >= #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '日inf
-        T2Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] < #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '历史inf
-        T3Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] = #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '日累计
+        Dim monthend As Date = New Date(GlobalProperties.Functions.Execute("服务器时间").Year, GlobalProperties.Functions.Execute("服务器时间").month, DateTime.DaysInMonth(GlobalProperties.Functions.Execute("服务器时间").Year, GlobalProperties.Functions.Execute("服务器时间").Month))
+        Label40.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] >= #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '日inf
+        Label41.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "审核状态 = 0 and [录入时间] < #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '历史inf
+        LabelA.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] = #" & GlobalProperties.Functions.Execute("服务器时间") & "#") '日累计
         ' Both comparisons are strict, so each bound is moved out by one day to take in all of
         ' Monday to Sunday.
-        T4Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] > #" & Date1.AddDays(-1) & "# And [审核时间] < #" & Date2.AddDays(1) & "#") '周累计
-        T5Label.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] > #" & Date3.AddDays(-1) & "# And [审核时间] < #" & Date4.AddDays(1) & "#") '月累计
-        e.Sender.Enabled = 0
+        Label50.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] > #" & weekstart.AddDays(-1) & "# And [审核时间] < #" & weekend.AddDays(1) & "#") '周累计
+        Label51.Text = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Compute("count(审核状态)", "[审核时间] > #" & monthstart.AddDays(-1) & "# And [审核时间] < #" & monthend.AddDays(1) & "#") '月累计
+        e.Sender.Enabled = False
         ' 审核状态 was just set to 0, so this And is false and button10 stays disabled.
         e.Form.Controls("button10").enabled = GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current("审核状态") And GlobalProperties.Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效审核")
         ' The counts above read the table in memory, so they already include this row's unsaved
@@ -213,8 +213,8 @@ Partial Public Module UserCode
 #End Region
 
     Public Sub Click_6ab3568e(ByVal e As Foxtable.ControlEventArgs)
-        Dim re As DialogResult = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-        If re = Windows.Forms.DialogResult.Yes Then
+        Dim result As DialogResult = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        If result = Windows.Forms.DialogResult.Yes Then
             ' This deletes every table1 row that matches the grid's current filter, then the
             ' current table2 record. Each table is saved right after its delete.
             GlobalProperties.DataTables("A卡录入与审查_A卡录入与审查table1").DeleteFor(GlobalProperties.Tables("A卡录入与审查_A卡录入与审查table1").Filter)
@@ -225,8 +225,8 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_6b977aef(ByVal e As Foxtable.ControlEventArgs)
-        Dim re As DialogResult = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-        If re = Windows.Forms.DialogResult.Yes Then
+        Dim result As DialogResult = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        If result = Windows.Forms.DialogResult.Yes Then
             GlobalProperties.Tables("劳动合同_Table1").Current.Delete()
             ' When the last contract is gone, the 合 mark on the staff record is cleared and both
             ' buttons are disabled.

@@ -19,17 +19,16 @@ Partial Public Module UserCode
 	            ElseIf e.Node.Text = "今年离职" Then
 	                ' The year comes from the server clock, not the local one, so every client
 	                ' filters by the same year.
-	                Dim StarTime As Date = New Date(Year(Execute("服务器时间")), 1, 1)
+	                Dim StartTime As Date = New Date(Year(Execute("服务器时间")), 1, 1)
 	                ' December always has 31 days, so this range runs from Jan 1 to Dec 31 of that
 	                ' year, both days included.
 	                Dim EndTime As Date = New Date(Year(Execute("服务器时间")), 12, DateTime.DaysInMonth(Year(Execute("服务器时间")), 12))
-	                Tables("离退记录_离退记录Table1").Filter = "[离退日期] >= #" & StarTime & "# And [离退日期] <= #" & EndTime & "#"
+	                Tables("离退记录_离退记录Table1").Filter = "[离退日期] >= #" & StartTime & "# And [离退日期] <= #" & EndTime & "#"
 	            ElseIf e.Node.Text = "往年离职" Then
-	                Dim StarTime1 As Date = New Date(Year(Execute("服务器时间")), 1, 1)
-	                Dim EndTime1 As Date = New Date(Year(Execute("服务器时间")), 12, DateTime.DaysInMonth(Year(Execute("服务器时间")), 12))
+	                Dim StartTime As Date = New Date(Year(Execute("服务器时间")), 1, 1)
 	                ' Earlier years means any leave date before Jan 1 of the server's current
 	                ' year, with no lower bound.
-	                Tables("离退记录_离退记录Table1").Filter = "[离退日期] < #" & StarTime1 & "#"
+	                Tables("离退记录_离退记录Table1").Filter = "[离退日期] < #" & StartTime & "#"
 	            End If
 	    End Select
 	End Sub

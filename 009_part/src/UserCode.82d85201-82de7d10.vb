@@ -6,12 +6,12 @@ Partial Public Module UserCode
 
     Public Sub SelectedIndexChanged_82d85201(ByVal e As Foxtable.ControlEventArgs)
 '考勤管理的combobox2的SelectedIndexChanged事件
-        Dim lastday As New Date(Forms("ERP界面").Controls("考勤管理ComboBox1").value, e.Sender.value, 1)
-        ' lastday holds day 1 of the chosen month and locateday its last day, so day1 is always 1
+        Dim firstDay As New Date(Forms("ERP界面").Controls("考勤管理ComboBox1").value, e.Sender.value, 1)
+        ' firstDay holds day 1 of the chosen month and lastDay its last day, so day1 is always 1
         ' and day2 is the month length, e.g. 2024 and 2 give 29.
-        Dim locateday As New Date(Forms("ERP界面").Controls("考勤管理ComboBox1").value, e.Sender.value, Date.DaysInMonth(Forms("ERP界面").Controls("考勤管理ComboBox1").value, e.Sender.value))
-        Dim day1 As Integer = lastday.Day
-        Dim day2 As Integer = locateday.Day
+        Dim lastDay As New Date(Forms("ERP界面").Controls("考勤管理ComboBox1").value, e.Sender.value, Date.DaysInMonth(Forms("ERP界面").Controls("考勤管理ComboBox1").value, e.Sender.value))
+        Dim day1 As Integer = firstDay.Day
+        Dim day2 As Integer = lastDay.Day
 
         Dim ii As Integer
         Dim col As DataCol
@@ -46,15 +46,15 @@ Partial Public Module UserCode
                 .MergeSort = "部门"
                 .AllowMerge = True
             End With
-            ' Because lastday is day 1, AddDays(ii - 1) is day ii of the month, so each day column
+            ' Because firstDay is day 1, AddDays(ii - 1) is day ii of the month, so each day column
             ' is matched to its own date.
             For ii = day1 To day2
                 For Each col In DataTables("考勤管理_考勤管理Table1").DataCols
-                    If lastday.AddDays(ii - 1).Day = Functions.Execute("数值转换", col.Name) Then
+                    If firstDay.AddDays(ii - 1).Day = Functions.Execute("数值转换", col.Name) Then
                         ' DayOfWeek is 0 for Sunday, so it indexes 日 through 六 in the string; the
                         ' caption is the weekday, an underscore, then the 数值转换 result of the
                         ' column name.
-                        DataTables("考勤管理_考勤管理Table1").DataCols(col.Name).Caption = "日一二三四五六"(lastday.AddDays(ii - 1).DayOfWeek) & "_" & Functions.Execute("数值转换", col.Name)
+                        DataTables("考勤管理_考勤管理Table1").DataCols(col.Name).Caption = "日一二三四五六"(firstDay.AddDays(ii - 1).DayOfWeek) & "_" & Functions.Execute("数值转换", col.Name)
                         ' The header is rebuilt after each caption change so the new caption
                         ' shows.
                         DataTables("考勤管理_考勤管理Table1").BuildHeader()
@@ -70,9 +70,9 @@ Partial Public Module UserCode
             ' pick hides them.
             Tables("考勤管理_考勤管理Table1").Cols("三十一").Visible = False
             Tables("考勤管理_考勤管理Table1").Cols("三十").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("三十").Caption = "日一二三四五六"(lastday.AddDays(29).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十")
+            Tables("考勤管理_考勤管理Table1").Cols("三十").Caption = "日一二三四五六"(firstDay.AddDays(29).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十")
             Tables("考勤管理_考勤管理Table1").Cols("二十九").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(lastday.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
+            Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(firstDay.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
         ElseIf "|1|3|5|7|8|10|12|".Contains("|" & e.Sender.value & "|") Then
             Tables("考勤管理_考勤管理Table1").Fill("SELECT * From {考勤} where 年份 = " & CInt(Forms("ERP界面").Controls("考勤管理ComboBox1").value) & " and 月份 = " & CInt(e.Sender.value) & "", "华泰内控系统-ERP", False)
             Tables("考勤管理_考勤管理Table1").SetColVisibleWidth("部门|70|人员|60|一|30|二|30|三|30|四|30|五|30|六|30|七|30|八|30|九|30|十|30|十一|30|十二|30|十三|30|十四|30|十五|30|十六|30|十七|30|十八|30|十九|30|二十|30|二十一|30|二十二|30|二十三|30|二十四|30|二十五|30|二十六|30|二十七|30|二十八|30|二十九|30|三十|30|三十一|30|出勤|40|出勤率|40|早退|40|迟到1|40|迟到2|45|迟到3|40|迟到4|40|迟到5|45|事假1|40")
@@ -93,8 +93,8 @@ Partial Public Module UserCode
             End With
             For i = day1 To day2
                 For Each col2 In DataTables("考勤管理_考勤管理Table1").DataCols
-                    If lastday.AddDays(i - 1).Day = Functions.Execute("数值转换", col2.Name) Then
-                        DataTables("考勤管理_考勤管理Table1").DataCols(col2.Name).Caption = "日一二三四五六"(lastday.AddDays(i - 1).DayOfWeek) & "_" & Functions.Execute("数值转换", col2.Name)
+                    If firstDay.AddDays(i - 1).Day = Functions.Execute("数值转换", col2.Name) Then
+                        DataTables("考勤管理_考勤管理Table1").DataCols(col2.Name).Caption = "日一二三四五六"(firstDay.AddDays(i - 1).DayOfWeek) & "_" & Functions.Execute("数值转换", col2.Name)
 
                         DataTables("考勤管理_考勤管理Table1").BuildHeader()
                     End If
@@ -106,11 +106,11 @@ Partial Public Module UserCode
             Forms("ERP界面").Controls("考勤管理label3").text = "扬州华泰" & Forms("ERP界面").Controls("考勤管理ComboBox1").value & "年" & e.Sender.value & "月份员工考勤表"
             ' A 31-day month shows all three end columns, undoing what a shorter month hid.
             Tables("考勤管理_考勤管理Table1").Cols("三十一").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("三十一").Caption = "日一二三四五六"(lastday.AddDays(30).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十一")
+            Tables("考勤管理_考勤管理Table1").Cols("三十一").Caption = "日一二三四五六"(firstDay.AddDays(30).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十一")
             Tables("考勤管理_考勤管理Table1").Cols("三十").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("三十").Caption = "日一二三四五六"(lastday.AddDays(29).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十")
+            Tables("考勤管理_考勤管理Table1").Cols("三十").Caption = "日一二三四五六"(firstDay.AddDays(29).DayOfWeek) & "_" & Functions.Execute("数值转换", "三十")
             Tables("考勤管理_考勤管理Table1").Cols("二十九").Visible = True
-            Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(lastday.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
+            Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(firstDay.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
         ElseIf e.Sender.value = 2 Then
             Tables("考勤管理_考勤管理Table1").Fill("SELECT * From {考勤} where 年份 = " & CInt(Forms("ERP界面").Controls("考勤管理ComboBox1").value) & " and 月份 = " & CInt(e.Sender.value) & "", "华泰内控系统-ERP", False)
             Tables("考勤管理_考勤管理Table1").SetColVisibleWidth("部门|70|人员|60|一|30|二|30|三|30|四|30|五|30|六|30|七|30|八|30|九|30|十|30|十一|30|十二|30|十三|30|十四|30|十五|30|十六|30|十七|30|十八|30|十九|30|二十|30|二十一|30|二十二|30|二十三|30|二十四|30|二十五|30|二十六|30|二十七|30|二十八|30|二十九|30|三十|30|三十一|30|出勤|40|出勤率|40|早退|40|迟到1|40|迟到2|45|迟到3|40|迟到4|40|迟到5|45|事假1|40")
@@ -131,8 +131,8 @@ Partial Public Module UserCode
             End With
             For j = day1 To day2
                 For Each col3 In DataTables("考勤管理_考勤管理Table1").DataCols
-                    If lastday.AddDays(j - 1).Day = Functions.Execute("数值转换", col3.Name) Then
-                        DataTables("考勤管理_考勤管理Table1").DataCols(col3.Name).Caption = "日一二三四五六"(lastday.AddDays(j - 1).DayOfWeek) & "_" & Functions.Execute("数值转换", col3.Name)
+                    If firstDay.AddDays(j - 1).Day = Functions.Execute("数值转换", col3.Name) Then
+                        DataTables("考勤管理_考勤管理Table1").DataCols(col3.Name).Caption = "日一二三四五六"(firstDay.AddDays(j - 1).DayOfWeek) & "_" & Functions.Execute("数值转换", col3.Name)
                         DataTables("考勤管理_考勤管理Table1").BuildHeader()
                     End If
                 Next
@@ -146,7 +146,7 @@ Partial Public Module UserCode
             Tables("考勤管理_考勤管理Table1").Cols("三十").Visible = False
             ' February always hides days 30 and 31; day 29 is shown only in a leap year.
             If Date.IsLeapYear(Forms("ERP界面").Controls("考勤管理ComboBox1").value) Then
-                Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(lastday.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
+                Tables("考勤管理_考勤管理Table1").Cols("二十九").Caption = "日一二三四五六"(firstDay.AddDays(28).DayOfWeek) & "_" & Functions.Execute("数值转换", "二十九")
                 Tables("考勤管理_考勤管理Table1").Cols("二十九").Visible = True
             Else
                 Tables("考勤管理_考勤管理Table1").Cols("二十九").Visible = False

@@ -8,18 +8,18 @@ Partial Public Module UserCode
         Dim colName As String
         Dim filler As Foxtable.Filler
         Dim tbl As Foxtable.Table
-        Dim Son As Foxtable.Row = GlobalProperties.Tables("A卡录入与审查_A卡录入与审查Table2").Current()
-        Dim cl As String() = "客户来源|客户名称|联系号码|欲购车型|意向级别|最后联系日期|最后一次回访情况".Split("|")
-        For Each colName In cl
+        Dim card As Foxtable.Row = GlobalProperties.Tables("A卡录入与审查_A卡录入与审查Table2").Current()
+        Dim requiredCols As String() = "客户来源|客户名称|联系号码|欲购车型|意向级别|最后联系日期|最后一次回访情况".Split("|")
+        For Each colName In requiredCols
             ' Stops at the first empty field in list order, so only one missing field is reported
             ' per click.
-            If Son.IsNull(colName) Then
+            If card.IsNull(colName) Then
                 System.Windows.Forms.MessageBox.Show("【" & colName & "】未填写", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End If
         Next
-        If Son.Item("业务员申请") = "驳回 修改申请" Or Son.Item("业务员申请") = "驳回 删除申请" Or Son.Item("业务员申请") = "驳回 战败申请" Or Son.Item("业务员申请") = "驳回 战胜申请" Or Son.Item("业务员申请") = "驳回 修改申请" Or Son.Item("业务员申请") = "批准修改" Or Son.Item("业务员申请") = "批准删除" Or Son.Item("业务员申请") = "批准战胜" Or Son.Item("业务员申请") = "批准战败" Then
-            Son.Item("业务员申请") = ""
+        If card.Item("业务员申请") = "驳回 修改申请" Or card.Item("业务员申请") = "驳回 删除申请" Or card.Item("业务员申请") = "驳回 战败申请" Or card.Item("业务员申请") = "驳回 战胜申请" Or card.Item("业务员申请") = "驳回 修改申请" Or card.Item("业务员申请") = "批准修改" Or card.Item("业务员申请") = "批准删除" Or card.Item("业务员申请") = "批准战胜" Or card.Item("业务员申请") = "批准战败" Then
+            card.Item("业务员申请") = ""
         End If
         filler = New Foxtable.Filler()
         filler.SourceTable = GlobalProperties.DataTables("A卡录入与审查_A卡录入与审查Table2")
@@ -34,10 +34,10 @@ Partial Public Module UserCode
         filler.Append = True
         filler.Fill()
         ' The record is locked only after its fields have been copied and checked.
-        Son.Item("客户资料锁定") = True
+        card.Item("客户资料锁定") = True
         GlobalProperties.Tables("A卡录入与审查_A卡录入与审查Table2").Current.Save()
-        Dim GT As Foxtable.WinForm.Table = CType(e.Form.Controls("Table1"), Foxtable.WinForm.Table)
-        tbl = GT.Table
+        Dim grid As Foxtable.WinForm.Table = CType(e.Form.Controls("Table1"), Foxtable.WinForm.Table)
+        tbl = grid.Table
         tbl.DataTable.Save()
 
         ' Adding "" turns a null 编号 into an empty string, and Replace doubles single quotes so the
@@ -82,14 +82,14 @@ Partial Public Module UserCode
         e.Sender.ToolTip = "高级筛选"
     End Sub
     Public Sub Click_95073247(e As Foxtable.ControlEventArgs)
-        Dim re As System.Windows.Forms.DialogResult
+        Dim result As System.Windows.Forms.DialogResult
         Dim dt As Foxtable.Table = GlobalProperties.Tables("人事调动录入_Table1")
         ' Unchanged means the current row has no pending edits, so the form closes without asking.
         If dt.Current.DataRow.RowState = Foxtable.DataRowState.Unchanged Then
             e.Form.Close()
         Else
-            re = MessageBox.Show("没有保存,是否放弃保存?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-            If re = System.Windows.Forms.DialogResult.No Then
+            result = MessageBox.Show("没有保存,是否放弃保存?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            If result = System.Windows.Forms.DialogResult.No Then
                 Exit Sub
             Else
                 ' Reject discards the row's unsaved edits before the form closes.
@@ -103,9 +103,9 @@ Partial Public Module UserCode
         ' HasChanges covers every row in the table. Choosing No leaves the form open with the
         ' changes kept.
         If GlobalProperties.DataTables("劳动合同_Table1").HasChanges = True Then
-            Dim re As System.Windows.Forms.DialogResult
-            re = MessageBox.Show("没有保存,是否放弃保存?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-            If re = System.Windows.Forms.DialogResult.Yes Then
+            Dim result As System.Windows.Forms.DialogResult
+            result = MessageBox.Show("没有保存,是否放弃保存?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            If result = System.Windows.Forms.DialogResult.Yes Then
                 e.Form.Close()
             End If
         Else
@@ -116,10 +116,10 @@ Partial Public Module UserCode
         e.Form.Close()
     End Sub
     Public Sub NodeMouseDoubleClick_989c5662(e As Foxtable.TreeViewEventArgs)
-        Dim TEX As String = e.Node.FullPath
+        Dim path As String = e.Node.FullPath
         ' FullPath is joined with the TreeView's default "\" separator. parts(0) is the channel
         ' and parts(1) is the sub-type.
-        Dim parts As String() = TEX.Split("\")
+        Dim parts As String() = path.Split("\")
         Select Case e.Node.Level
 
             Case 1
@@ -196,19 +196,19 @@ Partial Public Module UserCode
         End If
     End Sub
     Public Sub NodeMouseClick_9d13b232(e As Foxtable.TreeViewEventArgs)
-        Dim TEX As String = e.Node.FullPath
-        Dim parts As String() = TEX.Split("\")
+        Dim path As String = e.Node.FullPath
+        Dim parts As String() = path.Split("\")
         Select Case e.Node.Level
             Case 0
-                Dim son As Foxtable.DataRow = GlobalProperties.Functions.Execute("参数设定表").Find("客户来源_渠道类型 = '" & parts(0) & "'")
-                If son IsNot Nothing Then
-                    GlobalProperties.Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("客户来源") = son("客户来源_渠道类型")
+                Dim source As Foxtable.DataRow = GlobalProperties.Functions.Execute("参数设定表").Find("客户来源_渠道类型 = '" & parts(0) & "'")
+                If source IsNot Nothing Then
+                    GlobalProperties.Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("客户来源") = source("客户来源_渠道类型")
                 End If
             Case 1
-                Dim son As Foxtable.DataRow = GlobalProperties.Functions.Execute("参数设定表").Find("客户来源_渠道类型 = '" & parts(0) & "' and 客户来源_细分类型 = '" & parts(1) & "'")
-                If son IsNot Nothing Then
+                Dim source As Foxtable.DataRow = GlobalProperties.Functions.Execute("参数设定表").Find("客户来源_渠道类型 = '" & parts(0) & "' and 客户来源_细分类型 = '" & parts(1) & "'")
+                If source IsNot Nothing Then
                     ' Stored as "channel | sub-type", with a space on each side of the bar.
-                    GlobalProperties.Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("客户来源") = son("客户来源_渠道类型") & " " & "|" & " " & son("客户来源_细分类型")
+                    GlobalProperties.Tables("A卡录入与审查_A卡录入与审查table2").Current.Item("客户来源") = source("客户来源_渠道类型") & " " & "|" & " " & source("客户来源_细分类型")
                 End If
         End Select
         e.Form.Close()
@@ -220,13 +220,11 @@ Partial Public Module UserCode
         End If
     End Sub
     Public Sub Click_9e8f2878(e As Foxtable.ControlEventArgs)
-        Dim son As Foxtable.Row = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current
-        Dim as1 As String = "底盘号|车辆型号|入库时间"
-        Dim as2 As DateTime = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("入库时间")
-        Dim as3 As DateTime = GlobalProperties.Functions.Execute("服务器时间")
+        Dim vehicle As Foxtable.Row = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current
+        Dim requiredFields As String = "底盘号|车辆型号|入库时间"
 
-        For Each a As String In as1.Split("|")
-            If son.IsNull(a) Then
+        For Each a As String In requiredFields.Split("|")
+            If vehicle.IsNull(a) Then
                 System.Windows.Forms.MessageBox.Show("【" & a & "】未填写", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End If
@@ -247,34 +245,34 @@ Partial Public Module UserCode
         Else
             Dim sql As New Foxtable.SQLCommand()
             sql.ConnectionName = "华泰内控系统-ERP"
-            Dim xm() As String = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("缺陷项目简要").split(",")
-            Dim xm1() As String = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("缺陷项目").split("|")
+            Dim briefItems() As String = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("缺陷项目简要").split(",")
+            Dim defectItems() As String = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("缺陷项目").split("|")
             Dim i As Integer
-            For i = 0 To xm.Length - 1
-                Dim son1 As Foxtable.DataRow = GlobalProperties.DataTables("库存车录入_table1").AddNew(1)
-                son1("缺陷项目简要") = xm(i)
+            For i = 0 To briefItems.Length - 1
+                Dim check As Foxtable.DataRow = GlobalProperties.DataTables("库存车录入_table1").AddNew(1)
+                check("缺陷项目简要") = briefItems(i)
                 ' 缺陷项目 is split on "|" and 缺陷项目简要 on ",", and both are read by the same index.
                 ' They must list the same items in the same order, and 缺陷项目 needs at least as many
                 ' parts.
-                son1("缺陷项目") = xm1(i)
-                son1("检查日期") = GlobalProperties.Functions.Execute("服务器时间")
-                sql.CommandText = "Select * From {参数设定} where 缺陷项目简要 = '" & xm(i).Replace("'", "''") & "'"
+                check("缺陷项目") = defectItems(i)
+                check("检查日期") = GlobalProperties.Functions.Execute("服务器时间")
+                sql.CommandText = "Select * From {参数设定} where 缺陷项目简要 = '" & briefItems(i).Replace("'", "''") & "'"
                 Dim dt As Foxtable.DataTable = sql.ExecuteReader
                 ' Needs at least one 参数设定 row for this item, since row 0 is read without a count
                 ' check.
-                Dim son2 As Foxtable.DataRow = dt.DataRows(0)
+                Dim setting As Foxtable.DataRow = dt.DataRows(0)
                 ' Inspection round is the whole-number quotient of stock days by the check
                 ' interval, used as the column suffix. Example: 库存时间 45 and 检查间隔 30 give Int(1.5)
                 ' = 1, so the column is "a1".
-                Dim XMM As String = "a" & Int(Int(GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("库存时间")) / son2("检查间隔")) & ""
+                Dim roundCol As String = "a" & Int(Int(GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("库存时间")) / setting("检查间隔")) & ""
                 ' Puts the item number in front of the column's existing list. Trim(",") drops the
                 ' trailing comma when the column was empty, so "5," becomes "5" and an existing
                 ' "3" becomes "5,3".
-                GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item(XMM) = (son2("项目序号") & "," & GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item(XMM)).trim(",")
+                GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item(roundCol) = (setting("项目序号") & "," & GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item(roundCol)).trim(",")
 
-                son1("第几次检查") = Int(Int(GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("库存时间")) / son2("检查间隔"))
-                son1("项目序号") = son2("项目序号")
-                son1("编号") = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("_Identify")
+                check("第几次检查") = Int(Int(GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("库存时间")) / setting("检查间隔"))
+                check("项目序号") = setting("项目序号")
+                check("编号") = GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Item("_Identify")
             Next
             ' Clearing both defect fields sends the next click down the no-defect branch, so the
             ' same defects are not added as rows again.
@@ -299,9 +297,9 @@ Partial Public Module UserCode
         GlobalProperties.Tables("人事调动_人事调动Table1").Filter = CStr(GlobalProperties.Vars.Var("Filter"))
     End Sub
     Public Sub Click_a467f2d0(e As Foxtable.ControlEventArgs)
-        Dim re As System.Windows.Forms.DialogResult
-        re = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-        If re = System.Windows.Forms.DialogResult.Yes Then
+        Dim result As System.Windows.Forms.DialogResult
+        result = MessageBox.Show("确认是否真的要删除?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        If result = System.Windows.Forms.DialogResult.Yes Then
             GlobalProperties.Tables("车辆出入库_车辆出入库table1").Current.Delete()
         End If
     End Sub

@@ -293,14 +293,14 @@ Partial Module UserCode
     Public Sub Click_bbd930b8(ByVal e As Foxtable.ControlEventArgs)
         ' The template is read from Attachments, and Reports holds the built copy, which is
         ' overwritten each time.
-        Dim b As New Foxtable.XLS.Book(GlobalProperties.ProjectPath + "Attachments\库存整车检查单.xls")
+        Dim book As New Foxtable.XLS.Book(GlobalProperties.ProjectPath + "Attachments\库存整车检查单.xls")
         Dim filePath = GlobalProperties.ProjectPath + "Reports\库存整车检查单.xls"
-        b.Build()
-        b.Save(filePath)
-        Dim a As New Foxtable.Process()
-        a.File = filePath
+        book.Build()
+        book.Save(filePath)
+        Dim process As New Foxtable.Process()
+        process.File = filePath
         ' The saved file is opened with the program associated with .xls.
-        a.Start()
+        process.Start()
     End Sub
 
     '按钮的处理事件

@@ -156,7 +156,7 @@ Partial Public Module UserCode
         e.Form.Text = GlobalProperties.Vars("xxnrbt")
         e.Form.Controls("textbox1").Value = GlobalProperties.Vars("xxnr")
 
-        GlobalProperties.Forms("详细内容readonly").Controls("textbox1").ReadOnly = 1
+        GlobalProperties.Forms("详细内容readonly").Controls("textbox1").ReadOnly = BooleanEnum.True
     End Sub
     '===============================以下为矩阵分析列表列表下拉选择改变后事件=================================
     Public Sub SelectedIndexChanged_bec1ed8d(ByVal e As Foxtable.ControlEventArgs)

@@ -6,18 +6,18 @@ Partial Module UserCode
 
     Public Sub AfterLoad_ce25e442(ByVal e As Foxtable.FormEventArgs)   '窗体名.AfterLoad
 
-        Dim f, b, s, r, k As Boolean
-        f = Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效定义") '返回True或者False,True表示有权限,False表示没有权限
-        b = Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效录入") '返回True或者False,True表示有权限,False表示没有权限
-        s = Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效审核") '返回True或者False,True表示有权限,False表示没有权限
-        r = Functions.Execute("shouquan", "综合管理", "人事档案", "人事档案录入") '返回True或者False,True表示有权限,False表示没有权限
-        k = Functions.Execute("shouquan", "销售管理", "车辆出入库", "车辆录入") '返回True或者False,True表示有权限,False表示没有权限
+        Dim 绩效定义, 绩效录入, 绩效审核, 人事档案录入, 车辆录入 As Boolean
+        绩效定义 = Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效定义") '返回True或者False,True表示有权限,False表示没有权限
+        绩效录入 = Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效录入") '返回True或者False,True表示有权限,False表示没有权限
+        绩效审核 = Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效审核") '返回True或者False,True表示有权限,False表示没有权限
+        人事档案录入 = Functions.Execute("shouquan", "综合管理", "人事档案", "人事档案录入") '返回True或者False,True表示有权限,False表示没有权限
+        车辆录入 = Functions.Execute("shouquan", "销售管理", "车辆出入库", "车辆录入") '返回True或者False,True表示有权限,False表示没有权限
 
-        Dim a, c As Boolean
+        Dim 数据合并, 授权 As Boolean
 
 
-        c = Functions.Execute("shouquan", "ERP项目管理", "ERP项目管理", "授权") '返回True或者False,True表示有权限,False表示没有权限
-        a = Functions.Execute("shouquan", "销售管理", "A卡管理", "数据合并") '返回True或者False,True表示有权限,False表示没有权限
+        授权 = Functions.Execute("shouquan", "ERP项目管理", "ERP项目管理", "授权") '返回True或者False,True表示有权限,False表示没有权限
+        数据合并 = Functions.Execute("shouquan", "销售管理", "A卡管理", "数据合并") '返回True或者False,True表示有权限,False表示没有权限
 
         e.Form.Controls("ERP界面tabcontrol2").basecontrol.canmovetabs = True
         e.Form.Controls("ERP界面tabcontrol3").basecontrol.canmovetabs = True
@@ -41,24 +41,24 @@ Partial Module UserCode
         e.Form.Controls("ERP界面tabcontrol1").tabpages(0).visible = Functions.Execute("shouquan导航分组", "综合管理")
         e.Form.Controls("ERP界面tabcontrol1").tabpages(1).visible = Functions.Execute("shouquan导航分组", "销售管理")
         e.Form.Controls("ERP界面tabcontrol1").tabpages(2).visible = Functions.Execute("shouquan导航分组", "ERP项目管理")
-        e.Form.Controls("ERP界面button1").enabled = f
-        e.Form.Controls("ERP界面label3").enabled = f
-        e.Form.Controls("ERP界面button2").enabled = b Or s
-        e.Form.Controls("ERP界面label4").enabled = b Or s
-        e.Form.Controls("ERP界面button3").enabled = r
-        e.Form.Controls("ERP界面label5").enabled = r
+        e.Form.Controls("ERP界面button1").enabled = 绩效定义
+        e.Form.Controls("ERP界面label3").enabled = 绩效定义
+        e.Form.Controls("ERP界面button2").enabled = 绩效录入 Or 绩效审核
+        e.Form.Controls("ERP界面label4").enabled = 绩效录入 Or 绩效审核
+        e.Form.Controls("ERP界面button3").enabled = 人事档案录入
+        e.Form.Controls("ERP界面label5").enabled = 人事档案录入
         e.Form.Controls("ERP界面button4").enabled = Functions.Execute("shouquan功能模块", "A卡管理")
         e.Form.Controls("ERP界面label7").enabled = Functions.Execute("shouquan功能模块", "A卡管理")
-        e.Form.Controls("ERP界面button5").enabled = k
-        e.Form.Controls("ERP界面label9").enabled = k
-        e.Form.Controls("ERP界面button6").enabled = c
-        e.Form.Controls("ERP界面label11").enabled = c
-        e.Form.Controls("ERP界面button7").enabled = a
-        e.Form.Controls("ERP界面label12").enabled = a
-        e.Form.Controls("ERP界面button8").enabled = r
-        e.Form.Controls("ERP界面label13").enabled = r
-        e.Form.Controls("ERP界面button9").enabled = r
-        e.Form.Controls("ERP界面label14").enabled = r
+        e.Form.Controls("ERP界面button5").enabled = 车辆录入
+        e.Form.Controls("ERP界面label9").enabled = 车辆录入
+        e.Form.Controls("ERP界面button6").enabled = 授权
+        e.Form.Controls("ERP界面label11").enabled = 授权
+        e.Form.Controls("ERP界面button7").enabled = 数据合并
+        e.Form.Controls("ERP界面label12").enabled = 数据合并
+        e.Form.Controls("ERP界面button8").enabled = 人事档案录入
+        e.Form.Controls("ERP界面label13").enabled = 人事档案录入
+        e.Form.Controls("ERP界面button9").enabled = 人事档案录入
+        e.Form.Controls("ERP界面label14").enabled = 人事档案录入
 
     End Sub
 

@@ -70,12 +70,12 @@ Partial Public Module UserCode
         Select Case e.Node.Level
             Case 0 '单击的是根节点
                 If e.Node.Text = "今年调动" Then
-                    Dim a, b As Date
+                    Dim startOfYear, endOfYear As Date
                     ' Covers the whole server-time year, for example 2024-01-01 to 2024-12-31.
                     ' December always has 31 days.
-                    a = New Date(Year(Functions.Execute("服务器时间")), 1, 1)
-                    b = New Date(Year(Functions.Execute("服务器时间")), 12, DateTime.DaysInMonth(Year(Functions.Execute("服务器时间")), 12))
-                    Tables("人事调动_人事调动Table1").Filter = "[调动日期] >= #" & a & "# And [调动日期] <= #" & b & "#" '过滤今年的数据
+                    startOfYear = New Date(Year(Functions.Execute("服务器时间")), 1, 1)
+                    endOfYear = New Date(Year(Functions.Execute("服务器时间")), 12, DateTime.DaysInMonth(Year(Functions.Execute("服务器时间")), 12))
+                    Tables("人事调动_人事调动Table1").Filter = "[调动日期] >= #" & startOfYear & "# And [调动日期] <= #" & endOfYear & "#" '过滤今年的数据
                 ElseIf e.Node.Text = "加载全部" Then
                     ' An empty LoadFilter followed by Load brings back every row.
                     DataTables("人事调动_人事调动Table1").LoadFilter = ""

@@ -12,8 +12,6 @@ Partial Public Module UserCode
 
     '人事档案查询
     Public Sub NodeMouseDoubleClick_e945f1a5(e As Foxtable.TreeViewEventArgs)
-        Dim fp = e.Node.FullPath
-        Dim a() As String = fp.Split("\"c)
         Select Case e.Node.Level
             Case 0
                 If e.Node.Text = "超期合同" Then
@@ -23,16 +21,16 @@ Partial Public Module UserCode
                     Dim dt As Foxtable.DataTable
                     '调用ExecuteReader方法获取DataTable
                     dt = cmd.ExecuteReader()
-                    Dim a12 As String = "'',"   ' An empty item keeps the list valid when no contract matches.
+                    Dim list As String = "'',"   ' An empty item keeps the list valid when no contract matches.
                     For Each row As Foxtable.DataRow In dt.DataRows
                         ' 将每个值用单引号包围，然后用逗号分隔
-                        a12 &= "'" & row("劳动合同_工号") & "',"
+                        list &= "'" & row("劳动合同_工号") & "',"
                     Next
 
                     ' The joined list holds each quoted 工号 followed by a comma. For A1 and B2 it
                     ' is "'A1','B2',", and Trim removes the final comma before it goes inside "not
                     ' in (...)".
-                    Tables("人事档案_人事档案Table1").Filter = "职位状态 = '正式' and 工号 not in (" & a12.Trim(","c) & ") "
+                    Tables("人事档案_人事档案Table1").Filter = "职位状态 = '正式' and 工号 not in (" & list.Trim(","c) & ") "
                 ElseIf e.Node.Text = "完善信息" Then
                     Tables("人事档案_人事档案Table1").Filter = "职位状态 <> '离职' and 空白单元格> 8"
                 End If

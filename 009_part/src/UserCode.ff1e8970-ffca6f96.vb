@@ -31,14 +31,14 @@ Partial Public Module UserCode
 
                 Tables("考勤管理_考勤管理Table2").AllowEdit = True
 
-                Dim mger As New Merger '创建合并对象
-                mger.SourcePath = fd.FileName '要合并的数据源路径
+                Dim merger As New Merger '创建合并对象
+                merger.SourcePath = fd.FileName '要合并的数据源路径
                 '合并数据
-                mger.Format = "excel"
+                merger.Format = "excel"
                 'Excel文件中的工作表一定要加$字符
-                mger.SourceTableName = "Sheet 1$"
-                mger.DataTableName = "考勤管理_考勤管理Table2"
-                mger.Merge()
+                merger.SourceTableName = "Sheet 1$"
+                merger.DataTableName = "考勤管理_考勤管理Table2"
+                merger.Merge()
 
                 Dim cmd As New SQLCommand
                 cmd.ConnectionName = "华泰内控系统-ERP"
@@ -49,27 +49,27 @@ Partial Public Module UserCode
                 For Each drj As Foxtable.DataRow In DataTables("考勤管理_考勤管理Table2").Select("")
                     ' A row counts as already stored when both 登记号码 and 日期 match a row in 考勤机; the
                     ' punch time is not compared.
-                    Dim _d = dt.Find("登记号码 = '" & drj("登记号码") & "' And 日期= #" & drj("日期") & "#")
-                    If _d IsNot Nothing Then
+                    Dim stored = dt.Find("登记号码 = '" & drj("登记号码") & "' And 日期= #" & drj("日期") & "#")
+                    If stored IsNot Nothing Then
                         drj.Delete()
                     End If
                 Next
 
-                For Each row0 As Row In Tables("考勤管理_考勤管理Table1")
+                For Each sheetRow As Row In Tables("考勤管理_考勤管理Table1")
                     ' Late bands are counted by 姓名, not by 登记号码, so two people with the same name
                     ' share one count.
-                    row0("迟到2") = Tables("考勤管理_考勤管理Table2").Compute("count([_Identify])", "迟到情况 = '5以内' And 姓名 = '" & row0("人员") & "'")
-                    row0("迟到3") = Tables("考勤管理_考勤管理Table2").Compute("count([_Identify])", "迟到情况 = '5-15' And 姓名 = '" & row0("人员") & "'")
-                    row0("迟到4") = Tables("考勤管理_考勤管理Table2").Compute("count([_Identify])", "迟到情况 = '15-30' And 姓名 = '" & row0("人员") & "'")
-                    row0("迟到5") = Tables("考勤管理_考勤管理Table2").Compute("count([_Identify])", "迟到情况 = '30以上' And 姓名 = '" & row0("人员") & "'")
-                    For Each row00 As Row In Tables("考勤管理_考勤管理Table2")
+                    sheetRow("迟到2") = Tables("考勤管理_考勤管理Table2").Compute("count([_Identify])", "迟到情况 = '5以内' And 姓名 = '" & sheetRow("人员") & "'")
+                    sheetRow("迟到3") = Tables("考勤管理_考勤管理Table2").Compute("count([_Identify])", "迟到情况 = '5-15' And 姓名 = '" & sheetRow("人员") & "'")
+                    sheetRow("迟到4") = Tables("考勤管理_考勤管理Table2").Compute("count([_Identify])", "迟到情况 = '15-30' And 姓名 = '" & sheetRow("人员") & "'")
+                    sheetRow("迟到5") = Tables("考勤管理_考勤管理Table2").Compute("count([_Identify])", "迟到情况 = '30以上' And 姓名 = '" & sheetRow("人员") & "'")
+                    For Each punchRow As Row In Tables("考勤管理_考勤管理Table2")
 
                         ' The first seven characters of 日期 must equal the year-month built from
                         ' the two combo boxes, in the form yyyy-MM.
-                        Dim A0 As String = Left(row00("日期"), 7)
-                        Dim B0 As Object = Forms("ERP界面").Controls("考勤管理ComboBox1").value & "-" & Functions.Execute("数值转换2", Forms("ERP界面").Controls("考勤管理ComboBox2").value)
-                        If A0 <> B0 Then
-                            MessageBox.Show("当前表为" & Forms("ERP界面").Controls("考勤管理ComboBox1").value & "-" & Forms("ERP界面").Controls("考勤管理ComboBox2").value & ",导入的数据中有" & Left(row00("日期"), 4) & "-" & Functions.Execute("数值转换3", Mid(row00("日期"), 6, 2)) & "的数据" & ",请检查日期!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Question)
+                        Dim rowMonth As String = Left(punchRow("日期"), 7)
+                        Dim sheetMonth As Object = Forms("ERP界面").Controls("考勤管理ComboBox1").value & "-" & Functions.Execute("数值转换2", Forms("ERP界面").Controls("考勤管理ComboBox2").value)
+                        If rowMonth <> sheetMonth Then
+                            MessageBox.Show("当前表为" & Forms("ERP界面").Controls("考勤管理ComboBox1").value & "-" & Forms("ERP界面").Controls("考勤管理ComboBox2").value & ",导入的数据中有" & Left(punchRow("日期"), 4) & "-" & Functions.Execute("数值转换3", Mid(punchRow("日期"), 6, 2)) & "的数据" & ",请检查日期!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Question)
                             DataTables("考勤管理_考勤管理Table2").RejectChanges()
                             DataTables("考勤管理_考勤管理Table1").RejectChanges()
                             ' The import stops here, so nothing more is written to the rolled-back tables.
@@ -77,23 +77,23 @@ Partial Public Module UserCode
                             Exit Sub
                         Else
 
-                            If row0("人员") = row00("姓名") Then
+                            If sheetRow("人员") = punchRow("姓名") Then
                                 ' Only an empty day cell is filled, so the first row found for
                                 ' that day wins.
-                                If row0(Functions.Execute("数值转换1", Right(row00("日期"), 2))) = Nothing And row00("时间") IsNot Nothing Then
+                                If sheetRow(Functions.Execute("数值转换1", Right(punchRow("日期"), 2))) = Nothing And punchRow("时间") IsNot Nothing Then
                                     ' A value longer than five characters holds the first punch in
                                     ' its first five characters and the last punch in its last
                                     ' five.
-                                    If Len(row00("时间")) > 5 Then
-                                        If CDate(Left(row00("时间"), 5)) < #8:25:00 AM# And CDate(Right(row00("时间"), 5)) >= #5:30:00 PM# Then
-                                            row0(Functions.Execute("数值转换1", Right(row00("日期"), 2))) = "√"
-                                        ElseIf CDate(Left(row00("时间"), 5)) >= #8:25:00 AM# Then
-                                            row0(Functions.Execute("数值转换1", Right(row00("日期"), 2))) = "迟"
-                                        ElseIf CDate(Right(row00("时间"), 5)) < #5:30:00 PM# Then
-                                            row0(Functions.Execute("数值转换1", Right(row00("日期"), 2))) = "早"
+                                    If Len(punchRow("时间")) > 5 Then
+                                        If CDate(Left(punchRow("时间"), 5)) < #8:25:00 AM# And CDate(Right(punchRow("时间"), 5)) >= #5:30:00 PM# Then
+                                            sheetRow(Functions.Execute("数值转换1", Right(punchRow("日期"), 2))) = "√"
+                                        ElseIf CDate(Left(punchRow("时间"), 5)) >= #8:25:00 AM# Then
+                                            sheetRow(Functions.Execute("数值转换1", Right(punchRow("日期"), 2))) = "迟"
+                                        ElseIf CDate(Right(punchRow("时间"), 5)) < #5:30:00 PM# Then
+                                            sheetRow(Functions.Execute("数值转换1", Right(punchRow("日期"), 2))) = "早"
                                         End If
-                                    ElseIf Len(row00("时间")) = 5 Then
-                                        row0(Functions.Execute("数值转换1", Right(row00("日期"), 2))) = "一"
+                                    ElseIf Len(punchRow("时间")) = 5 Then
+                                        sheetRow(Functions.Execute("数值转换1", Right(punchRow("日期"), 2))) = "一"
                                     End If
                                 End If
                             End If
@@ -115,7 +115,7 @@ Partial Public Module UserCode
         End If
 
         '调用表单的Open方法
-        Forms("高级筛选").Open(2147483647, 2147483647)
+        Forms("高级筛选").Open(Integer.MaxValue, Integer.MaxValue)
 
     End Sub
     Sub MouseEnter_ffca6f96(e As ControlEventArgs)
