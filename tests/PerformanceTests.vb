@@ -44,9 +44,25 @@ Public Class PerformanceTests
         Assert.Contains("NO ADD: 绩效考核录入.PictureViewer1", out)
         Assert.DoesNotContain("ATTACHED", out)
         out = Checks("管理员", "dblclick 绩效录入与审查_绩效录入与审查table1 2 责任人", "go 绩效录入与审查_绩效录入与审查table1 1",
+            "go 绩效录入与审查_绩效录入与审查table1 2", "set 绩效考核录入.dropbox3 改写", "go 绩效录入与审查_绩效录入与审查table1 1",
             "set 绩效考核录入.dropbox4 改写", "set 绩效考核录入.dropbox5 改写", "click ERP界面.绩效录入与审查往日未审核", "click 绩效考核录入.button04")
-        Assert.DoesNotContain("READONLY", out)
+        Assert.Contains("READONLY: 绩效考核录入.dropbox3", out)
+        Assert.DoesNotContain("READONLY: 绩效考核录入.dropbox4", out)
+        Assert.DoesNotContain("READONLY: 绩效考核录入.dropbox5", out)
         Assert.DoesNotContain("ERROR", out)
+    End Sub
+
+    <Fact>
+    Public Sub EmptyListEntryFollowsRightsAndTakesTheFirstCheck()
+        Dim out = Harness.Run("访客", "sql INSERT INTO 考核项目 (序号, 岗位, 考核内容, 分值, 连带责任) VALUES ('K1', '全部门', '迟到', -3, 0)",
+            "dblclick 绩效录入与审查_绩效录入与审查table1 1 责任人", "click 绩效考核录入.button04")
+        Assert.Contains("DISABLED: 绩效考核录入.button04", out)
+        out = Harness.Again("管理员", "dblclick 绩效录入与审查_绩效录入与审查table1 1 责任人", "click 绩效考核录入.button04",
+            "set 绩效考核录入.datetimepicker1 2026-12-01", "set 绩效考核录入.combobox7 管理员", "set 绩效考核录入.textbox8 管理员",
+            "set 绩效考核录入.combobox02 迟到", "set 绩效考核录入.combobox11 管理员", "set 绩效考核录入.dropbox5 迟到5分钟",
+            "click 绩效考核录入.button07", "sql SELECT 考核序号, 检查结果 FROM 绩效考核")
+        Assert.DoesNotContain("ERROR", out)
+        Assert.EndsWith("K1 | 迟到5分钟" & vbLf, out.Replace(vbCr, ""))
     End Sub
 
     <Fact>

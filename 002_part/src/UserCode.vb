@@ -100,7 +100,7 @@ Public Module UserCode
                 Foxtable.GlobalProperties.Forms("绩效考核录入").Controls(input).Enabled = Not approved
             Next
 
-            If Foxtable.GlobalProperties.Tables("绩效录入与审查_绩效录入与审查table1").Current.Item("审核状态") = 1 Then
+            If approved Then
                 Foxtable.GlobalProperties.Forms("绩效考核录入").Controls("DropBox3").AllowEditValue = False
                 Foxtable.GlobalProperties.Forms("绩效考核录入").Controls("DropBox4").AllowEditValue = False
                 Foxtable.GlobalProperties.Forms("绩效考核录入").Controls("DropBox5").AllowEditValue = False

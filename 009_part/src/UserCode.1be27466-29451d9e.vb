@@ -72,13 +72,16 @@ Partial Public Module UserCode
         e.Form.Controls("combobox1").BindingField = "绩效录入与审查_绩效录入与审查Table1.最终审核者"
         e.Form.Controls("PictureViewer1").BindingField = "绩效录入与审查_绩效录入与审查Table1.相关照片"
 
+        ' The current record's 审核状态; with no current record the form is set up as for an unreviewed one.
+        Dim approved As Boolean = Tables("绩效录入与审查_绩效录入与审查Table1").Current IsNot Nothing AndAlso Tables("绩效录入与审查_绩效录入与审查Table1").Current("审核状态")
+
         ' The picture shows only when the current record's 审核状态 is True.
-        e.Form.Controls("picturebox6").visible = Tables("绩效录入与审查_绩效录入与审查Table1").Current("审核状态")
+        e.Form.Controls("picturebox6").visible = approved
 
         '通过窗体事件用函数统一设置“定义考核”，“绩效审核”按钮是否显示  
-        e.Form.Controls("button10").enabled = Not Tables("绩效录入与审查_绩效录入与审查Table1").Current("审核状态") And Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效审核")
+        e.Form.Controls("button10").enabled = Not approved And Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效审核")
         ' This button is the mirror case and works only on reviewed records whose user holds 绩效定义.
-        e.Form.Controls("button11").enabled = Tables("绩效录入与审查_绩效录入与审查Table1").Current("审核状态") And Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效定义")
+        e.Form.Controls("button11").enabled = approved And Functions.Execute("shouquan", "综合管理", "绩效考核", "绩效定义")
 
 
         '通过窗体事件用函数统一设置“取消考核”，“新增考核”，“保存考核”，“删除考核”按钮是否显示  
@@ -102,7 +105,7 @@ Partial Public Module UserCode
 
         ' A reviewed record is locked for everyone through enabled. An unreviewed one is made
         ' read-only only for users without 绩效录入.
-        If Tables("绩效录入与审查_绩效录入与审查Table1").Current.Item("审核状态") = True Then
+        If approved Then
 
             lockedInputs = "DateTimePicker1|ComboBox02|ComboBox11|ComboBox10|TextBox8|TextBox5|ComboBox7|ComboBox9|ComboBox01"   ' 这一步只通过设置enabled状态来实现类似表单锁定的功能，可灵活保留其他通用设置
 
